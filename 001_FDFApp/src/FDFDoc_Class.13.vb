@@ -1,0 +1,205 @@
+Imports iTextSharp.text
+Imports iTextSharp.text.pdf
+Partial Public Class FDFDoc_Class
+  Implements IDisposable
+
+
+#Region "Form Actions"
+      ''' <summary>
+      ''' Returns hide action entries, concatenated, and marks each written entry as exported so
+      ''' the next call skips it. An empty or missing list yields "".
+      ''' </summary>
+      Private Function FDFGetHideActions(Optional ByVal IncludeExported As Boolean = False, Optional ByVal Trigger As FDFActionTrigger = FDFActionTrigger.FDFEnter, Optional ByVal IncludeTrigger As Boolean = True) As String
+          'Get all hide form actions not exported
+          Dim ReturnString As String = ""
+          Dim CurrentHideAction As FDFHideAction
+          If _FDF(_CurFDFDoc).struc_HideActions IsNot Nothing Then
+              Dim z As Integer = 0
+              For Each CurrentHideAction In _FDF(_CurFDFDoc).struc_HideActions
+                  ' FDFEnter is both the default and a wildcard that matches every trigger. An
+                  ' action stored under FDFEnter is therefore picked up only by an FDFEnter
+                  ' request. Actions already exported are written again only when
+                  ' IncludeExported is True.
+                  If (CurrentHideAction.Exported = True And IncludeExported = True) Or (CurrentHideAction.Exported = False And (Trigger = CurrentHideAction.Trigger Or Trigger = FDFActionTrigger.FDFEnter)) Then
+                      Select Case CurrentHideAction.Trigger
+                          Case FDFActionTrigger.FDFUp
+                              ' FDFUp goes straight under the /A key as a single action
+                              ' dictionary, with no /AA wrapper. With Hide True and Target
+                              ' "name" the output is " /A << /S /Hide /T (name)  >> ".
+                              ReturnString = ReturnString & IIf(IncludeTrigger, " /" & IIf(CurrentHideAction.Trigger = FDFActionTrigger.FDFUp, "A", "AA"), "") & " << /S /Hide /T (" & CurrentHideAction.Target & ") " & IIf(CurrentHideAction.Hide = True, "", "/H false") & " >> "
+                          Case Else
+                              ' Other triggers are nested as /AA << /key << action >> >>, with
+                              ' the key taken from ReturnTriggerString. The closing ">> " is
+                              ' added only when IncludeTrigger is set, so the brackets stay
+                              ' balanced in both modes. Hide False writes "/H false", which
+                              ' tells the viewer to show the target rather than hide it.
+                              ReturnString = ReturnString & IIf(IncludeTrigger, " /" & IIf(CurrentHideAction.Trigger = FDFActionTrigger.FDFUp, "A", "AA") & " << /" & ReturnTriggerString(CurrentHideAction.Trigger), "") & " << /S /Hide /T (" & CurrentHideAction.Target & ") " & IIf(CurrentHideAction.Hide = True, "", "/H false") & " >> " & IIf(IncludeTrigger, ">> ", "")
+                      End Select
+                      ' z counts the position of the current element, so the flag is set on the
+                      ' stored array entry. z must advance on every pass, matched or not, or a
+                      ' different action gets marked.
+                      _FDF(_CurFDFDoc).struc_HideActions(z).Exported = True
+                  End If
+                  z = z + 1
+              Next
+          End If
+          Return ReturnString & ""
+      End Function
+      Private Function FDFGetResetAction(ByVal FieldName As String, Optional ByVal Trigger As FDFActionTrigger = FDFActionTrigger.FDFEnter, Optional ByVal IncludeTrigger As Boolean = True) As String
+          'Get the reset form action
+          Dim ReturnString As String = ""
+          Dim CurrentAction As FDFActions
+          If _FDF(_CurFDFDoc).struc_FDFActions IsNot Nothing Then
+              Dim z As Integer = 0
+              For Each CurrentAction In _FDF(_CurFDFDoc).struc_FDFActions
+                  ' Actions already exported are skipped here regardless of any flag, so once an
+                  ' action has been written, a later call returns nothing for it.
+                  If CurrentAction.FieldName = FieldName And CurrentAction.ActionType = ActionTypes.Reset And CurrentAction.Exported = False And (Trigger = CurrentAction.Trigger Or Trigger = FDFActionTrigger.FDFEnter) Then
+                      Select Case CurrentAction.Trigger
+                          Case FDFActionTrigger.FDFUp
+                              ' With IncludeTrigger False, only the bare action dictionary " <<
+                              ' /S /ResetForm >> " is returned, without the /A key.
+                              ReturnString = ReturnString & IIf(IncludeTrigger, " /" & IIf(CurrentAction.Trigger = FDFActionTrigger.FDFUp, "A", "AA"), "") & " << /S /ResetForm >> "
+                          Case Else
+                              ReturnString = ReturnString & IIf(IncludeTrigger, " /" & IIf(CurrentAction.Trigger = FDFActionTrigger.FDFUp, "A", "AA") & " << /" & ReturnTriggerString(CurrentAction.Trigger), "") & " << /S /ResetForm >> " & IIf(IncludeTrigger, ">> ", "")
+                      End Select
+                      _FDF(_CurFDFDoc).struc_FDFActions(z).Exported = True
+                  End If
+                  z = z + 1
+              Next
+          End If
+          Return ReturnString & ""
+      End Function
+
+      Private Function FDFGetURlAction(ByVal FieldName As String, Optional ByVal Trigger As FDFActionTrigger = FDFActionTrigger.FDFEnter, Optional ByVal IncludeTrigger As Boolean = True) As String
+          'Get the URL form action
+          Dim ReturnString As String = ""
+          Dim CurrentAction As FDFActions
+          If _FDF(_CurFDFDoc).struc_FDFActions IsNot Nothing Then
+              Dim z As Integer = 0
+              For Each CurrentAction In _FDF(_CurFDFDoc).struc_FDFActions
+                  If CurrentAction.FieldName = FieldName And CurrentAction.ActionType = ActionTypes.URL And CurrentAction.Exported = False And (Trigger = CurrentAction.Trigger Or Trigger = FDFActionTrigger.FDFEnter) Then
+                      Select Case CurrentAction.Trigger
+                          Case FDFActionTrigger.FDFUp
+                              ' The URL is placed between parentheses as a PDF literal string
+                              ' exactly as stored in JavaScript_URL.
+                              ReturnString = ReturnString & IIf(IncludeTrigger, " /" & IIf(CurrentAction.Trigger = FDFActionTrigger.FDFUp, "A", "AA"), "") & " << /S /URI /URI (" & CurrentAction.JavaScript_URL & ") >> "
+                          Case Else
+                              ReturnString = ReturnString & IIf(IncludeTrigger, " /" & IIf(CurrentAction.Trigger = FDFActionTrigger.FDFUp, "A", "AA") & " << /" & ReturnTriggerString(CurrentAction.Trigger), "") & " << /S /URI /URI (" & CurrentAction.JavaScript_URL & ") >> " & IIf(IncludeTrigger, ">> ", "")
+                      End Select
+                      _FDF(_CurFDFDoc).struc_FDFActions(z).Exported = True
+                  End If
+                  z = z + 1
+              Next
+          End If
+          Return ReturnString & ""
+      End Function
+      Private Function FDFGetSubmitActions(Optional ByVal IncludeExported As Boolean = False, Optional ByVal Trigger As FDFActionTrigger = FDFActionTrigger.FDFEnter) As String
+          'Get all submit form actions not exported
+          Dim ReturnString As String = ""
+          Dim CurrentAction As FDFActions
+          If _FDF(_CurFDFDoc).struc_FDFActions IsNot Nothing Then
+              Dim z As Integer = 0
+              For Each CurrentAction In _FDF(_CurFDFDoc).struc_FDFActions
+                  If (CurrentAction.Exported = True And IncludeExported = True) Or (CurrentAction.Exported = False And CurrentAction.ActionType = ActionTypes.Submit And (Trigger = CurrentAction.Trigger Or Trigger = FDFActionTrigger.FDFEnter)) Then
+                      ReturnString = ReturnString & "<< /T (" & CurrentAction.FieldName & ") " & FDFGetSubmitAction(CurrentAction.FieldName, FDFActionTrigger.FDFEnter, True) & FDFGetSubmitAction(CurrentAction.FieldName, FDFActionTrigger.FDFEnter, True) & " >> "
+                  End If
+                  z = z + 1
+              Next
+          End If
+          Return ReturnString & ""
+      End Function
+      Private Function FDFGetResetActions(Optional ByVal IncludeExported As Boolean = False, Optional ByVal Trigger As FDFActionTrigger = FDFActionTrigger.FDFEnter) As String
+          'Get all reset form actions not exported
+          Dim ReturnString As String = ""
+          Dim CurrentAction As FDFActions
+          If _FDF(_CurFDFDoc).struc_FDFActions IsNot Nothing Then
+              Dim z As Integer = 0
+              For Each CurrentAction In _FDF(_CurFDFDoc).struc_FDFActions
+                  If (CurrentAction.Exported = True And IncludeExported = True) Or (CurrentAction.Exported = False And CurrentAction.ActionType = ActionTypes.Reset And (Trigger = CurrentAction.Trigger Or Trigger = FDFActionTrigger.FDFEnter)) Then
+                      ReturnString = ReturnString & "<< /T (" & CurrentAction.FieldName & ") " & FDFGetResetAction(CurrentAction.FieldName, FDFActionTrigger.FDFEnter, True) & FDFGetResetAction(CurrentAction.FieldName, FDFActionTrigger.FDFEnter, True) & " >> "
+                  End If
+                  z = z + 1
+              Next
+          End If
+          Return ReturnString & ""
+      End Function
+
+      Private Function FDFGetJSActions(Optional ByVal IncludeExported As Boolean = False, Optional ByVal Trigger As FDFActionTrigger = FDFActionTrigger.FDFEnter) As String
+          'Get all JavaScript form actions not exported
+          Dim ReturnString As String = ""
+          Dim CurrentAction As FDFActions
+          If _FDF(_CurFDFDoc).struc_FDFActions IsNot Nothing Then
+              Dim z As Integer = 0
+              For Each CurrentAction In _FDF(_CurFDFDoc).struc_FDFActions
+                  If (CurrentAction.Exported = True And IncludeExported = True) Or (CurrentAction.Exported = False And CurrentAction.ActionType = ActionTypes.JavaScript And (Trigger = CurrentAction.Trigger Or Trigger = FDFActionTrigger.FDFEnter)) Then
+                      ' Each matching action adds one field entry, " << /T (name) ... >> ", for
+                      ' the caller to collect into the form's field list.
+                      ReturnString = ReturnString & " << /T (" & CurrentAction.FieldName & ") " & FDFGetJSAction(CurrentAction.FieldName, FDFActionTrigger.FDFEnter, True) & " " & FDFGetJSAction(CurrentAction.FieldName, FDFActionTrigger.FDFEnter, True) & " >> "
+                      ' The flag is set through index z so that this action is not written by a
+                      ' later call.
+                      _FDF(_CurFDFDoc).struc_FDFActions(z).Exported = True
+                  End If
+                  z = z + 1
+              Next
+          End If
+          Return ReturnString & ""
+      End Function
+      Private Function FDFGetURlActions(Optional ByVal IncludeExported As Boolean = False, Optional ByVal Trigger As FDFActionTrigger = FDFActionTrigger.FDFEnter) As String
+          'Get all URL form actions not exported
+          Dim ReturnString As String = ""
+          Dim CurrentAction As FDFActions
+          If _FDF(_CurFDFDoc).struc_FDFActions IsNot Nothing Then
+              Dim z As Integer = 0
+              For Each CurrentAction In _FDF(_CurFDFDoc).struc_FDFActions
+                  If (CurrentAction.Exported = True And IncludeExported = True) Or (CurrentAction.Exported = False And CurrentAction.ActionType = ActionTypes.URL And (Trigger = CurrentAction.Trigger Or Trigger = FDFActionTrigger.FDFEnter)) Then
+                      ReturnString = ReturnString & "<< /T (" & CurrentAction.FieldName & ") " & FDFGetJSAction(CurrentAction.FieldName, FDFActionTrigger.FDFEnter, True) & FDFGetURlAction(CurrentAction.FieldName, FDFActionTrigger.FDFEnter, True) & " >> "
+                      _FDF(_CurFDFDoc).struc_FDFActions(z).Exported = True
+                  End If
+                  z = z + 1
+              Next
+          End If
+          Return ReturnString & ""
+      End Function
+
+      Private Function FDFGetAllActions(Optional ByVal FieldName As String = "", Optional ByVal Trigger As FDFActionTrigger = FDFActionTrigger.FDFEnter) As String
+          'Loops each Field in _FDF()
+          'and returns the function for each field name
+          Dim CurField As FDFField
+          Dim ReturnString As String = ""
+          Dim CurrentTrigger As FDFActionTrigger
+          ' The order matters: FDFEnter matches every trigger, so when the loop reaches it,
+          ' every remaining unexported reset or URL action is written. The triggers listed after
+          ' it then find only actions already marked exported.
+          Dim AllTriggers() As FDFActionTrigger = {FDFActionTrigger.FDFCalculate, _
+                                                  FDFActionTrigger.FDFDown, _
+                                                  FDFActionTrigger.FDFEnter, _
+                                                  FDFActionTrigger.FDFExit, _
+                                                  FDFActionTrigger.FDFFormat, _
+                                                  FDFActionTrigger.FDFKeystroke, _
+                                                  FDFActionTrigger.FDFOnBlur, _
+                                                  FDFActionTrigger.FDFOnFocus, _
+                                                  FDFActionTrigger.FDFUp, _
+                                                  FDFActionTrigger.FDFValidate}
+          Dim z As Integer = 0
+          z = 0
+          ' Only fields whose name equals FieldName are processed. struc_FDFFields must be set
+          ' before this is called.
+          For Each CurField In _FDF(_CurFDFDoc).struc_FDFFields
+              If FieldName = CurField.FieldName Then
+                  ' When no field name is given, each field's actions are wrapped in a << /T
+                  ' (name) ... >> entry. When a name is given, only the action keys are
+                  ' returned, for the caller to place inside that field's own dictionary.
+                  ReturnString = ReturnString & IIf(FieldName <> "", "", " << /T (" & CurField.FieldName & ") ")
+                  For Each CurrentTrigger In AllTriggers
+                      ReturnString = ReturnString & FDFGetJSAction(CurField.FieldName, CurrentTrigger, True) & FDFGetSubmitAction(CurField.FieldName, CurrentTrigger, True) & FDFGetSubmitAction(CurField.FieldName, CurrentTrigger, True) & FDFGetResetAction(CurField.FieldName, CurrentTrigger, True) & FDFGetResetAction(CurField.FieldName, CurrentTrigger, True) & FDFGetURlAction(CurField.FieldName, CurrentTrigger, True) & FDFGetNamedAction(CurField.FieldName, CurrentTrigger, True) & FDFGetHideAction(CurField.FieldName, CurrentTrigger, True)
+                  Next
+                  ReturnString = ReturnString & IIf(FieldName <> "", "", " >> ")
+              End If
+              z = z + 1
+          Next
+          Return ReturnString & ""
+      End Function
+
+#End Region
+  End Class
