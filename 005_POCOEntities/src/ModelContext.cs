@@ -457,6 +457,83 @@ namespace POCO_Entities
         {
             get { return _webCertificateNotifications  ?? (_webCertificateNotifications = CreateObjectSet<POCO_Entities.WebCertificateNotification>("WebCertificateNotifications")); }
         }
+
+        private ObjectSet<POCO_Entities.Inspection> _inspections;
+        private ObjectSet<POCO_Entities.Inspector> _inspectors;
+        private ObjectSet<POCO_Entities.Customer> _customers;
+        private ObjectSet<POCO_Entities.Payment> _payments;
+        private ObjectSet<POCO_Entities.CALLENIX922Data_notCurrentlyUsed> _calleNix922Data_notCurrentlyUsed;
+        private ObjectSet<POCO_Entities.ServicePoint> _servicePoints;
+        private ObjectSet<POCO_Entities.Consignee> _consignees;
+        private ObjectSet<POCO_Entities.GrainCarrier> _grainCarriers;
+        private ObjectSet<POCO_Entities.ResultSentLog> _resultSentLogs;
+        private ObjectSet<POCO_Entities.User> _users;
+        private ObjectSet<POCO_Entities.RightsDefinition> _rightsDefinitions;
+        private ObjectSet<POCO_Entities.UserRight> _userRights;
+        private ObjectSet<POCO_Entities.IDWStat> _iDWStats;
+        private ObjectSet<POCO_Entities.CustomerConfig> _customerConfigs;
+        private ObjectSet<POCO_Entities.GrainBillingCode> _grainBillingCodes;
+        private ObjectSet<POCO_Entities.FeeDefinition> _feeDefinitions;
+        private ObjectSet<POCO_Entities.InspectionCompany> _inspectionCompanies;
+        private ObjectSet<POCO_Entities.Product> _products;
+        private ObjectSet<POCO_Entities.Commodity> _commodities;
+        private ObjectSet<POCO_Entities.Class> _classes;
+        private ObjectSet<POCO_Entities.Subclass> _subclasses;
+        private ObjectSet<POCO_Entities.ACCAbbreviation> _aCCAbbreviations;
+        private ObjectSet<POCO_Entities.CommodityAnalyticalFactor> _commodityAnalyticalFactors;
+        private ObjectSet<POCO_Entities.Limit> _limits;
+        private ObjectSet<POCO_Entities.Factor> _factors;
+        private ObjectSet<POCO_Entities.ServiceType> _serviceTypes;
+        private ObjectSet<POCO_Entities.InspectionFactorData> _inspectionFactorDatas;
+        private ObjectSet<POCO_Entities.CompanyCarrierSampleMethod> _companyCarrierSampleMethods;
+        private ObjectSet<POCO_Entities.SampleMethod> _sampleMethods;
+        private ObjectSet<POCO_Entities.CertificateType> _certificateTypes;
+        private ObjectSet<POCO_Entities.InspectionRemarksSpecialGrades> _inspectionRemarksSpecialGrades;
+        private ObjectSet<POCO_Entities.CertificateTypeServiceType> _certificateTypeServiceTypes;
+        private ObjectSet<POCO_Entities.InspectionCompanyConfig> _inspectionCompanyConfigs;
+        private ObjectSet<POCO_Entities.RemarkKeyword> _remarkKeywords;
+        private ObjectSet<POCO_Entities.InspectionType> _inspectionTypes;
+        private ObjectSet<POCO_Entities.SalesTax> _salesTaxes;
+        private ObjectSet<POCO_Entities.Invoice> _invoices;
+        private ObjectSet<POCO_Entities.InvoiceLineItem> _invoiceLineItems;
+        private ObjectSet<POCO_Entities.FeeCondition> _feeConditions;
+        private ObjectSet<POCO_Entities.FeeAction> _feeActions;
+        private ObjectSet<POCO_Entities.ExportCountry> _exportCountries;
+        private ObjectSet<POCO_Entities.Shortcuts> _shortcuts;
+        private ObjectSet<POCO_Entities.Statement> _statements;
+        private ObjectSet<POCO_Entities.ConsigneeResultSentLog> _consigneeResultSentLogs;
+        private ObjectSet<POCO_Entities.Grade> _grades;
+        private ObjectSet<POCO_Entities.News> _news;
+        private ObjectSet<POCO_Entities.AflatoxinRemarks> _aflatoxinRemarks;
+        private ObjectSet<POCO_Entities.CertificateNotification> _certificateNotifications;
+        private ObjectSet<POCO_Entities.ActiveSession> _activeSessions;
+        private ObjectSet<POCO_Entities.GIGUser> _gIGUsers;
+        private ObjectSet<POCO_Entities.GIGMember> _gIGMembers;
+        private ObjectSet<POCO_Entities.VomitoxinRemarks> _vomitoxinRemarks;
+        private ObjectSet<POCO_Entities.EmailStatement> _emailStatements;
+        private ObjectSet<POCO_Entities.InspectionCompanyRight> _inspectionCompanyRights;
+        private ObjectSet<POCO_Entities.ConsigneeConfig> _consigneeConfigs;
+        private ObjectSet<POCO_Entities.CertNumberBRIROTOR> _certNumberNDGIs;
+        private ObjectSet<POCO_Entities.CertNumberABER> _certNumberABERs;
+        private ObjectSet<POCO_Entities.CertNumberAMAR> _certNumberAMARs;
+        private ObjectSet<POCO_Entities.CertNumberCHAMP> _certNumberCHAMPs;
+        private ObjectSet<POCO_Entities.CertNumberVELTALIN> _certNumberCIOWAs;
+        private ObjectSet<POCO_Entities.CertNumberENID> _certNumberENIDs;
+        private ObjectSet<POCO_Entities.CertNumberFARW> _certNumberFARWs;
+        private ObjectSet<POCO_Entities.CertNumberFREM> _certNumberFREMs;
+        private ObjectSet<POCO_Entities.CertNumberHAST> _certNumberHASTs;
+        private ObjectSet<POCO_Entities.CertNumberIDAHO> _certNumberIDAHOs;
+        private ObjectSet<POCO_Entities.CertNumberIOGI> _certNumberIOGIs;
+        private ObjectSet<POCO_Entities.CertNumberJAME> _certNumberJAMEs;
+        private ObjectSet<POCO_Entities.CertNumberKEOK> _certNumberKEOKs;
+        private ObjectSet<POCO_Entities.CertNumberLINC> _certNumberLINCs;
+        private ObjectSet<POCO_Entities.CertNumberMINOT> _certNumberMINOTs;
+        private ObjectSet<POCO_Entities.CertNumberNPGI> _certNumberNPGIs;
+        private ObjectSet<POCO_Entities.CertNumberOMAHA> _certNumberOMAHAs;
+        private ObjectSet<POCO_Entities.CertNumberSPRNG> _certNumberSPRNGs;
+        private ObjectSet<POCO_Entities.CALLENIX922AdditionalItem> _calleNix922AdditionalItem;
+        private ObjectSet<POCO_Entities.WebCertificateNotification> _webCertificateNotifications;
     }
+
 
 }
