@@ -8,7 +8,6 @@ using System.Windows.Controls.Primitives;
 using System.Windows.Ink;
 using System.Windows.Media.Animation;
 using POCO_Entities;
-using POCO_Entities.DTO;
 using Telerik.Windows.Controls;
 using Telerik.Windows.Data;
 using System.Windows.Forms;

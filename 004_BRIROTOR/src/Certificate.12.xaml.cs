@@ -1,6 +1,4 @@
 using BRIROTOR.ContentPages;
-using BRIROTOR.DataAccess;
-using BRIROTOR.Utilities;
 using System;
 using System.Collections.Generic;
 #region Imports
@@ -11,7 +9,6 @@ using System.Windows.Input;
 using System.Windows.Media;
 using Telerik.Windows.Controls;
 using POCO_Entities;
-using BRIROTOR.Dialogs;
 #endregion
 
 namespace BRIROTOR

@@ -10,12 +10,10 @@ using POCO_Entities;
 using System.Windows.Automation;
 using Telerik.Windows.Controls;
 using Telerik.Windows.Controls.GridView;
-using WCF_POCServices;
 using System.Windows.Interop;
 using System.Windows.Threading;
 using System.Timers;
 using O2S.Components.PDFView4NET;
-using POC_Certificates;
 using System.Windows.Controls.Primitives;
 
 

@@ -11,8 +11,6 @@ using System.Timers;
 using System.Windows.Media.Animation;
 using System.Text.RegularExpressions;
 using POCO_Entities;
-using POCO_Entities.POCO;
-using RegEx_Formatting_Lib;
 using System.Threading;
 namespace BRIROTOR
 {

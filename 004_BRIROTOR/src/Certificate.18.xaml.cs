@@ -10,9 +10,7 @@ namespace BRIROTOR
     using System.Windows.Ink;
     using POCO_Entities;
     using System.Windows.Threading;
-    using BRIROTOR.Classes.Pages.Login;
     using Telerik.Windows.Controls;
-    using BRASALIA.FM.CarTracking;
     using FeeCalculation;
 
     /// <summary>

@@ -7,7 +7,6 @@ using System.Windows.Input;
 using System.Windows.Media;
 using POCO_Entities;
 using Telerik.Windows.Controls;
-using ServiceReference1;
 using Telerik.Windows.Controls.Data.PropertyGrid;
 using System.Threading.Tasks; // For Task
 

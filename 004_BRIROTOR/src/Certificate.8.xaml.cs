@@ -11,7 +11,6 @@ namespace BRIROTOR
     using System.Windows.Input;
     using System.Windows.Media;
     using System.Windows.Media.Animation;
-    using BRIROTOR.BRIROTORService;
     using POCO_Entities;
     using Telerik.Windows.Controls;
     using Telerik.Windows.Controls.GridView;

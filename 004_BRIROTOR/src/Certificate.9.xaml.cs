@@ -1,6 +1,5 @@
 using FeeCalculation;
 using GradeCalculation;
-using BRIROTOR.Code;
 using POCO_Entities;
 using System;
 using System.Data;
@@ -13,7 +12,6 @@ using System.Windows.Controls;
 using System.Windows.Input;
 using BitFactory.Logging;
 using Telerik.Windows.Controls;
-using WCFClient = BRIROTOR.InspectionService.InspectionServiceClient;
 
 
 namespace BRIROTOR

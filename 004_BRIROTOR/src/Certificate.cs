@@ -1,13 +1,10 @@
 using System;
 using System.Windows.Controls;
 using Telerik.Windows.Controls;
-using Utilities;
 using System.Windows;
 using Telerik.Windows.Data;
 using Telerik.Windows.Controls.GridView;
-using DAL;
 using Telerik.Windows.Controls.Data.Validation;
-using Logger = Utilities.Logger;
 using System.Windows.Media;
 using Label = System.Windows.Controls.Label;
 using TextBox = System.Windows.Controls.TextBox;

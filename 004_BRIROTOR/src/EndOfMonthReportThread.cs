@@ -1,9 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using BRIROTORCalculations;
 using System.Windows;
-using WCFClient.BRIROTORService;
 using POCO_Entities;
 using System.Threading;
 using BRIROTOR.ContentPages;

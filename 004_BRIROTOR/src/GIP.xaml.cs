@@ -14,10 +14,8 @@ using Telerik.Windows.Data;
 using Application = System.Windows.Application;
 using MessageBox = System.Windows.MessageBox;
 using ListBox = System.Windows.Controls.ListBox;
-using BRIROTOR.Startup;
 using POCO_Entities;
 using Windows1 = global::System.Windows;
-using BRIROTOR.Logging;
 
 namespace BRIROTOR
 {

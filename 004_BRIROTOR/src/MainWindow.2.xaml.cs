@@ -14,7 +14,6 @@ using System.Windows.Input;
 using System.Windows.Shapes;
 using System.Windows.Threading;
 using POCO_Entities;
-using WCFClient;
 using Telerik.Windows.Controls;
 using System.Threading;
 

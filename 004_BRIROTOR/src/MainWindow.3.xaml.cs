@@ -11,14 +11,8 @@ using System.ServiceModel;
 using Telerik.Windows.Controls;
 using Telerik.Windows.Data;
 
-using BusinessLogicLayer;
-using DataAccessLayer;
-using LogExceptions;
 using POCO_Entities;
 using WCFCommon;
-using DialogHelper;
-using FileIoHelper;
-using GIPV2;
 using Telerik.Windows.Controls.Data;
 using System.Printing;
 using BRIROTOR.ContentPages;

@@ -22,9 +22,6 @@ using POCO_Entities;
 using O2S.Components.PDFRender4NET;
 using System.Drawing.Imaging;
 using System.Diagnostics;
-using BRIROTOR.Ducts;
-using BRIROTOR.Models;
-using BRIROTOR.ViewModels;
 
 namespace BRIROTOR
 {

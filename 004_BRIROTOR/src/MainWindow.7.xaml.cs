@@ -8,10 +8,8 @@ using System.Windows.Controls;
 using System.Windows.Documents;
 using System.Windows.Input;
 using POCO_Entities;
-using BRIROTOR.OutlookBars;
 using BRIROTOR.ContentPages;
 using System.Diagnostics;
-using BRIROTOR.DialogWindows;
 using Telerik.Windows.Controls;
 
 namespace BRIROTOR

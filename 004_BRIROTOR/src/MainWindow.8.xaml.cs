@@ -9,7 +9,6 @@ using System.Windows.Controls;
 using System.Windows.Input;
 using Telerik.Windows;
 using Telerik.Windows.Controls;
-using BRIROTOR.CertificatePrinting;
 using BRIROTOR.ContentPages;
 using POCO_Entities;
 using WCFCommon;

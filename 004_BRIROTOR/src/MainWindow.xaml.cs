@@ -15,7 +15,6 @@ using System.Windows.Xps.Packaging;
 using BitFactory.Logging;
 using FeeCalculation;
 using BRIROTOR.ContentPages;
-using BRIROTOR.Printing;
 using POCO_Entities;
 using SigPlusNET;
 using Telerik.Windows.Controls;

@@ -9,7 +9,6 @@ using System.Windows.Documents;
 using System.Windows.Media;
 using System.Windows.Media.Imaging;
 using System.Windows.Shapes;
-using DotMatrix.Print;
 using O2S.Components.PDFRender4NET;
 
 namespace BRIROTOR

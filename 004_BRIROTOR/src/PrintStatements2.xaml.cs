@@ -5,7 +5,6 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
 using POCO_Entities;
-using BRIROTOR.utilities;
 using System.ComponentModel;
 using System.Threading;
 using System.Windows.Media.Imaging;

@@ -4,7 +4,6 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
-using DataServices.Web;
 using POCO_Entities;
 using Telerik.Windows.Controls;
 using Telerik.Windows.Controls.GridView;

@@ -5,7 +5,6 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Documents;
 using System.Windows.Input;
-using BRIROTOR.BusinessLogicLayer;
 using POCO_Entities;
 using Telerik.Windows;
 using Telerik.Windows.Controls;

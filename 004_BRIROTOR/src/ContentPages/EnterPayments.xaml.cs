@@ -12,7 +12,6 @@ using POCO_Entities;
 using Telerik.Windows.Controls;
 
 
-using Validators;
 
 namespace BRIROTOR.ContentPages
 {

@@ -15,8 +15,6 @@ using System.Collections;
 using System.Windows.Data;
 using Telerik.Windows.Data;
 using POCO_Entities;
-using BRIROTOR.PDFFileCreation;
-using BRIROTOR.Utilities;
 using BRIROTOR.wcf1;
 using System.Windows.Documents;
 namespace BRIROTOR.ContentPages

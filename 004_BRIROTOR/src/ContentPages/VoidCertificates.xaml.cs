@@ -12,7 +12,6 @@ using Telerik.Windows.Controls;
 using Telerik.Windows.Data;
 
 using POCO_Entities;
-using BRIROTOR.Constructors;
 
 namespace BRIROTOR.ContentPages
 {

@@ -1,4 +1,3 @@
-using GIPApp;
 using GradeCalculation;
 using POCO_Entities;
 using System;

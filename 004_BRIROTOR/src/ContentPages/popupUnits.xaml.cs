@@ -10,7 +10,6 @@ using System.Windows.Input;
 using System.Drawing.Imaging;
 using SigPlusNET;
 using Telerik.Windows.Documents.FormatProviders.Pdf;
-using WCFClient.BRIROTORService;
 using System.Windows.Controls.Primitives;
 
 namespace BRIROTOR.ContentPages
