@@ -285,6 +285,7 @@ namespace BRIROTOR
                 new RoutedEventHandler(TextBox_GotFocus));
 
             base.OnStartup(e);
+            new MainWindow().Show();
         }
 
         private void TextBox_GotFocus(Object sender, RoutedEventArgs e)
