@@ -134,7 +134,7 @@ namespace BRIROTOR
            
           
             
-            Configuration config = System.Configuration.ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None);           
+            System.Configuration.Configuration config = System.Configuration.ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None);           
             // LastLogFileNumber must be present and an integer from 1 to 5; above 5 the loop never
             // runs and no logger is assigned.
             string lastLogFileNumber = config.AppSettings.Settings["LastLogFileNumber"].Value;
