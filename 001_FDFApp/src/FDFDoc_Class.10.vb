@@ -9,11 +9,6 @@ Partial Public Class FDFDoc_Class
 
     '_FDF(FDFDoc)
     'Holds which poistion in the FDFDoc() Array is being used currently
-    ''' <summary>
-    ''' The code reaches this property through _FDFErrors, the backing field Visual Basic generates
-    ''' for an auto-implemented property, so renaming the property also renames that field.
-    ''' </summary>
-    Private Property FDFErrors As FDFErrors
 
 #Region "FDFDoc Internal Methods"
 
@@ -400,13 +395,14 @@ Partial Public Class FDFDoc_Class
                 ' "a;b;" yields 3 slots, and the last one matches only a field with an empty name.
                 arrFields = FieldNames.Split(";")
                 ReDim FDFGetFields(arrFields.Length - 1)
+                Dim fieldSlots() As FDFField = FDFGetFields
                 i = 0
                 For Each FieldName In arrFields
                     For Each aFDFField In _FDF(_CurFDFDoc).struc_FDFFields
                         If FieldName.ToLower = aFDFField.FieldName.ToLower Then
                             ' Matching ignores case. A name with no match leaves its slot at its
                             ' default value, and when several fields match, the last one wins.
-                            FDFGetFields(i) = aFDFField
+                            fieldSlots(i) = aFDFField
                         End If
                     Next
                     i = i + 1

@@ -57,12 +57,12 @@ Partial Public Class FDFDoc_Class
             Case FDFDoc_Class.FDFActionTrigger.FDFExit : Return ("X")
             Case FDFDoc_Class.FDFActionTrigger.FDFDown : Return ("D")
             Case FDFDoc_Class.FDFActionTrigger.FDFUp : Return ("")
-            Case FDFDoc_Class.FDFActionTrigger.FDFFocus : Return ("Fo")
-            Case FDFDoc_Class.FDFActionTrigger.FDFBlur : Return ("Bl")
-            Case FDFDoc_Class.FDFActionTrigger.FDFPageClose : Return ("C")
-            Case FDFDoc_Class.FDFActionTrigger.FDFPageOpen : Return ("F")
-            Case FDFDoc_Class.FDFActionTrigger.FDFPageVisible : Return ("K")
-            Case FDFDoc_Class.FDFActionTrigger.FDFPageInvisible : Return ("V")
+            Case FDFDoc_Class.FDFActionTrigger.FDFOnFocus : Return ("Fo")
+            Case FDFDoc_Class.FDFActionTrigger.FDFOnBlur : Return ("Bl")
+            Case FDFDoc_Class.FDFActionTrigger.FDFCalculate : Return ("C")
+            Case FDFDoc_Class.FDFActionTrigger.FDFFormat : Return ("F")
+            Case FDFDoc_Class.FDFActionTrigger.FDFKeystroke : Return ("K")
+            Case FDFDoc_Class.FDFActionTrigger.FDFValidate : Return ("V")
             Case Else : Return ("")
         End Select
     End Function
@@ -223,8 +223,8 @@ Partial Public Class FDFDoc_Class
 
                 If (objAction.FieldName = FieldName And Not objAction.Exported) And (Trigger = objAction.Trigger Or Trigger = FDFDoc_Class.FDFActionTrigger.FDFEnter) Then
                     Select Case objAction.Trigger
-                        Case FDFDoc_Class.FDFActionTrigger.FDFUp : strAction = strAction & IIf(IncludeTrigger, " /" & IIf(objAction.Trigger = FDFDoc_Class.FDFActionTrigger.FDFUp, "A", "AA"), "") & " << /S /Named /N /" & objAction.Name & ") >> "
-                        Case Else : strAction = strAction & IIf(IncludeTrigger, " /" & IIf(objAction.Trigger = FDFDoc_Class.FDFActionTrigger.FDFUp, "A", "AA") & " << /" & ReturnTriggerString(objAction.Trigger), "") & " << /S /Named /N /" & objAction.Name & ") >> " & IIf(IncludeTrigger, ">> ", "")
+                        Case FDFDoc_Class.FDFActionTrigger.FDFUp : strAction = strAction & IIf(IncludeTrigger, " /" & IIf(objAction.Trigger = FDFDoc_Class.FDFActionTrigger.FDFUp, "A", "AA"), "") & " << /S /Named /N /" & objAction.Name & " >> "
+                        Case Else : strAction = strAction & IIf(IncludeTrigger, " /" & IIf(objAction.Trigger = FDFDoc_Class.FDFActionTrigger.FDFUp, "A", "AA") & " << /" & ReturnTriggerString(objAction.Trigger), "") & " << /S /Named /N /" & objAction.Name & " >> " & IIf(IncludeTrigger, ">> ", "")
                     End Select
                     _FDF(_CurFDFDoc).struc_NamedActions(intCount).Exported = True
                 End If
@@ -245,8 +245,8 @@ Partial Public Class FDFDoc_Class
             For Each objAction In _FDF(_CurFDFDoc).struc_NamedActions
                 If (objAction.Exported And IncludeExported) Or (Not objAction.Exported And (Trigger = objAction.Trigger Or Trigger = FDFDoc_Class.FDFActionTrigger.FDFEnter)) Then
                     Select Case objAction.Trigger
-                        Case FDFDoc_Class.FDFActionTrigger.FDFUp : strAction = strAction & IIf(IncludeTrigger, " /" & IIf(objAction.Trigger = FDFDoc_Class.FDFActionTrigger.FDFUp, "A", "AA"), "") & " << /S /Named /N /" & objAction.Name & ") >> "
-                        Case Else : strAction = strAction & IIf(IncludeTrigger, " /" & IIf(objAction.Trigger = FDFDoc_Class.FDFActionTrigger.FDFUp, "A", "AA") & " << /" & ReturnTriggerString(objAction.Trigger), "") & " << /S /Named /N /" & objAction.Name & ") >> " & IIf(IncludeTrigger, ">>", "")
+                        Case FDFDoc_Class.FDFActionTrigger.FDFUp : strAction = strAction & IIf(IncludeTrigger, " /" & IIf(objAction.Trigger = FDFDoc_Class.FDFActionTrigger.FDFUp, "A", "AA"), "") & " << /S /Named /N /" & objAction.Name & " >> "
+                        Case Else : strAction = strAction & IIf(IncludeTrigger, " /" & IIf(objAction.Trigger = FDFDoc_Class.FDFActionTrigger.FDFUp, "A", "AA") & " << /" & ReturnTriggerString(objAction.Trigger), "") & " << /S /Named /N /" & objAction.Name & " >> " & IIf(IncludeTrigger, ">>", "")
                     End Select
                     _FDF(_CurFDFDoc).struc_NamedActions(intCount).Exported = True
                 End If

@@ -201,5 +201,70 @@ Partial Public Class FDFDoc_Class
           Return ReturnString & ""
       End Function
 
+      ''' <summary>
+      ''' Returns the actions of one field that are not yet exported and marks them exported: script,
+      ''' submit, reset, URL, named, hide and import-data actions, in that order. FDFEnter, the
+      ''' default, matches every trigger; any other trigger only its own actions. With
+      ''' IncludeFieldName the keys are wrapped in a " << /T (name) ... >> " entry of the /Fields
+      ''' array; otherwise they are returned for the caller's own field dictionary. A field with no
+      ''' action gives "".
+      ''' </summary>
+      Private Function FDFGetAllActionsForField(ByVal FieldName As String, Optional ByVal IncludeTrigger As Boolean = True, Optional ByVal Trigger As FDFActionTrigger = FDFActionTrigger.FDFEnter, Optional ByVal IncludeFieldName As Boolean = False) As String
+          Dim ReturnString As String = ""
+          Try
+              ReturnString = FDFGetJSAction(FieldName, Trigger, IncludeTrigger) & FDFGetSubmitAction(FieldName, Trigger, IncludeTrigger) & _
+                  FDFGetResetAction(FieldName, Trigger, IncludeTrigger) & FDFGetURlAction(FieldName, Trigger, IncludeTrigger) & _
+                  FDFGetNamedAction(FieldName, Trigger, IncludeTrigger) & FDFGetHideAction(FieldName, Trigger, IncludeTrigger)
+              ' The import-data builder does not filter by trigger, so it is asked only for FDFEnter.
+              If Trigger = FDFActionTrigger.FDFEnter Then ReturnString = ReturnString & FDFGetImportDataAction(FieldName, Trigger, IncludeTrigger)
+              If IncludeFieldName And ReturnString <> "" Then ReturnString = " << /T (" & FieldName & ") " & ReturnString & " >> "
+          Catch ex As Exception
+              _FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcInternalError, "Error: " & ex.Message, "FDFDoc.FDFGetAllActionsForField", 1)
+          End Try
+          Return ReturnString & ""
+      End Function
+
+      ''' <summary>
+      ''' Returns a " << /T (name) ... >> " entry for each field that still has actions not
+      ''' exported, such as a button that holds no value, so that WriteFields can add them to the
+      ''' /Fields array after the fields themselves.
+      ''' </summary>
+      Private Function FDFGetRemainingActions(Optional ByVal IncludeTrigger As Boolean = True) As String
+          Dim ReturnString As String = ""
+          Dim FieldNames As New List(Of String)
+          Try
+              With _FDF(_CurFDFDoc)
+                  If .struc_FDFActions IsNot Nothing Then
+                      For Each CurrentAction As FDFActions In .struc_FDFActions
+                          If Not CurrentAction.Exported Then FieldNames.Add(CurrentAction.FieldName)
+                      Next
+                  End If
+                  If .struc_HideActions IsNot Nothing Then
+                      For Each CurrentAction As FDFHideAction In .struc_HideActions
+                          If Not CurrentAction.Exported Then FieldNames.Add(CurrentAction.FieldName)
+                      Next
+                  End If
+                  If .struc_NamedActions IsNot Nothing Then
+                      For Each CurrentAction As FDFNamedAction In .struc_NamedActions
+                          If Not CurrentAction.Exported Then FieldNames.Add(CurrentAction.FieldName)
+                      Next
+                  End If
+                  If .struc_ImportDataAction IsNot Nothing Then
+                      For Each CurrentAction As FDFImportDataAction In .struc_ImportDataAction
+                          If Not CurrentAction.Exported Then FieldNames.Add(CurrentAction.FieldName)
+                      Next
+                  End If
+              End With
+              ' The first call for a field exports all its actions, so a later name of the same
+              ' field adds nothing.
+              For Each FieldName As String In FieldNames
+                  ReturnString = ReturnString & FDFGetAllActionsForField(FieldName, IncludeTrigger, FDFActionTrigger.FDFEnter, True)
+              Next
+          Catch ex As Exception
+              _FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcInternalError, "Error: " & ex.Message, "FDFDoc.FDFGetRemainingActions", 1)
+          End Try
+          Return ReturnString & ""
+      End Function
+
 #End Region
   End Class

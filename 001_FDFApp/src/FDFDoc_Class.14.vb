@@ -3,8 +3,6 @@ Imports System.Text.RegularExpressions
 Partial Public Class FDFDoc_Class
     Implements IDisposable
 
-    Private WithEvents FDFErrors As FDFErrors
-
     ''' <summary>
     ''' Records a submit action to theURL for FieldName on the given trigger. It either replaces a
     ''' matching entry for the field or appends a new one.
@@ -17,7 +15,7 @@ Partial Public Class FDFDoc_Class
             ' Logging a bad trigger does not stop the method, and the action is still recorded
             ' below.
             Select Case whichTrigger
-                Case FDFActionTrigger.FDFEnter, FDFActionTrigger.FDFExit, FDFActionTrigger.FDFOnBlur, FDFActionTrigger.FDFOnFocus, FDFActionTrigger.FDFOnAnyKey, FDFActionTrigger.FDFOnValidateInput
+                Case FDFActionTrigger.FDFEnter, FDFActionTrigger.FDFExit, FDFActionTrigger.FDFOnBlur, FDFActionTrigger.FDFOnFocus, FDFActionTrigger.FDFKeystroke, FDFActionTrigger.FDFValidate
                     MyActionToAdd = False
                 Case Else
                     _FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcBadParameter, "Error: SubmitAction must use FDFActionTrigger [FDFEnter, FDFExit, FDFOnBlur, FDFOnFocus, FDFUp, FDFDown] only", "FDFDoc.FDFAddSubmitAction", 1)
@@ -248,7 +246,7 @@ Partial Public Class FDFDoc_Class
                             _FDF(_CurFDFDoc).struc_FDFFields(_FDF(_CurFDFDoc).struc_FDFFields.Length - 1).FieldValue = New String() {FieldValue}
                             _FDF(_CurFDFDoc).struc_FDFFields(_FDF(_CurFDFDoc).struc_FDFFields.Length - 1).FieldEnabled = FieldEnabled
                         End If
-                    Case FieldType.FldSingleSelect
+                    Case FieldType.FldOption
                         _FDF(_CurFDFDoc).struc_FDFFields(_FDF(_CurFDFDoc).struc_FDFFields.Length - 1).FieldValue = New String() {FieldValue}
                         _FDF(_CurFDFDoc).struc_FDFFields(_FDF(_CurFDFDoc).struc_FDFFields.Length - 1).FieldEnabled = FieldEnabled
                     Case FieldType.FldTextual
@@ -332,7 +330,7 @@ Partial Public Class FDFDoc_Class
                             ReDim _FDF(_CurFDFDoc).struc_FDFFields(_FDF(_CurFDFDoc).struc_FDFFields.Length - 1).FieldValue(FieldValue.Length - 1)
                             _FDF(_CurFDFDoc).struc_FDFFields(_FDF(_CurFDFDoc).struc_FDFFields.Length - 1).FieldValue = FieldValue
                         End If
-                    Case FieldType.FldSingleSelect
+                    Case FieldType.FldOption
                         ' Single-select and text fields take exactly one value. Any other count
                         ' leaves FieldValue unset, but the field is still added.
                         If FieldValue.Length = 1 Then

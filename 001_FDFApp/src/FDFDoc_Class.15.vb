@@ -453,7 +453,7 @@ Partial Public Class FDFDoc_Class
                 ' SIGNATURE yields an empty header string.
                 Case FDFType.SIGNATURE
                     ' Don't do anything
-                Case FDFType.XFA
+                Case FDFType.XPDF
                     ' This opens xdp:xdp, xfa:datasets and xfa:data; the closing text must end
                     ' them in the reverse order for the XML to be well formed.
                     strReturn = "<?xml version=" & """1.0""" & " encoding=" & """UTF-8""" & "?>" & "<?xfa generator=" & """XFA2_4""" & _

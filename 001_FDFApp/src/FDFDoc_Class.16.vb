@@ -17,7 +17,7 @@ Partial Public Class FDFDoc_Class : Implements IDisposable
         Dim tString As String = ""
         Dim sFDFField As FDFField
         Dim i As Integer
-        Dim x As FDF_t
+        Dim x As FDFDocument
         Dim j As Integer
         Dim sTmpDisplayName As String
         Dim xCnt As Integer

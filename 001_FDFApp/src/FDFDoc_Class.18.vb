@@ -148,7 +148,7 @@ Partial Public Class FDFDoc_Class
         Dim oStrWr As System.IO.StringWriter
         Dim oHtmlTxtWr As System.Web.UI.HtmlTextWriter
         Select Case enFormat
-            Case ExportFormat.Excel
+            Case ExportFormat.XLS
                 ' The Excel output is the grid's HTML table markup sent with an Excel content
                 ' type.
                 OutResponse.ContentType = "application/vnd.ms-excel"
@@ -156,7 +156,7 @@ Partial Public Class FDFDoc_Class
                 oHtmlTxtWr = New System.Web.UI.HtmlTextWriter(oStrWr)
                 dgExp.RenderControl(oHtmlTxtWr)
                 OutResponse.Write(oStrWr.ToString)
-            Case ExportFormat.TAB
+            Case ExportFormat.TSV
                 OutResponse.ContentType = "text/txt"
                 Dim oSw As New System.IO.StringWriter
                 Dim oWr As New System.Web.UI.HtmlTextWriter(oSw)
@@ -181,7 +181,7 @@ Partial Public Class FDFDoc_Class
                 x = ParseToDelim(x, strRowDelim, strColDelim)
 
                 OutResponse.Write(x)
-            Case ExportFormat.UserDelimited
+            Case ExportFormat.CUSTOM
                 ' The caller's delimiters are ignored here and replaced by a newline and a tab.
                 strRowDelim = System.Environment.NewLine
                 strColDelim = vbTab
@@ -294,7 +294,7 @@ Partial Public Class FDFDoc_Class
     '' XDP methods
     '--------------------------------------------------------
 
-    Public Function GetXDPForms() As FDFDoc()
+    Public Function GetXDPForms() As FDFDocument()
         ' The caller gets the array this instance works on, not a copy.
         Return _FDF
     End Function
@@ -466,13 +466,13 @@ Partial Public Class FDFDoc_Class
     ''' <param name="SubFormName"></param>
     ''' <param name="FDFDoc"></param>
     ''' <returns>The form with the given name, or Nothing if the first form has no subforms or no form matches</returns>
-    Protected Friend Function GetSubformByName(ByVal SubFormName As String, ByVal FDFDoc As FDFDoc) As FDFDoc
+    Protected Friend Function GetSubformByName(ByVal SubFormName As String, ByVal FDFDoc As FDFDocument) As FDFDocument
         ' This gate looks only at the first entry. The search below covers every entry, including
         ' top-level forms, and returns the first exact, case-sensitive match.
         If _FDF(0).XDPSubForms Is Nothing Then
             Return Nothing
         Else
-            For Each item As FDFDoc In _FDF
+            For Each item As FDFDocument In _FDF
                 If item.FormName = SubFormName Then Return item
             Next
             Return Nothing
@@ -485,7 +485,7 @@ Partial Public Class FDFDoc_Class
     ''' </summary>
     ''' <param name="intFormNumber">Zero based index of the form to be returned and the form to set the current form number to be</param>
     ''' <returns>The form specified or the first form if no form of the catalog was specified</returns>
-    Public ReadOnly Property XDPForm(ByVal intFormNumber As Integer) As FDFDoc
+    Public ReadOnly Property XDPForm(ByVal intFormNumber As Integer) As FDFDocument
         Get
             Dim intStartPoint As Integer = 0
 
@@ -512,7 +512,7 @@ Partial Public Class FDFDoc_Class
     ''' </summary>
     ''' <param name="FormName">The form name of the form to be returned and set as the current form</param>
     ''' <returns>The form specified or the first form if no form of that name was found</returns>
-    Public ReadOnly Property XDPForm(ByVal FormName As String) As FDFDoc
+    Public ReadOnly Property XDPForm(ByVal FormName As String) As FDFDocument
         Get
             Dim intStartPoint As Integer = 0
 
@@ -594,7 +594,7 @@ Partial Public Class FDFDoc_Class
 
             If _FDF.Length > 0 Then
 
-                For Each temp As FDFDoc In _FDF
+                For Each temp As FDFDocument In _FDF
                     ' Matches against FileName and ignores case. When nothing matches, the getter
                     ' returns 0, the same as a match on the first entry.
                     If temp.FileName.ToLower = FormName.ToLower Then
@@ -611,7 +611,7 @@ Partial Public Class FDFDoc_Class
         Get
             Dim cou As Integer = 0
             If _FDF.Length > 0 Then
-                For Each temp As FDFDoc In _FDF
+                For Each temp As FDFDocument In _FDF
 
                     ' Trimmed the same way as FormLevel in XDPAddSubForm so the two compare in the
                     ' same form. Example: {"form1", "sub"} finds FormLevel "form1/sub", ignoring

@@ -168,7 +168,7 @@ Partial Public Class FDFDoc_Class
                         ' FieldType other than these three leaves FieldValue(0) as Nothing and
                         ' FieldEnabled unset.
                         Select Case FieldType
-                            Case FDFDoc_Class.FieldType.FldListSingle
+                            Case FDFDoc_Class.FieldType.FldMultiSelect
                                 If FieldValue.Split(New Char() {"|"c}).Length > 0 Then
                                     ValueArray = FieldValue.Split(New Char() {"|"c})
 
@@ -424,7 +424,7 @@ Partial Public Class FDFDoc_Class
                         Dim FieldValueList As String = ""
                         Dim FieldValueListStr As String = ""
                         Select Case FieldType
-                            Case FDFDoc_Class.FieldType.FldListSingle
+                            Case FDFDoc_Class.FieldType.FldMultiSelect
                                 If FieldValue.Split(New Char() {"|"c}).Length > 0 Then
                                     ValueArray = FieldValue.Split(New Char() {"|"c})
 

@@ -302,7 +302,7 @@ Partial Public Class FDFDoc_Class
     '* This function is needed to set the field entries from the FDF
     '* file on the PDF form
     Private Sub Set_PDF_Fields_Merge(ByRef reader As PdfReader, ByRef stamper As PdfStamper)
-        Dim MainFDF As FDFDoc_Class.FDFSHADOW
+        Dim MainFDF As FDFDoc_Class.FDFDocument
         Dim thisField As FDFDoc_Class.FDFField
         Dim allFields() As FDFDoc_Class.FDFField
         Dim fields As AcroFields
@@ -316,7 +316,7 @@ Partial Public Class FDFDoc_Class
         ' catch points apart.
         Try
             fields = stamper.AcroFields
-            MainFDF = CType(_FDF(0), FDFDoc_Class.FDFSHADOW)
+            MainFDF = CType(_FDF(0), FDFDoc_Class.FDFDocument)
 
             strongClass = New FDFApp_Class
             ' All field entries are fetched once, before the loop.

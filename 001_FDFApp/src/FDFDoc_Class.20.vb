@@ -139,7 +139,7 @@ Partial Public Class FDFDoc_Class
                                 _FDF(FormNumber).struc_FDFFields(_FDF(FormNumber).struc_FDFFields.Length - 1).FieldValue(0) = FieldValue
                                 _FDF(FormNumber).struc_FDFFields(_FDF(FormNumber).struc_FDFFields.Length - 1).FieldEnabled = FieldEnabled
                             End If
-                        Case FieldType.FldCheckbox
+                        Case FieldType.FldOption
                             ReDim _FDF(FormNumber).struc_FDFFields(_FDF(FormNumber).struc_FDFFields.Length - 1).FieldValue(0)
                             _FDF(FormNumber).struc_FDFFields(_FDF(FormNumber).struc_FDFFields.Length - 1).FieldValue(0) = FieldValue
                             _FDF(FormNumber).struc_FDFFields(_FDF(FormNumber).struc_FDFFields.Length - 1).FieldEnabled = FieldEnabled
@@ -285,7 +285,7 @@ Partial Public Class FDFDoc_Class
                                 _FDF(intFormNum).struc_FDFFields(_FDF(intFormNum).struc_FDFFields.Length - 1).FieldValue(0) = FieldValue
                                 _FDF(intFormNum).struc_FDFFields(_FDF(intFormNum).struc_FDFFields.Length - 1).FieldEnabled = FieldEnabled
                             End If
-                        Case FieldType.FldCheckbox
+                        Case FieldType.FldOption
                             ReDim _FDF(intFormNum).struc_FDFFields(_FDF(intFormNum).struc_FDFFields.Length - 1).FieldValue(0)
                             _FDF(intFormNum).struc_FDFFields(_FDF(intFormNum).struc_FDFFields.Length - 1).FieldValue(0) = FieldValue
                             _FDF(intFormNum).struc_FDFFields(_FDF(intFormNum).struc_FDFFields.Length - 1).FieldEnabled = FieldEnabled
@@ -417,7 +417,7 @@ Partial Public Class FDFDoc_Class
                                 _FDF(intFormNum).struc_FDFFields(_FDF(intFormNum).struc_FDFFields.Length - 1).FieldValue(0) = FieldValue
                                 _FDF(intFormNum).struc_FDFFields(_FDF(intFormNum).struc_FDFFields.Length - 1).FieldEnabled = FieldEnabled
                             End If
-                        Case FieldType.FldCheckbox
+                        Case FieldType.FldOption
                             ReDim _FDF(intFormNum).struc_FDFFields(_FDF(intFormNum).struc_FDFFields.Length - 1).FieldValue(0)
                             _FDF(intFormNum).struc_FDFFields(_FDF(intFormNum).struc_FDFFields.Length - 1).FieldValue(0) = FieldValue
                             _FDF(intFormNum).struc_FDFFields(_FDF(intFormNum).struc_FDFFields.Length - 1).FieldEnabled = FieldEnabled
@@ -502,7 +502,7 @@ Partial Public Class FDFDoc_Class
                     Case FDFType.PDF
                         AspxPage.Response.ContentType = appFDF.MimePDF
                         If Not FileName.ToString.ToLower.EndsWith(".pdf") Then FileName = FileName & ".pdf"
-                    Case FDFType.XFA
+                    Case FDFType.XPDF
                         AspxPage.Response.ContentType = appFDF.MimePDF
                         If Not FileName.ToString.ToLower.EndsWith(".pdf") Then FileName = FileName & ".pdf"
                     Case FDFType.XDP

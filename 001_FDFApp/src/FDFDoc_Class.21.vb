@@ -151,7 +151,7 @@ Partial Public Class FDFDoc_Class
         Try
             If Not _FDF Is Nothing Then
                 Dim nCount As Integer = 0
-                Dim fdf As a
+                Dim fdf As FDFDocument
                 For Each fdf In _FDF
                     nCount += 1
                     If Not fdf.struc_FDFFields Is Nothing Then
@@ -237,7 +237,7 @@ Partial Public Class FDFDoc_Class
         Try
             If Not _FDF Is Nothing Then
                 Dim nCount As Integer = 0
-                Dim fdf As a
+                Dim fdf As FDFDocument
                 For Each fdf In _FDF
                     nCount += 1
                     If Not fdf.struc_FDFFields Is Nothing Then
@@ -310,7 +310,7 @@ Partial Public Class FDFDoc_Class
         Try
             If Not _FDF Is Nothing Then
                 Dim nCount As Integer = 0
-                Dim fdf As a
+                Dim fdf As FDFDocument
                 For Each fdf In _FDF
                     nCount += 1
                     If Not fdf.struc_FDFFields Is Nothing Then
@@ -400,7 +400,7 @@ Partial Public Class FDFDoc_Class
             If Not _FDF Is Nothing Then
                 Dim nCount As Integer = 0
                 Dim nCountClose As Integer = 0
-                Dim fdf As a
+                Dim fdf As FDFDocument
                 For Each fdf In _FDF
 
                     If String_IsNullOrEmpty(fdf.FormName & "") = True Then
@@ -546,7 +546,7 @@ Partial Public Class FDFDoc_Class
             Dim strFormLevelPrevious = ""
 
             If Not _FDF Is Nothing Then
-                Dim fdf As a
+                Dim fdf As FDFDocument
                 For Each fdf In _FDF
 
                     ' An entry whose FormLevel equals the previous one, compared case-sensitively,

@@ -15,7 +15,7 @@ Partial Public Class FDFDoc_Class
         Dim outstr, formLevel, formName As String
 
         count = 0
-        Dim fdfsubform As FDFDoc_Class.FDFSubForm
+        Dim fdfsubform As FDFDoc_Class.FDFDocument
         outstr = ""
 
         Try
@@ -142,7 +142,7 @@ Partial Public Class FDFDoc_Class
         Dim outstr, formLevel, formName As String
 
         count = 0
-        Dim fdfsubform As FDFDoc_Class.FDFSubForm
+        Dim fdfsubform As FDFDoc_Class.FDFDocument
         outstr = ""
 
         Try
@@ -244,7 +244,7 @@ Partial Public Class FDFDoc_Class
         count = 0
         outstr = ""
 
-        Dim fdfsubform As FDFDoc_Class.FDFSubForm
+        Dim fdfsubform As FDFDoc_Class.FDFDocument
         Dim fdffld As FDFDoc_Class.FDFField
         Dim parts() As String
         Dim parts1() As String

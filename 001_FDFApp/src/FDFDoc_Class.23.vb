@@ -14,7 +14,7 @@ Partial Public Class FDFDoc_Class
         Dim XDPSubForm As String = ""
         Dim PageIndex As Integer = 0
         Try
-            For Each page As FDFPage In _FDF
+            For Each page As FDFDocument In _FDF
 
                 ' Every unnamed page becomes "subform1", so several unnamed pages share that
                 ' element name.
@@ -177,12 +177,12 @@ Partial Public Class FDFDoc_Class
     ''' Builds XDP subform XML for the pages one level below formLevel, each wrapped in an element
     ''' named by its FormName.
     ''' </summary>
-    Private Function WriteXDPSubforms_Good(ByVal FDFDocs() As FDFPage, ByVal formLevel As String) As String
+    Private Function WriteXDPSubforms_Good(ByVal FDFDocs() As FDFDocument, ByVal formLevel As String) As String
         Dim PageIndexCounter As Integer = 0
         Dim XDPSubForm As String = ""
         Dim PageIndex As Integer = 0
         Try
-            For Each page As FDFPage In FDFDocs
+            For Each page As FDFDocument In FDFDocs
                 If String_IsNullOrEmpty(page.FormName & "") Then page.FormName = "subform1"
 
                 Dim values() As String = formLevel.Split("/")

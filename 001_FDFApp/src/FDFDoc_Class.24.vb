@@ -15,14 +15,9 @@ Partial Public Class FDFDoc_Class
 
 #Region " Local variables and classes"
 
-    Private _FDF() As FDFDocumentData
-    ''' <summary>
-    ''' Must be a valid index into _FDF when submit URLs are set, since the action list is read from
-    ''' that entry.
-    ''' </summary>
-    Private _CurFDFDoc As Integer  'Index to the XDP document ID
-
-    Private _FDFErrors As FDFErrors
+    ' _FDF, _CurFDFDoc and _FDFErrors are declared in FDFDoc_Class.30.vb.
+    ' _CurFDFDoc must be a valid index into _FDF when submit URLs are set, since the action list
+    ' is read from that entry.
 
 #End Region
     '''''''''''''''''''''''''''

@@ -446,9 +446,9 @@ Partial Public Class FDFDoc_Class
     ''' Returns the forms that have fields, optionally only those whose names appear in
     ''' FormNames, compared lowercased.
     ''' </summary>
-    Public Function XDPGetForms(Optional ByVal FormNames() As String = Nothing) As FDFFormDoc()
+    Public Function XDPGetForms(Optional ByVal FormNames() As String = Nothing) As FDFDocument()
         Dim XDPFieldCount As Integer
-        Dim XDPReturnForms As FDFFormDoc()
+        Dim XDPReturnForms As FDFDocument()
         ReDim XDPReturnForms(0)
 
         Try
@@ -496,17 +496,17 @@ Partial Public Class FDFDoc_Class
     ''' <summary>
     ''' Returns forms by their FormLevel path, optionally with forms whose path contains it.
     ''' </summary>
-    Public Function XDPGetForm(ByVal FormXMLPath As String, Optional ByVal Include_Subforms As Boolean = False) As FDFFormDoc()
+    Public Function XDPGetForm(ByVal FormXMLPath As String, Optional ByVal Include_Subforms As Boolean = False) As FDFDocument()
         Dim XDPFieldCount As Integer
         ' Starts as {Nothing}, so no match returns a single Nothing element rather than an
         ' empty array.
-        Dim XDPReturnForms As FDFFormDoc() = {Nothing}
+        Dim XDPReturnForms As FDFDocument() = {Nothing}
 
         Try
             ' A Nothing or empty path returns every form that has fields.
             If Not String_IsNullOrEmpty(FormXMLPath) Then
 
-                For Each FDFForm As FDFFormDoc In _FDF
+                For Each FDFForm As FDFDocument In _FDF
                     If FDFForm.struc_FDFFields IsNot Nothing Then
                         ' Contains matches the path anywhere in FormLevel, not only as a
                         ' prefix: "form1.page1" matches "form1.page1.sub" and also

@@ -11,8 +11,6 @@ Partial Public Class FDFDoc_Class
 #Region " Private Variables "
 #End Region ' Private Variables
 
-    Private Property FDFErrors As FDFErrors
-
 #Region "XDP Namespaces into FDF"
     ''' '<summary>
     ''' Add FieldValue in an image file on XDP Form file. Used to "xfa:dataNode=dataGroup" namespace. 
@@ -477,10 +475,10 @@ Partial Public Class FDFDoc_Class
     ''' <returns>return Base64 String or null/IsNothing.</returns>
     ''' <remarks></remarks>
     Public Function XDP_GetImageBase64(ByVal FieldName As String, ByVal xdpFormName As String, Optional ByVal CaseSensitive As Boolean = False) As String
-        ' Searches the form returned by get_XDPForm for the first image field with this name.
+        ' Searches the form returned by XDPForm for the first image field with this name.
         Dim FormIndex As Boolean = False
-        Dim objPointer As StrucFDF = New StrucFDF
-        objPointer = Me.get_XDPForm(xdpFormName)
+        Dim objPointer As FDFDocument = New FDFDocument
+        objPointer = Me.XDPForm(xdpFormName)
         Try
             If objPointer.struc_FDFFields Is Nothing = False Then
                 If objPointer.struc_FDFFields.Length > 1 Then
@@ -529,8 +527,8 @@ Partial Public Class FDFDoc_Class
     ''' <remarks></remarks>
     Public Function XDP_GetImageBase64(ByVal FieldName As String, ByVal FieldNumber As Integer, ByVal xdpFormName As String, Optional ByVal CaseSensitive As Boolean = False) As String
         Dim FormIndex As Boolean = False
-        Dim objPointer As StrucFDF = New StrucFDF
-        objPointer = Me.get_XDPForm(xdpFormName)
+        Dim objPointer As FDFDocument = New FDFDocument
+        objPointer = Me.XDPForm(xdpFormName)
         Try
             If objPointer.struc_FDFFields Is Nothing = False Then
                 If objPointer.struc_FDFFields.Length > 1 Then
@@ -578,9 +576,9 @@ Partial Public Class FDFDoc_Class
     ''' <remarks></remarks>
     Public Function XDP_GetImageBase64(ByVal FieldName As String, ByVal xdpFormNumber As Integer, Optional ByVal CaseSensitive As Boolean = False) As String
         Dim FormIndex As Boolean = False
-        Dim objPointer As StrucFDF = New StrucFDF
+        Dim objPointer As FDFDocument = New FDFDocument
         ' Same search as the name overload, with the form chosen by index.
-        objPointer = Me.get_XDPForm(xdpFormNumber)
+        objPointer = Me.XDPForm(xdpFormNumber)
         Try
             If objPointer.struc_FDFFields Is Nothing = False Then
                 If objPointer.struc_FDFFields.Length > 1 Then
@@ -621,7 +619,7 @@ Partial Public Class FDFDoc_Class
     ''' <remarks></remarks>
     Public Function XDP_GetImageBase64(ByVal FieldName As String, Optional ByVal CaseSensitive As Boolean = False) As String
         Dim FormIndex As Boolean = False
-        Dim objPointer As StrucFDF = New StrucFDF
+        Dim objPointer As FDFDocument = New FDFDocument
 
         Try
             ' Forms are searched in array order, and the first matching field in any form wins.

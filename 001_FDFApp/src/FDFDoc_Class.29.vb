@@ -40,7 +40,7 @@ Partial Public Class FDFDoc_Class
     End Function
 
     Public Function XDP_GetImageMime(ByVal FieldName As String, ByVal xdpFormName As String, Optional ByVal CaseSensitive As Boolean = False) As ImageFieldMime
-        Dim objForm As FDFDocStruct = Nothing
+        Dim objForm As FDFDocument = Nothing
         objForm = XDPForm(xdpFormName)
         Try
             If Not objForm.struc_FDFFields Is Nothing Then
@@ -75,7 +75,7 @@ Partial Public Class FDFDoc_Class
     End Function
 
     Public Function XDP_GetImageMime(ByVal FieldName As String, ByVal FieldNumber As Integer, ByVal xdpFormName As String, Optional ByVal CaseSensitive As Boolean = False) As ImageFieldMime
-        Dim objForm As FDFDocStruct = Nothing
+        Dim objForm As FDFDocument = Nothing
         objForm = XDPForm(xdpFormName)
         Try
             If Not objForm.struc_FDFFields Is Nothing Then
@@ -114,7 +114,7 @@ Partial Public Class FDFDoc_Class
     End Function
 
     Public Function XDP_GetImageMime(ByVal FieldName As String, ByVal xdpFormNumber As Integer, Optional ByVal CaseSensitive As Boolean = False) As ImageFieldMime
-        Dim objForm As FDFDocStruct = Nothing
+        Dim objForm As FDFDocument = Nothing
         ' Looks the form up by number rather than by name; the search below is otherwise the same.
         objForm = XDPForm(xdpFormNumber)
         Try

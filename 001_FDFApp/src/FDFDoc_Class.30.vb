@@ -60,6 +60,7 @@ Partial Public Class FDFDoc_Class
 
     Public Enum FDFDocType
 
+        None = 0
         FDFDoc = 1
         FDFTemplate = 2
         XDPForm = 3
@@ -558,9 +559,12 @@ Partial Public Class FDFDoc_Class
         PDF = 4
         XDP = 5
         XPDF = 6
+        ANNOTS = 7
+        SIGNATURE = 8
     End Enum
 
     Public Enum FieldType As Integer
+        FldNone = 0
         FldTextual = 1
         FldMultiSelect = 3
         FldOption = 5

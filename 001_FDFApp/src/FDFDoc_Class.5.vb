@@ -52,7 +52,7 @@ Partial Public Class FDFDoc_Class
         End If
 
 
-        Dim bFDF As FDFDoc_Class.FDFApp_Class
+        Dim bFDF As FDFDocument
         Dim ms As New MemoryStream()
 
         Try
@@ -290,13 +290,6 @@ Partial Public Class FDFDoc_Class
 
         End Try
     End Function
-
-    ' return current FDFApp_Class object
-    Public ReadOnly Property FDFDocument() As FDFDoc_Class.FDFApp_Class
-        Get
-            FDFDocument = _FDF(_CurFDFDoc)
-        End Get
-    End Property
 
     Private Property FDFErrors() As FDFErrors
         Get
@@ -563,7 +556,7 @@ Partial Public Class FDFDoc_Class
         End Try
     End Function
 
-    Private Default Property xFDFField(ByVal FieldName As String, Optional ByVal FieldNum As Int32 = -1) As FDFField
+    Private Property xFDFField(ByVal FieldName As String, Optional ByVal FieldNum As Int32 = -1) As FDFField
         Get
             ' FoundField is never set True in the getter, so after a miss the FieldNum index is
             ' used whenever one was given. Otherwise the default value of FDFField is returned.

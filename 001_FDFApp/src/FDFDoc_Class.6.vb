@@ -200,8 +200,8 @@ Partial Public Class FDFDoc_Class
         Dim fieldExists As Boolean = False
         Try
             Dim i As Integer
-            Dim XDPForm As FDFDoc = New FDFDoc
-            XDPForm = Me.get_XDPForm(FormName)
+            Dim XDPForm As FDFDocument = New FDFDocument
+            XDPForm = Me.XDPForm(FormName)
             ' When the form has no FormName or no fields, nothing is changed and no error is
             ' recorded. A missing field, or a form with only one field, goes to XDPAddField
             ' under the FormName of _FDF(_CurFDFDoc), which may differ from FormName, with
@@ -246,7 +246,7 @@ Partial Public Class FDFDoc_Class
         Dim fieldExists As Boolean = False
         Try
             Dim i As Integer
-            Dim XDPForm As New FDFDoc
+            Dim XDPForm As New FDFDocument
             Dim counter As Integer = 0
             ' An empty _FDF array falls through to the not-found error rather than throwing.
             If Me._FDF.Length > 0 Then
@@ -330,7 +330,7 @@ setValue:
         ' value, formName) binds to the FormName one.
         Try
             Dim i As Integer
-            Dim XDPForm As New FDFDoc
+            Dim XDPForm As New FDFDocument
             Dim counter As Integer = 0
             If Me._FDF.Length > 0 Then
                 If Not Me._FDF(_CurFDFDoc).FormName Is Nothing Then
@@ -408,8 +408,8 @@ setValue:
         Dim fieldExists As Boolean = False
         Try
             Dim i As Integer
-            Dim XDPForm As FDFDoc = New FDFDoc
-            XDPForm = Me.get_XDPForm(FormNumber)
+            Dim XDPForm As FDFDocument = New FDFDocument
+            XDPForm = Me.XDPForm(FormNumber)
             ' A form without a FormName ends the call with no error recorded. The single-field
             ' and not-found cases go to XDPAddField under the current document's FormName,
             ' whatever FormNumber was.

@@ -9,17 +9,6 @@ Imports System.Runtime.InteropServices
 
 Partial Public Class FDFDoc_Class
 
-#Region "FDFErrors"
-    Private Property FDFErrors() As FDFErrors
-        Get
-            Return Me._FDFErrors
-        End Get
-        Set(ByVal Value As FDFErrors)
-            Me._FDFErrors = Value
-        End Set
-    End Property
-
-#End Region '--FDFErrors
 
 
 #Region "Fieldsetting"

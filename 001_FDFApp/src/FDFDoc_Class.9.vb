@@ -609,7 +609,7 @@ End Function
 
     Public Function XDPGetValue(ByVal FieldName As String, ByVal xdpFormName As String, Optional ByVal CaseSensitive As Boolean = False) As String
         Dim tmpBool As Boolean = False
-        Dim curForm As FDFDoc
+        Dim curForm As FDFDocument
         Dim iCurField As FDFField
         ' XDPForm is called before the Try, so anything it throws reaches the caller instead of
         ' _FDFErrors.
@@ -656,7 +656,7 @@ End Function
 
     Public Function XDPGetValue(ByVal FieldName As String, ByVal FieldNumber As Integer, ByVal xdpFormName As String, Optional ByVal CaseSensitive As Boolean = False) As String
         Dim tmpBool As Boolean = False
-        Dim curForm As FDFDoc
+        Dim curForm As FDFDocument
         Dim iCurField As FDFField
         ' As above, XDPForm runs outside the Try.
         curForm = XDPForm(xdpFormName)
@@ -703,7 +703,7 @@ End Function
 
     Public Function XDPGetValue(ByVal FieldName As String, ByVal xdpFormNumber As Integer, Optional ByVal CaseSensitive As Boolean = False) As String
         Dim tmpBool As Boolean = False
-        Dim curForm As FDFDoc
+        Dim curForm As FDFDocument
         Dim iCurField As FDFField
         ' The form is chosen by number; XDPForm runs outside the Try, so its exceptions reach the
         ' caller.
@@ -746,8 +746,8 @@ End Function
     End Function
     Public Function XDPGetValue(ByVal FieldName As String, Optional ByVal CaseSensitive As Boolean = False) As String
         Dim tmpBool As Boolean = False
-        Dim curForm As FDFDoc
-        curForm = New FDFDoc
+        Dim curForm As FDFDocument
+        curForm = New FDFDocument
         Dim iCurField As FDFField
         Try
             ' Forms are searched in _FDF order, and the first matching field in any form wins.
