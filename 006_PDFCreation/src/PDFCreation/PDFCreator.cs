@@ -1580,7 +1580,9 @@ namespace PDFCreation
             {
                 System.Drawing.Image watermark = System.Drawing.Image.FromStream(new MemoryStream(inspectionCompanyConfig.Watermark));
                 watermark = SetImgOpacity(watermark, .05F);
-                Image WatermarkImage = Image.GetInstance(watermark, ImageFormat.Png);
+                MemoryStream watermarkPng = new MemoryStream();
+                watermark.Save(watermarkPng, ImageFormat.Png);
+                Image WatermarkImage = Image.GetInstance(watermarkPng.ToArray());
                 float[] WatermarkPositions = fields.GetFieldPositions("Watermark");
                 var WatermarkRect = new iTextSharp.text.Rectangle(WatermarkPositions[1], WatermarkPositions[2], WatermarkPositions[3], WatermarkPositions[4]);
                 WatermarkImage.ScaleToFit(WatermarkRect.Width, WatermarkRect.Height);
