@@ -193,7 +193,7 @@ namespace BRIROTOR
 				var id = Convert.ToInt64(carrierList.SelectedValue); // the currently selected carrier
 				var sampleMethodId = Convert.ToInt64(SampleMethodComboBox.SelectedValue);
 
-				App.myGlobals.currentInspection.CompanyCarrierSampleMethod = (from c in App.myGlobals.companyCarrierSampleMethodList where c.grainCarrierID == id && c.sampleMethodID == sampleMethodId select c).Take(1).FirstOrDefault();
+				App.myGlobals.currentInspection.CompanyCarrierSampleMethod = (from c in App.myGlobals.companyCarrierSampleMethodList where c.GrainCarrierId == id && c.SampleMethodId == sampleMethodId select c).Take(1).FirstOrDefault();
 			}
 
 			// Set the check boxes set list

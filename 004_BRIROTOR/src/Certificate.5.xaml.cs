@@ -13,7 +13,7 @@ namespace BRIROTOR {
     /// <summary>
     /// Certificate
     /// </summary>
-    public partial class Certificate : System.Windows.Controls.Page, System.Windows.Markup.IComponentConnector {
+    public partial class Certificate : System.Windows.Controls.Page {
         
         /// <summary>
         /// Rebuilds the grade, remarks and results from the eighteen factor boxes. The remark and
@@ -271,7 +271,7 @@ namespace BRIROTOR {
                     // string concatenations then show it as empty, while Convert.ToDecimal(null)
                     // yields 0.
                     fieldName = (from x in calculate.FactorDataList
-                        where x.FactorForeignKey == factor_textbox_Dictionary[ix]
+                        where x.FactorId == factor_textbox_Dictionary[ix]
                         select x.DisplayValue).FirstOrDefault();
                     
                     if (textBox.Text == "ODOR")

@@ -23,14 +23,12 @@ namespace BRIROTOR
     {
         public GradeCalculator calculate;
         public TextBox txtbox;
-        public CommodityAnalyticalFactor caf;
         public AflatoxinRemarks ar;
         public string mode;
         private RadWindow isomerPopup;
         private RadWindow mgkggPopup;
         private RadWindow fumPopup;
         private RadWindow zearPopup;
-        private RadWindow unitsPopup;
         private RadWindow aflaPopup;
         private RadWindow stonesPopup;
 
