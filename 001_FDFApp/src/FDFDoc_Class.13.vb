@@ -202,19 +202,44 @@ Partial Public Class FDFDoc_Class
       End Function
 
       ''' <summary>
-      ''' Returns the actions of one field that are not yet exported and marks them exported: script,
-      ''' submit, reset, URL, named, hide and import-data actions, in that order. FDFEnter, the
-      ''' default, matches every trigger; any other trigger only its own actions. With
+      ''' Returns the actions of one field that are not yet exported and marks them exported. With
+      ''' IncludeTrigger an Up action goes under /A and the others into one /AA dictionary under
+      ''' their trigger keys; import-data actions keep the keys their own builder writes. FDFEnter,
+      ''' the default, takes every trigger; any other trigger only its own actions. With
       ''' IncludeFieldName the keys are wrapped in a " << /T (name) ... >> " entry of the /Fields
       ''' array; otherwise they are returned for the caller's own field dictionary. A field with no
       ''' action gives "".
       ''' </summary>
       Private Function FDFGetAllActionsForField(ByVal FieldName As String, Optional ByVal IncludeTrigger As Boolean = True, Optional ByVal Trigger As FDFActionTrigger = FDFActionTrigger.FDFEnter, Optional ByVal IncludeFieldName As Boolean = False) As String
           Dim ReturnString As String = ""
+          Dim UpActions As String = ""
+          Dim AAActions As String = ""
+          Dim Actions As String
+          ' FDFEnter matches every trigger in the builders, so it is asked last, when only the
+          ' actions stored under FDFEnter are still unexported.
+          Dim Triggers() As FDFActionTrigger = {FDFActionTrigger.FDFUp, FDFActionTrigger.FDFExit, FDFActionTrigger.FDFDown, _
+                                               FDFActionTrigger.FDFOnFocus, FDFActionTrigger.FDFOnBlur, FDFActionTrigger.FDFFormat, _
+                                               FDFActionTrigger.FDFValidate, FDFActionTrigger.FDFKeystroke, FDFActionTrigger.FDFCalculate, _
+                                               FDFActionTrigger.FDFEnter}
           Try
-              ReturnString = FDFGetJSAction(FieldName, Trigger, IncludeTrigger) & FDFGetSubmitAction(FieldName, Trigger, IncludeTrigger) & _
-                  FDFGetResetAction(FieldName, Trigger, IncludeTrigger) & FDFGetURlAction(FieldName, Trigger, IncludeTrigger) & _
-                  FDFGetNamedAction(FieldName, Trigger, IncludeTrigger) & FDFGetHideAction(FieldName, Trigger, IncludeTrigger)
+              For Each CurrentTrigger As FDFActionTrigger In Triggers
+                  If Trigger = FDFActionTrigger.FDFEnter Or Trigger = CurrentTrigger Then
+                      Actions = FDFGetJSAction(FieldName, CurrentTrigger, False) & FDFGetSubmitAction(FieldName, CurrentTrigger, False) & _
+                          FDFGetResetAction(FieldName, CurrentTrigger, False) & FDFGetURlAction(FieldName, CurrentTrigger, False) & _
+                          FDFGetNamedAction(FieldName, CurrentTrigger, False) & FDFGetHideAction(FieldName, CurrentTrigger, False)
+                      If Actions <> "" Then
+                          If Not IncludeTrigger Then
+                              ReturnString = ReturnString & Actions
+                          ElseIf CurrentTrigger = FDFActionTrigger.FDFUp Then
+                              UpActions = UpActions & Actions
+                          Else
+                              AAActions = AAActions & " /" & ReturnTriggerString(CurrentTrigger) & Actions
+                          End If
+                      End If
+                  End If
+              Next
+              If UpActions <> "" Then ReturnString = ReturnString & " /A" & UpActions
+              If AAActions <> "" Then ReturnString = ReturnString & " /AA <<" & AAActions & ">> "
               ' The import-data builder does not filter by trigger, so it is asked only for FDFEnter.
               If Trigger = FDFActionTrigger.FDFEnter Then ReturnString = ReturnString & FDFGetImportDataAction(FieldName, Trigger, IncludeTrigger)
               If IncludeFieldName And ReturnString <> "" Then ReturnString = " << /T (" & FieldName & ") " & ReturnString & " >> "

@@ -15,7 +15,7 @@ Partial Public Class FDFDoc_Class
             ' Logging a bad trigger does not stop the method, and the action is still recorded
             ' below.
             Select Case whichTrigger
-                Case FDFActionTrigger.FDFEnter, FDFActionTrigger.FDFExit, FDFActionTrigger.FDFOnBlur, FDFActionTrigger.FDFOnFocus, FDFActionTrigger.FDFKeystroke, FDFActionTrigger.FDFValidate
+                Case FDFActionTrigger.FDFEnter, FDFActionTrigger.FDFExit, FDFActionTrigger.FDFOnBlur, FDFActionTrigger.FDFOnFocus, FDFActionTrigger.FDFUp, FDFActionTrigger.FDFDown
                     MyActionToAdd = False
                 Case Else
                     _FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcBadParameter, "Error: SubmitAction must use FDFActionTrigger [FDFEnter, FDFExit, FDFOnBlur, FDFOnFocus, FDFUp, FDFDown] only", "FDFDoc.FDFAddSubmitAction", 1)
@@ -71,9 +71,8 @@ Partial Public Class FDFDoc_Class
                     End If
                 End If
             End If
-            ' The actions are sorted after every add, so an index found on one call does not hold
-            ' on the next. Array.Sort needs FDFActions to be comparable; if they are not, it
-            ' throws and the catch logs the error.
+            ' The actions are sorted after every add, by field name and then trigger, so an index
+            ' found on one call does not hold on the next.
             System.Array.Sort(_FDF(_CurFDFDoc).struc_FDFActions)
         Catch ex As Exception
             _FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcInternalError, "Error: " & ex.Message, "FDFDoc.FDFAddSubmitAction", 1)

@@ -453,6 +453,7 @@ Partial Public Class FDFDoc_Class
     End Enum
 
     Public Structure FDFActions
+        Implements IComparable
         Public FieldName As String
         Public FieldNum As Integer
         Public FieldType As FieldType
@@ -460,6 +461,14 @@ Partial Public Class FDFDoc_Class
         Public ActionType As ActionTypes
         Public Trigger As FDFActionTrigger
         Public Exported As Boolean
+
+        ' Array.Sort orders the action list by field name, then by trigger.
+        Public Function CompareTo(ByVal obj As Object) As Integer Implements IComparable.CompareTo
+            Dim other As FDFActions = CType(obj, FDFActions)
+            Dim result As Integer = String.Compare(FieldName, other.FieldName, StringComparison.Ordinal)
+            If result = 0 Then result = Trigger.CompareTo(other.Trigger)
+            Return result
+        End Function
     End Structure
 
     Public Structure FDFDocument

@@ -1,0 +1,49 @@
+Public Class Job01_FormDataTests
+
+    <Fact>
+    Public Sub BuildsEditsAndReadsBackFormData()
+        Dim doc = New FDFApp_Class().FDFCreate()
+        doc.FDFSetValue("Name", "Ann", False, True)
+        doc.FDFAddField("City", "Fargo")
+        doc.FDFSetValues("Grains", New String() {"Wheat", "Corn"})
+        doc.FDFAddOptField("Agree", "Yes")
+        doc.FDFSetOpt("Size", "L", "Large")
+        doc.FDFSetValue("Name", "Bob", False, True)
+
+        Assert.Equal("Bob", doc.FDFGetValue("Name"))
+        Assert.Equal("Fargo", doc.FDFGetValue("city"))
+        Assert.Equal(New String() {"Wheat", "Corn"}, doc.FDFGetFields("Grains")(0).FieldValue)
+        Assert.Equal(New String() {"Fargo"}, doc.FDFGetValues("City"))
+        Assert.Equal("Yes", doc.FDFGetFields("Agree")(0).DisplayValue(0))
+        Assert.Equal("Large", doc.FDFGetFields("Size")(0).DisplayName(0))
+        Assert.Equal(New String() {"Name", "City", "Grains", "Agree", "Size"}, doc.FDFGetFields("").Select(Function(f) f.FieldName).ToArray())
+        Assert.Equal("City", doc.FDFNextFieldName("Name"))
+        Assert.Equal("", doc.FDFNextFieldName("Size"))
+        ' FDFFieldCount leaves out one entry (the first one, by its own rule), so it counts one less.
+        Assert.Equal(4, doc.FDFFieldCount())
+        Assert.False(doc.FDFHasErrors())
+    End Sub
+
+    <Fact>
+    Public Sub SetValueUpdatesFirstMatchOnlyAndAddFieldReplacesIgnoringCase()
+        Dim doc As New FDFDoc_Class()
+        doc.FDFAddField("Lot", "1")
+        doc.FDFAddField("Lot", "2", FDFDoc_Class.FieldType.FldTextual, True, False)
+        Assert.Equal(1, doc.FDFGetFields("").Length)
+
+        doc.FDFAddField("LOT", "3")
+        Assert.Equal(New String() {"3"}, doc.FDFGetValues("Lot"))
+        Assert.Equal(1, doc.FDFGetFields("").Length)
+
+        Dim fields = doc.FDFGetFields("")
+        ReDim Preserve fields(1)
+        fields(1).FieldName = "Lot"
+        fields(1).FieldValue = New String() {"x"}
+        fields(1).FieldType = FDFDoc_Class.FieldType.FldTextual
+        doc.FDFFields = fields
+        doc.FDFSetValue("Lot", "9")
+        Assert.Equal("9", doc.FDFFields(0).FieldValue(0))
+        Assert.Equal("x", doc.FDFFields(1).FieldValue(0))
+    End Sub
+
+End Class
