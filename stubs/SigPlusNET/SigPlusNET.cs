@@ -1,0 +1,160 @@
+// Stand-in for SigPlusNET, the signature pad's Windows Forms control (namespace Topaz).
+// No pad is attached: while the tablet is on, the mouse drawn over the control gives the signature's points.
+using System;
+using System.Collections.Generic;
+using System.Drawing;
+using System.Drawing.Drawing2D;
+using System.Windows.Forms;
+
+namespace Topaz
+{
+    public class SigPlusNET : Control
+    {
+        private readonly List<List<Point>> strokes = new List<List<Point>>();
+        private int tabletState;
+        private int imageXSize = 250;
+        private int imageYSize = 75;
+        private int penWidth = 1;
+        private int justifyMode;
+
+        public SigPlusNET()
+        {
+            BackColor = Color.White;
+            DoubleBuffered = true;
+        }
+
+        public void SetTabletState(int state)
+        {
+            tabletState = state;
+        }
+
+        public int GetTabletState()
+        {
+            return tabletState;
+        }
+
+        public void ClearTablet()
+        {
+            strokes.Clear();
+            Invalidate();
+        }
+
+        public int NumberOfTabletPoints()
+        {
+            int count = 0;
+            foreach (List<Point> stroke in strokes) count += stroke.Count;
+            return count;
+        }
+
+        public void SetSigCompressionMode(int mode)
+        {
+        }
+
+        public void SetJustifyMode(int mode)
+        {
+            justifyMode = mode;
+        }
+
+        public void SetImageXSize(int size)
+        {
+            imageXSize = size;
+        }
+
+        public void SetImageYSize(int size)
+        {
+            imageYSize = size;
+        }
+
+        public void SetAntiAliasLineScale(float scale)
+        {
+        }
+
+        public void SetTabletResolution(int resolution)
+        {
+        }
+
+        public void SetImagePenWidth(int width)
+        {
+            penWidth = width;
+        }
+
+        public void SetImageFileFormat(int format)
+        {
+        }
+
+        /// <summary>The strokes drawn so far, on an image of the set size; justify mode 5 fits them to it.</summary>
+        public Image GetSigImage()
+        {
+            var bitmap = new Bitmap(imageXSize, imageYSize);
+            using (Graphics g = Graphics.FromImage(bitmap))
+            using (var pen = new Pen(Color.Black, penWidth))
+            {
+                g.Clear(Color.White);
+                g.SmoothingMode = SmoothingMode.AntiAlias;
+                float scaleX = Width > 0 ? (float)imageXSize / Width : 1f;
+                float scaleY = Height > 0 ? (float)imageYSize / Height : 1f;
+                float offsetX = 0, offsetY = 0;
+                if (justifyMode == 5 && NumberOfTabletPoints() > 1)
+                {
+                    int minX = int.MaxValue, minY = int.MaxValue, maxX = int.MinValue, maxY = int.MinValue;
+                    foreach (List<Point> stroke in strokes)
+                    {
+                        foreach (Point p in stroke)
+                        {
+                            minX = Math.Min(minX, p.X); maxX = Math.Max(maxX, p.X);
+                            minY = Math.Min(minY, p.Y); maxY = Math.Max(maxY, p.Y);
+                        }
+                    }
+                    float scale = Math.Min((float)imageXSize / Math.Max(1, maxX - minX), (float)imageYSize / Math.Max(1, maxY - minY));
+                    scaleX = scaleY = scale;
+                    offsetX = -minX * scale;
+                    offsetY = -minY * scale;
+                }
+                foreach (List<Point> stroke in strokes)
+                {
+                    for (int i = 1; i < stroke.Count; i++)
+                    {
+                        g.DrawLine(pen, stroke[i - 1].X * scaleX + offsetX, stroke[i - 1].Y * scaleY + offsetY, stroke[i].X * scaleX + offsetX, stroke[i].Y * scaleY + offsetY);
+                    }
+                }
+            }
+            return bitmap;
+        }
+
+        protected override void OnMouseDown(MouseEventArgs e)
+        {
+            base.OnMouseDown(e);
+            if (tabletState == 1 && e.Button == MouseButtons.Left) strokes.Add(new List<Point> { e.Location });
+        }
+
+        protected override void OnMouseMove(MouseEventArgs e)
+        {
+            base.OnMouseMove(e);
+            if (tabletState == 1 && e.Button == MouseButtons.Left && strokes.Count > 0)
+            {
+                strokes[strokes.Count - 1].Add(e.Location);
+                Invalidate();
+            }
+        }
+
+        protected override void OnPaint(PaintEventArgs e)
+        {
+            base.OnPaint(e);
+            using (var pen = new Pen(ForeColor, penWidth))
+            {
+                foreach (List<Point> stroke in strokes)
+                {
+                    if (stroke.Count > 1) e.Graphics.DrawLines(pen, stroke.ToArray());
+                }
+            }
+        }
+    }
+}
+
+namespace SigPlusNET
+{
+    // The program imports this namespace and takes nothing from it.
+    internal static class NamespaceMarker
+    {
+    }
+}

@@ -1,0 +1,29 @@
+// Stand-in for Telerik.Windows.Controls (Telerik UI for WPF): namespaces the program imports and uses nothing from
+// (besides the calendar's date-changed arguments).
+using System;
+using System.Windows;
+
+namespace Telerik.Windows.Controls.Navigation { internal static class NamespaceMarker { } }
+namespace Telerik.Windows.Controls.Data { internal static class NamespaceMarker { } }
+namespace Telerik.Windows.Controls.Data.Validation { internal static class NamespaceMarker { } }
+namespace Telerik.Windows.Controls.Data.PropertyGrid { internal static class NamespaceMarker { } }
+namespace Telerik.Windows.Controls.Input { internal static class NamespaceMarker { } }
+namespace Telerik.Windows.Controls.TreeView { internal static class NamespaceMarker { } }
+namespace Telerik.Windows.Controls.ComboBox { internal static class NamespaceMarker { } }
+namespace Telerik.Windows.Controls.Chromes { internal static class NamespaceMarker { } }
+namespace Telerik.Windows.Media.Imaging { internal static class NamespaceMarker { } }
+
+namespace Telerik.Windows.Controls.Calendar
+{
+    public class CalendarDateChangedEventArgs : RoutedEventArgs
+    {
+        public CalendarDateChangedEventArgs(DateTime? removedDate, DateTime? addedDate)
+        {
+            RemovedDate = removedDate;
+            AddedDate = addedDate;
+        }
+
+        public DateTime? RemovedDate { get; private set; }
+        public DateTime? AddedDate { get; private set; }
+    }
+}
