@@ -766,8 +766,8 @@ Partial Public Class FDFDoc_Class
             If streamData(used) <> 0 Then Exit For
         Next
 
-        Dim tmp(used - 1) As Byte
-        Array.Copy(streamData, tmp, used)
+        Dim tmp(used) As Byte
+        Array.Copy(streamData, tmp, used + 1)
         Return tmp
     End Function
     ''' <summary>

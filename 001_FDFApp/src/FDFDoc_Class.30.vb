@@ -691,9 +691,10 @@ Partial Public Class FDFDoc_Class
 
         STRENGTH40BITS = 0
         ''' <summary>
-        ''' -1 and 0 match the values VB gives True and False when converted to Integer.
+        ''' 0 and 1 are iTextSharp's encryption types RC4 40-bit and RC4 128-bit, which the
+        ''' stampers' SetEncryption(Integer, ...) receives.
         ''' </summary>
-        STRENGTH128BITS = -1
+        STRENGTH128BITS = 1
 
     End Enum
 

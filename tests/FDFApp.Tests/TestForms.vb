@@ -1,6 +1,9 @@
 Imports iTextSharp.text
 Imports iTextSharp.text.pdf
 
+' iTextSharp's first use sets up shared state; the tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>Builds small one-page AcroForm PDFs for the tests.</summary>
 Friend Module TestForms
 

@@ -1,0 +1,51 @@
+Imports iTextSharp.text.pdf
+
+Public Class Job05_MergeFDFTests
+
+    <Fact>
+    Public Sub MergesFormDataIntoAPdfFormToBytesStreamAndFile()
+        Dim template = TestForms.FormFile("Name", "City")
+        Dim doc As New FDFDoc_Class()
+        doc.FDFSetValue("Name", "Ann (North)", False, True)
+        doc.FDFSetValue("City", "Fargo", False, True)
+
+        Dim buf = doc.PDFMergeFDF2Buf(template)
+        Assert.Equal("Ann (North)", TestForms.FieldValue(buf, "Name"))
+        Assert.Equal(buf, doc.PDFData)
+
+        Dim stream = doc.PDFMergeFDF2Stream(template, True)
+        Dim flat = New MemoryStream()
+        stream.Position = 0
+        stream.CopyTo(flat)
+        Assert.Equal(0, TestForms.FieldCount(flat.ToArray()))
+
+        Dim outFile = TestForms.TempPath(".pdf")
+        Assert.True(doc.PDFMergeFDF2File(outFile, template))
+        Assert.Equal("Fargo", TestForms.FieldValue(File.ReadAllBytes(outFile), "City"))
+        Assert.False(doc.FDFHasErrors(), doc.FDFDocErrorsStr())
+    End Sub
+
+    <Fact>
+    Public Sub MergesOntoTheTemplateItselfAsPDFCreationDoes()
+        Dim path = TestForms.FormFile("Name")
+        Dim doc = New FDFApp_Class().FDFCreate()
+        doc.FDFSetFile(path)
+        doc.FDFSetValue("Name", "Ann", False, True)
+        Assert.True(doc.PDFMergeFDF2File(path, path))
+        doc.FDFClose()
+        Assert.Equal("Ann", TestForms.FieldValue(File.ReadAllBytes(path), "Name"))
+    End Sub
+
+    <Fact>
+    Public Sub EncryptsWithOpenAndOwnerPasswords()
+        Dim template = TestForms.FormFile("Name")
+        Dim doc As New FDFDoc_Class()
+        doc.FDFSetValue("Name", "Ann", False, True)
+        Dim buf = doc.PDFMergeFDF2Buf("open", "owner", PdfWriter.AllowPrinting, template)
+        Assert.True(buf IsNot Nothing, doc.FDFDocErrorsStr())
+        Assert.ThrowsAny(Of Exception)(Function() New PdfReader(buf))
+        Dim reader As New PdfReader(buf, System.Text.Encoding.ASCII.GetBytes("owner"))
+        Assert.Equal("Ann", reader.AcroFields.GetField("Name"))
+    End Sub
+
+End Class
