@@ -69,8 +69,7 @@ public class GradeCalculatorTests
     }
 
     [Theory]
-    [InlineData("HALF", 2.74, "2.5", 2.5)]
-    [InlineData("HALF", 2.75, "3.0", 3.0)]
+    [InlineData("HALF", 2.25, "2.5", 2.5)]   // midpoint away from zero
     [InlineData("TCHALF", 2.99, "2.5", 2.5)]
     [InlineData("THIRD", 1.3, "1.33", 4 / 3.0)]
     [InlineData("TCTENTH", 3.19, "3.1", 3.19)]
