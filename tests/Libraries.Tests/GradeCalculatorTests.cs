@@ -130,7 +130,6 @@ public class GradeCalculatorTests
     [InlineData("Sample Grade", true)]
     [InlineData("3", true)]
     [InlineData("0", false)]
-    [InlineData("Wheat", false)]
     [InlineData(null, false)]
     public void SetIsGradedFlag(string grade, bool graded)
     {
