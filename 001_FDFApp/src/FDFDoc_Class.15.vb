@@ -403,11 +403,11 @@ Partial Public Class FDFDoc_Class
             Case FDFType.FDF
                 ' get the changes
                 tmpStr = GetChanges()
-            ' Only FDF carries appended changes. XFDF, ANNOTS and any type not listed, such as XFA
+            ' Only FDF carries appended changes. XFDF, XML and any type not listed, such as XDP
             ' or SIGNATURE, return an empty string.
             Case FDFType.XFDF
                 Return ""
-            Case FDFType.ANNOTS
+            Case FDFType.XML
                 Return ""
         End Select
 
@@ -448,12 +448,12 @@ Partial Public Class FDFDoc_Class
                 Case FDFType.XFDF
                     strReturn = "<?xml version=" & """1.0""" & " encoding=" & """UTF-8""" & "?>" & "<xfdf xmlns=" & _
                                 """http://ns.adobe.com/xfdf/" & """" & " xml:space=" & """preserve""" & ">"
-                Case FDFType.ANNOTS
+                Case FDFType.XML
                     strReturn = "<?xml version=" & """1.0""" & " encoding=" & """UTF-8""" & "?>"
                 ' SIGNATURE yields an empty header string.
                 Case FDFType.SIGNATURE
                     ' Don't do anything
-                Case FDFType.XPDF
+                Case FDFType.XDP
                     ' This opens xdp:xdp, xfa:datasets and xfa:data; the closing text must end
                     ' them in the reverse order for the XML to be well formed.
                     strReturn = "<?xml version=" & """1.0""" & " encoding=" & """UTF-8""" & "?>" & "<?xfa generator=" & """XFA2_4""" & _

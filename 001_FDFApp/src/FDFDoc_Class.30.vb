@@ -568,8 +568,7 @@ Partial Public Class FDFDoc_Class
         PDF = 4
         XDP = 5
         XPDF = 6
-        ANNOTS = 7
-        SIGNATURE = 8
+        SIGNATURE = 7
     End Enum
 
     Public Enum FieldType As Integer

@@ -1,0 +1,35 @@
+Public Class Job03_XDPTests
+
+    <Fact>
+    Public Sub BuildsTheXfaFormModelWithSubformsFieldsValuesAndImages()
+        Dim doc As New FDFDoc_Class()
+        doc.XDPAddForm("form1", "form.pdf")
+        doc.XDPAddField("Name", "Ann", "form1")
+        doc.XDPAddField("City", "Fargo", "form1")
+        doc.XDPAddSubForm(New String() {"form1"}, "lot", "form.pdf")
+        doc.XDPAddField("Weight", "60", "lot")
+        doc.XDPSetValue("Name", "Bob & Co", "form1")
+        doc.XDPSetValue("Weight", "61", "lot")
+        Dim png = New Byte() {137, 80, 78, 71, 13, 10, 26, 10, 1, 2, 3}
+        doc.XDP_Add_ImageField("Logo", "form1", FDFDoc_Class.ImageFieldMime.PNG, png)
+
+        Assert.Equal("Bob & Co", doc.XDPGetValue("Name", "form1"))
+        Assert.Equal("Fargo", doc.XDPGetValue("city", "form1"))
+        Assert.Equal("61", doc.XDPGetValue("Weight", "lot"))
+        Assert.Equal(1, doc.XDPFormNumber(New String() {"form1", "lot"}))
+        Assert.Equal("form1/lot", doc.XDPForm("lot").FormLevel)
+        Assert.Contains("Weight", doc.XDPGetFields("lot").Select(Function(f) f.FieldName))
+        Assert.Equal(Convert.ToBase64String(png), doc.XDP_GetImageBase64("Logo", "form1"))
+        Assert.Equal(FDFDoc_Class.ImageFieldMime.PNG, doc.XDP_GetImageMime("Logo", "form1"))
+
+        Dim xdp = doc.FDFSavetoStr(FDFDoc_Class.FDFType.XDP, False)
+        Dim xml As New System.Xml.XmlDocument()
+        xml.LoadXml(xdp)
+        Dim ns As New System.Xml.XmlNamespaceManager(xml.NameTable)
+        ns.AddNamespace("xfa", "http://www.xfa.org/schema/xfa-data/1.0/")
+        Assert.Equal("Bob & Co", xml.SelectSingleNode("//xfa:data/form1/Name", ns).InnerText)
+        Assert.Equal("61", xml.SelectSingleNode("//xfa:data/form1/lot/Weight", ns).InnerText)
+        Assert.False(doc.FDFHasErrors(), doc.FDFDocErrorsStr())
+    End Sub
+
+End Class

@@ -1,0 +1,55 @@
+Imports FDFType = FDFApp.FDFDoc_Class.FDFType
+
+Public Class Job04_SaveTests
+
+    Private Shared Function Doc() As FDFDoc_Class
+        Dim d As New FDFDoc_Class()
+        d.FDFSetValue("Name", "Ann", False, True)
+        d.FDFSetValue("City", "Fargo", False, True)
+        Return d
+    End Function
+
+    <Fact>
+    Public Sub SavesEachFormatToStringBytesStreamAndFileAndTellsItsType()
+        Dim d = Doc()
+        Dim fdf = d.FDFSavetoStr(FDFType.FDF, False)
+        Dim xfdf = d.FDFSavetoStr(FDFType.XFDF)
+        Dim xml = d.FDFSavetoStr(FDFType.XML)
+        Dim xdp = d.FDFSavetoStr(FDFType.XDP)
+
+        Assert.Contains("<< /T (City) /V (Fargo)", fdf)
+        Assert.Contains("<field name=""Name""><value>Ann</value></field>", xfdf)
+        Assert.Contains("Fargo", xml)
+        Assert.Equal(FDFType.FDF, d.Determine_Type(fdf))
+        Assert.Equal(FDFType.xFDF, d.Determine_Type(xfdf))
+        Assert.Equal(FDFType.XML, d.Determine_Type(xml))
+        Assert.Equal(FDFType.XDP, d.Determine_Type(xdp))
+
+        Assert.Equal(fdf, System.Text.Encoding.UTF8.GetString(d.FDFSavetoBuf(FDFType.FDF, False)))
+        Using reader As New StreamReader(d.FDFSavetoStream(FDFType.XFDF))
+            Assert.Equal(xfdf, reader.ReadToEnd())
+        End Using
+        Dim path1 = TestForms.TempPath(".xfdf")
+        Assert.True(d.FDFSavetoFile(path1, FDFType.XFDF))
+        Assert.Equal(xfdf, File.ReadAllText(path1))
+        Dim path2 = TestForms.TempPath(".fdf")
+        Assert.True(d.FDFSave(path2, FDFType.FDF, False))
+        Assert.Equal(FDFType.FDF, d.Determine_Type(path2))
+        Assert.Equal("Ann", New iTextSharp.text.pdf.FdfReader(path2).GetFieldValue("Name"))
+        Assert.False(d.FDFHasErrors(), d.FDFDocErrorsStr())
+    End Sub
+
+    <Fact>
+    Public Sub DetermineTypeGoesByPrefixesAndRecordsUnknownData()
+        Dim d As New FDFDoc_Class()
+        Dim pdf = TestForms.FormBytes("Name")
+        Assert.Equal(FDFType.PDF, d.Determine_Type(pdf))
+        Assert.Equal(FDFType.PDF, d.Determine_Type(TestForms.FormFile("Name")))
+        Assert.Equal(FDFType.xFDF, d.Determine_Type("<?xml version=""1.0""?><XFDF/>"))
+        ' %FDF counts only at the start.
+        Assert.Equal(0, CInt(d.Determine_Type(" %FDF-1.2")))
+        Assert.True(d.FDFHasErrors())
+        Assert.Equal(FDFErrors.FDFErc.FDFErcBadFDF, CType(d.FDFDocErrors.Err_Array(0).FDFError_Number, FDFErrors.FDFErc))
+    End Sub
+
+End Class
