@@ -1,0 +1,111 @@
+using System;
+using System.Collections.Generic;
+using System.Drawing;
+using System.Drawing.Imaging;
+using System.Globalization;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Threading;
+using iTextSharp.text.pdf;
+using Xunit.Sdk;
+
+// Dates, times and numbers in the PDFs follow the current culture: pin it.
+public class EnUsAttribute : BeforeAfterTestAttribute
+{
+    private CultureInfo culture, uiCulture;
+
+    public override void Before(MethodInfo methodUnderTest)
+    {
+        culture = Thread.CurrentThread.CurrentCulture;
+        uiCulture = Thread.CurrentThread.CurrentUICulture;
+        Thread.CurrentThread.CurrentCulture = Thread.CurrentThread.CurrentUICulture = new CultureInfo("en-US");
+    }
+
+    public override void After(MethodInfo methodUnderTest)
+    {
+        Thread.CurrentThread.CurrentCulture = culture;
+        Thread.CurrentThread.CurrentUICulture = uiCulture;
+    }
+}
+
+// A report folder of its own for each test, and the program's folders joined as its callers join them.
+public abstract class PdfTest : IDisposable
+{
+    protected static readonly string Templates = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, ".\\Templates\\");
+    protected static readonly string Images = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, ".\\images\\");
+    protected readonly string Folder = Path.Combine(Path.GetTempPath(), "pdfcreation_" + Guid.NewGuid().ToString("N")) + Path.DirectorySeparatorChar;
+    private readonly List<Action> cleanup = new List<Action>();
+
+    public void Dispose()
+    {
+        foreach (var action in cleanup) action();
+        if (Directory.Exists(Folder)) Directory.Delete(Folder, true);
+    }
+
+    protected static byte[] Png(int width, int height, Color color)
+    {
+        using (var bitmap = new Bitmap(width, height))
+        using (var stream = new MemoryStream())
+        {
+            using (var g = Graphics.FromImage(bitmap)) g.Clear(color);
+            bitmap.Save(stream, ImageFormat.Png);
+            return stream.ToArray();
+        }
+    }
+
+    // Puts an image where the code reads one, and puts back what was there after the test.
+    protected void PlaceImage(string path, int width, int height)
+    {
+        string folder = Path.GetDirectoryName(path);
+        string created = null;
+        for (string f = folder; !string.IsNullOrEmpty(f) && !Directory.Exists(f); f = Path.GetDirectoryName(f)) created = f;
+        byte[] before = File.Exists(path) ? File.ReadAllBytes(path) : null;
+        Directory.CreateDirectory(folder);
+        File.WriteAllBytes(path, Png(width, height, Color.SteelBlue));
+        cleanup.Add(() =>
+        {
+            if (before != null) File.WriteAllBytes(path, before); else File.Delete(path);
+            if (created != null) Directory.Delete(created, true);
+        });
+    }
+
+    // FDFApp writes its MemoryStream's whole buffer, so a merged PDF may end in zero bytes that
+    // iTextSharp cannot read past; the bytes before them are the PDF.
+    protected static PdfReader Open(string pdf)
+    {
+        byte[] bytes = File.ReadAllBytes(pdf);
+        int length = bytes.Length;
+        while (length > 0 && bytes[length - 1] == 0) length--;
+        Array.Resize(ref bytes, length);
+        return new PdfReader(bytes);
+    }
+
+    protected static Dictionary<string, string> Fields(string pdf)
+    {
+        var reader = Open(pdf);
+        var fields = reader.AcroFields.Fields.Keys.Cast<string>().ToDictionary(k => k, k => reader.AcroFields.GetField(k));
+        reader.Close();
+        return fields;
+    }
+
+    // The images stamped on page 1 (their soft masks aside): width, height and the soft mask's bytes (null when opaque).
+    protected static List<Tuple<int, int, byte[]>> StampedImages(string pdf)
+    {
+        var reader = Open(pdf);
+        var xobjects = reader.GetPageN(1).GetAsDict(PdfName.Resources)?.GetAsDict(PdfName.Xobject);
+        var images = (xobjects?.Keys.Cast<PdfName>() ?? Enumerable.Empty<PdfName>())
+            .Select(name => xobjects.Get(name)).OfType<PdfIndirectReference>()
+            .Select(reference => Tuple.Create(reference.Number, (PrStream)PdfReader.GetPdfObject(reference)))
+            .Where(i => PdfName.Image.Equals(i.Item2.Get(PdfName.Subtype))).ToList();
+        var masks = images.Select(i => i.Item2.Get(PdfName.Smask)).OfType<PdfIndirectReference>().Select(r => r.Number).ToList();
+        var result = images.Where(i => !masks.Contains(i.Item1)).Select(i =>
+        {
+            var mask = i.Item2.Get(PdfName.Smask);
+            return Tuple.Create(((PdfNumber)i.Item2.Get(PdfName.Width)).IntValue, ((PdfNumber)i.Item2.Get(PdfName.Height)).IntValue,
+                mask == null ? null : PdfReader.GetStreamBytes((PrStream)PdfReader.GetPdfObject(mask)));
+        }).OrderBy(i => i.Item1).ToList();
+        reader.Close();
+        return result;
+    }
+}
