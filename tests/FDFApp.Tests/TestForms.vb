@@ -32,6 +32,35 @@ Friend Module TestForms
         Return path
     End Function
 
+    ''' <summary>
+    ''' A page whose AcroForm has no fields, only an XFA packet: a template with form1/Name and
+    ''' datasets holding Name = "old".
+    ''' </summary>
+    Function XfaFormFile() As String
+        Dim xdp = "<?xml version=""1.0"" encoding=""UTF-8""?><xdp:xdp xmlns:xdp=""http://ns.adobe.com/xdp/"">" &
+            "<template xmlns=""http://www.xfa.org/schema/xfa-template/2.5/""><subform name=""form1""><field name=""Name""/></subform></template>" &
+            "<xfa:datasets xmlns:xfa=""http://www.xfa.org/schema/xfa-data/1.0/""><xfa:data><form1><Name>old</Name></form1></xfa:data></xfa:datasets></xdp:xdp>"
+        Dim reader As New PdfReader(FormBytes())
+        Dim path = TempPath(".pdf")
+        Using fs As New FileStream(path, FileMode.Create)
+            Dim stamper As New PdfStamper(reader, fs)
+            Dim xfaRef = stamper.Writer.AddToBody(New PdfStream(System.Text.Encoding.UTF8.GetBytes(xdp))).IndirectReference
+            Dim acroForm As New PdfDictionary()
+            acroForm.Put(PdfName.Fields, New PdfArray())
+            acroForm.Put(New PdfName("XFA"), xfaRef)
+            reader.Catalog.Put(PdfName.Acroform, acroForm)
+            stamper.Close()
+        End Using
+        Return path
+    End Function
+
+    ''' <summary>The text of a node of the XFA data of a PDF, by its path under xfa:data.</summary>
+    Function XfaValue(pdf As Byte(), dataPath As String) As String
+        Dim xfa As New XfaForm(New PdfReader(pdf))
+        Dim node = xfa.DatasetsNode.SelectSingleNode("*[local-name()='data']/" & dataPath)
+        Return If(node Is Nothing, Nothing, node.InnerText)
+    End Function
+
     Function TempPath(ext As String) As String
         Return Path.Combine(Path.GetTempPath(), "fdfapp_" & Guid.NewGuid().ToString("N") & ext)
     End Function
