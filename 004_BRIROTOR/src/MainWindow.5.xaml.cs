@@ -479,7 +479,7 @@ namespace BRIROTOR
                     // The worker blocks until the UI thread has re-enabled the tree. That way the
                     // certificate view below is queued only after the tree is usable again.
                     AutoResetEvent resetEvent = new AutoResetEvent(false);
-                    this.Dispatcher.BeginInvoke(new Action(() => { App.myGlobals.logger.LogStatus("Refresh - mainwindow.radtreeview.isenabled: " + BRIROTORMainWindow.radTreeView.IsEnabled); BRIROTORMainWindow.radTreeView.IsEnabled = true; resetEvent.Set(); }));
+                    this.Dispatcher.BeginInvoke(new Action(() => { App.myGlobals.logger.LogStatus("Refresh - mainwindow.radtreeview.isenabled: " + App.myGlobals.BRIROTORMainWindow.radTreeView.IsEnabled); App.myGlobals.BRIROTORMainWindow.radTreeView.IsEnabled = true; resetEvent.Set(); }));
                     resetEvent.WaitOne();
 
                     // The open certificate is redrawn from the current inspection object. If that
