@@ -363,6 +363,8 @@ Partial Public Class FDFDoc_Class
                 _FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcFileSysErr, "Error: " & ex.Message, "FDFDoc.PDFBatchMergeDataset2PDFFiles", FDFErrorSeverity.Alert)
             End Try
         End If
+        ' Errors are recorded in _FDFErrors; only a missing template returns False.
+        Return True
     End Function
 
     '===============================================================================

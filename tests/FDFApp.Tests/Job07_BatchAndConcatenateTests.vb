@@ -1,0 +1,57 @@
+Imports System.Data
+Imports iTextSharp.text.pdf
+
+Public Class Job07_BatchAndConcatenateTests
+
+    <Fact>
+    Public Sub BatchMergesEachDataRowIntoItsOwnFile()
+        Dim table As New DataTable("Lots")
+        table.Columns.Add("Name")
+        table.Columns.Add("City")
+        table.Rows.Add("Ann", "Fargo")
+        table.Rows.Add("Bob", "Minot")
+        Dim ds As New DataSet()
+        ds.Tables.Add(table)
+        Dim template = TestForms.FormFile("Name", "City")
+        Dim folder = Directory.CreateDirectory(TestForms.TempPath("")).FullName
+        Dim oldDir = Environment.CurrentDirectory
+        Dim doc As New FDFDoc_Class()
+        Try
+            Environment.CurrentDirectory = folder
+            Assert.True(doc.PDFBatchMergeDataset2PDFFiles(ds, New String() {"Name", "City"}, template))
+        Finally
+            Environment.CurrentDirectory = oldDir
+        End Try
+        Assert.Equal("Fargo", TestForms.FieldValue(File.ReadAllBytes(Path.Combine(folder, "Ann_Fargo.pdf")), "City"))
+        Assert.Equal("Bob", TestForms.FieldValue(File.ReadAllBytes(Path.Combine(folder, "Bob_Minot.pdf")), "Name"))
+        Assert.False(doc.FDFHasErrors(), doc.FDFDocErrorsStr())
+    End Sub
+
+    <Fact>
+    Public Sub ConcatenatesFormsAndMergedForms()
+        Dim first = TestForms.FormFile("Name")
+        Dim second = TestForms.FormFile("City")
+        Dim doc As New FDFDoc_Class()
+
+        Dim joined = doc.PDFConcatenateForms2Buf(New String() {first, second})
+        Assert.Equal(2, New PdfReader(joined).NumberOfPages)
+        Dim outFile = TestForms.TempPath(".pdf")
+        Assert.True(doc.PDFConcatenateForms2File(New Byte()() {File.ReadAllBytes(first), File.ReadAllBytes(second)}, outFile))
+        Assert.Equal(2, New PdfReader(outFile).NumberOfPages)
+
+        ' Each document names its template; the data comes from the document that merges.
+        Dim page1 As New FDFDoc_Class()
+        page1.FDFSetFile(first)
+        Dim page2 As New FDFDoc_Class()
+        page2.FDFSetFile(second)
+        doc.FDFSetValue("Name", "Ann", False, True)
+        doc.FDFSetValue("City", "Fargo", False, True)
+        Dim merged = doc.PDFMergeFDFConcatenateForms2Buf(New FDFDoc_Class() {page1, page2})
+        Dim reader As New PdfReader(merged)
+        Assert.Equal(2, reader.NumberOfPages)
+        Assert.Equal("Ann", reader.AcroFields.GetField("Name"))
+        Assert.Equal("Fargo", reader.AcroFields.GetField("City"))
+        Assert.False(doc.FDFHasErrors(), doc.FDFDocErrorsStr())
+    End Sub
+
+End Class
