@@ -419,7 +419,7 @@ namespace BRIROTOR
                 // and shown first so that the child SelectedValue has items to match.
                 if (cert.ACCAbbreviation.CommodityId != null)
                 {
-                    CommodityComboBox.SelectedValue = cert.ACCAbbreviationId;
+                    CommodityComboBox.SelectedValue = cert.ACCAbbreviation.CommodityId;
                 }
                 else if (cert.ACCAbbreviation.ClassId != null)
                 {
