@@ -63,6 +63,23 @@ namespace Telerik.Windows.Controls.GridView
 
         public GridViewColumn Column { get; private set; }
 
+        /// <summary>Whether the cell shows its editor.</summary>
+        public bool IsInEditMode
+        {
+            get
+            {
+                DataGridCell cell = this.ParentOfType<DataGridCell>();
+                return cell != null && cell.IsEditing;
+            }
+        }
+
+        /// <summary>Writes the edited value to the item and leaves edit mode.</summary>
+        public bool CommitEdit()
+        {
+            DataGrid grid = this.ParentOfType<DataGrid>();
+            return grid != null && grid.CommitEdit(DataGridEditingUnit.Cell, true);
+        }
+
         public GridViewRow ParentRow
         {
             get { return this.ParentOfType<GridViewRow>(); }

@@ -2,6 +2,8 @@
 // buttons, combo boxes, pickers, menus, tree view, outlook bar, progress and busy indicators on the WPF controls they resemble.
 using System;
 using System.Collections;
+using System.Collections.Generic;
+using System.Linq;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Controls.Primitives;
@@ -21,6 +23,46 @@ namespace Telerik.Windows.Controls
 
     public class RadComboBox : System.Windows.Controls.ComboBox
     {
+        public static readonly DependencyProperty IsHighlightedProperty =
+            DependencyProperty.Register("IsHighlighted", typeof(bool), typeof(RadComboBox), new PropertyMetadata(false, (d, e) => ((RadComboBox)d).OnIsHighlightedChanged((bool)e.NewValue)));
+
+        private System.Windows.Media.Brush borderBeforeHighlight;
+
+        /// <summary>Draws the box's border in the highlight colour while set.</summary>
+        public bool IsHighlighted
+        {
+            get { return (bool)GetValue(IsHighlightedProperty); }
+            set { SetValue(IsHighlightedProperty, value); }
+        }
+
+        /// <summary>Whether typed text selects the item it matches.</summary>
+        public bool CanAutocompleteSelectItems
+        {
+            get { return IsTextSearchEnabled; }
+            set { IsTextSearchEnabled = value; }
+        }
+
+        /// <summary>Opens the drop-down when the box gets the keyboard focus.</summary>
+        public bool OpenDropDownOnFocus { get; set; }
+
+        protected override void OnGotKeyboardFocus(System.Windows.Input.KeyboardFocusChangedEventArgs e)
+        {
+            base.OnGotKeyboardFocus(e);
+            if (OpenDropDownOnFocus && !IsDropDownOpen) IsDropDownOpen = true;
+        }
+
+        private void OnIsHighlightedChanged(bool highlighted)
+        {
+            if (highlighted)
+            {
+                borderBeforeHighlight = BorderBrush;
+                BorderBrush = SystemColors.HighlightBrush;
+            }
+            else
+            {
+                BorderBrush = borderBeforeHighlight;
+            }
+        }
     }
 
     public class RadComboBoxItem : ComboBoxItem
@@ -163,13 +205,181 @@ namespace Telerik.Windows.Controls
         public new event RadRoutedEventHandler Click;
     }
 
+    /// <summary>
+    /// A tree view whose items can show check boxes (IsOptionElementsEnabled); items are found by
+    /// their path of headers.
+    /// </summary>
     public class RadTreeView : System.Windows.Controls.TreeView
     {
+        public RadTreeView()
+        {
+            PathSeparator = "\\";
+        }
+
         public bool IsOptionElementsEnabled { get; set; }
+        public string PathSeparator { get; set; }
+
+        /// <summary>The checked items, as they stand in the Items of the tree and its items.</summary>
+        public IList<object> CheckedItems
+        {
+            get { return AllItems(Items).Where(i => ContainerFromItemRecursive(i) != null && ContainerFromItemRecursive(i).IsChecked == true).ToList(); }
+        }
+
+        private IEnumerable<object> AllItems(ItemCollection items)
+        {
+            foreach (object item in items)
+            {
+                yield return item;
+                var container = item as ItemsControl;
+                if (container != null)
+                {
+                    foreach (object inner in AllItems(container.Items)) yield return inner;
+                }
+            }
+        }
+
+        /// <summary>The item's RadTreeViewItem anywhere in the tree, or null.</summary>
+        public RadTreeViewItem ContainerFromItemRecursive(object item)
+        {
+            var own = item as RadTreeViewItem;
+            if (own != null) return own;
+            return Find(this, item);
+        }
+
+        private static RadTreeViewItem Find(ItemsControl parent, object item)
+        {
+            var direct = parent.ItemContainerGenerator.ContainerFromItem(item) as RadTreeViewItem;
+            if (direct != null) return direct;
+            foreach (object child in parent.Items)
+            {
+                var container = parent.ItemContainerGenerator.ContainerFromItem(child) as ItemsControl ?? child as ItemsControl;
+                if (container == null) continue;
+                RadTreeViewItem found = Find(container, item);
+                if (found != null) return found;
+            }
+            return null;
+        }
+
+        /// <summary>The item reached by following headers, separated by separator, from the root.</summary>
+        public RadTreeViewItem GetItemByPath(string path, string separator)
+        {
+            if (string.IsNullOrEmpty(path)) return null;
+            ItemsControl level = this;
+            RadTreeViewItem found = null;
+            foreach (string header in path.Split(new[] { separator }, StringSplitOptions.None))
+            {
+                found = null;
+                foreach (object child in level.Items)
+                {
+                    var container = child as RadTreeViewItem ?? level.ItemContainerGenerator.ContainerFromItem(child) as RadTreeViewItem;
+                    if (container != null && container.Header != null && container.Header.ToString() == header)
+                    {
+                        found = container;
+                        break;
+                    }
+                }
+                if (found == null) return null;
+                level = found;
+            }
+            return found;
+        }
+
+        public RadTreeViewItem GetItemByPath(string path)
+        {
+            return GetItemByPath(path, PathSeparator);
+        }
     }
 
+    /// <summary>A tree item with a check box (shown while its tree enables option elements).</summary>
     public class RadTreeViewItem : TreeViewItem
     {
+        public static readonly DependencyProperty IsCheckedProperty =
+            DependencyProperty.Register("IsChecked", typeof(bool?), typeof(RadTreeViewItem), new FrameworkPropertyMetadata(false, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, (d, e) => ((RadTreeViewItem)d).OnIsCheckedChanged((bool?)e.NewValue)));
+
+        public RadTreeViewItem()
+        {
+            base.Selected += (s, e) =>
+            {
+                if (e.OriginalSource == this && Selected != null) Selected(this, new RadRoutedEventArgs(e.RoutedEvent, this));
+            };
+            base.Unselected += (s, e) =>
+            {
+                if (e.OriginalSource == this && Unselected != null) Unselected(this, new RadRoutedEventArgs(e.RoutedEvent, this));
+            };
+            Loaded += (s, e) => ShowCheckBox();
+        }
+
+        public event EventHandler<RadRoutedEventArgs> Checked;
+        public event EventHandler<RadRoutedEventArgs> Unchecked;
+        public new event EventHandler<RadRoutedEventArgs> Selected;
+        public new event EventHandler<RadRoutedEventArgs> Unselected;
+
+        public bool? IsChecked
+        {
+            get { return (bool?)GetValue(IsCheckedProperty); }
+            set { SetValue(IsCheckedProperty, value); }
+        }
+
+        public RadTreeView ParentTreeView
+        {
+            get { return this.ParentOfType<RadTreeView>(); }
+        }
+
+        public RadTreeViewItem ParentItem
+        {
+            get { return ItemsControl.ItemsControlFromItemContainer(this) as RadTreeViewItem ?? Parent as RadTreeViewItem; }
+        }
+
+        public bool IsRootItem
+        {
+            get { return ParentItem == null; }
+        }
+
+        /// <summary>The headers from the root to this item, joined by the tree's PathSeparator.</summary>
+        public string FullPath
+        {
+            get
+            {
+                RadTreeView tree = ParentTreeView;
+                string separator = tree != null ? tree.PathSeparator : "\\";
+                var headers = new List<string>();
+                for (RadTreeViewItem item = this; item != null; item = item.ParentItem)
+                {
+                    headers.Insert(0, item.Header != null ? item.Header.ToString() : string.Empty);
+                }
+                return string.Join(separator, headers);
+            }
+        }
+
+        private void OnIsCheckedChanged(bool? isChecked)
+        {
+            var args = new RadRoutedEventArgs(null, this);
+            if (isChecked == true)
+            {
+                if (Checked != null) Checked(this, args);
+            }
+            else if (Unchecked != null)
+            {
+                Unchecked(this, args);
+            }
+        }
+
+        private void ShowCheckBox()
+        {
+            RadTreeView tree = ParentTreeView;
+            if (tree == null || !tree.IsOptionElementsEnabled || HeaderTemplate != null) return;
+            var panel = new FrameworkElementFactory(typeof(StackPanel));
+            panel.SetValue(StackPanel.OrientationProperty, Orientation.Horizontal);
+            var box = new FrameworkElementFactory(typeof(CheckBox));
+            box.SetValue(FrameworkElement.VerticalAlignmentProperty, VerticalAlignment.Center);
+            box.SetValue(FrameworkElement.MarginProperty, new Thickness(0, 0, 4, 0));
+            box.SetBinding(ToggleButton.IsCheckedProperty, new Binding("IsChecked") { RelativeSource = new RelativeSource(RelativeSourceMode.FindAncestor, typeof(RadTreeViewItem), 1), Mode = BindingMode.TwoWay });
+            panel.AppendChild(box);
+            var content = new FrameworkElementFactory(typeof(ContentPresenter));
+            content.SetBinding(ContentPresenter.ContentProperty, new Binding());
+            panel.AppendChild(content);
+            HeaderTemplate = new DataTemplate { VisualTree = panel };
+        }
     }
 
     public class RadTabControl : TabControl

@@ -1,0 +1,180 @@
+// Stand-in for Telerik.Windows.Documents (Telerik UI for WPF): layout types - alignment, padding, layout boxes,
+// document positions - and the namespaces the program imports and takes nothing from.
+using System.Collections.Generic;
+using System.Linq;
+using Telerik.Windows.Documents.Model;
+
+namespace Telerik.Windows.Documents.Layout
+{
+    public enum RadTextAlignment
+    {
+        Left,
+        Center,
+        Right,
+        Justify
+    }
+
+    public struct PointF
+    {
+        public static readonly PointF Empty = new PointF();
+
+        public PointF(float x, float y)
+            : this()
+        {
+            X = x;
+            Y = y;
+        }
+
+        public float X { get; private set; }
+        public float Y { get; private set; }
+    }
+
+    public struct SizeF
+    {
+        public static readonly SizeF Empty = new SizeF();
+
+        public SizeF(float width, float height)
+            : this()
+        {
+            Width = width;
+            Height = height;
+        }
+
+        public float Width { get; private set; }
+        public float Height { get; private set; }
+    }
+
+    public struct RectangleF
+    {
+        public RectangleF(PointF location, SizeF size)
+            : this()
+        {
+            Location = location;
+            Size = size;
+        }
+
+        public PointF Location { get; private set; }
+        public SizeF Size { get; private set; }
+        public float X { get { return Location.X; } }
+        public float Y { get { return Location.Y; } }
+        public float Width { get { return Size.Width; } }
+        public float Height { get { return Size.Height; } }
+    }
+
+    public struct Padding
+    {
+        public Padding(int all)
+            : this(all, all, all, all)
+        {
+        }
+
+        public Padding(int left, int top, int right, int bottom)
+            : this()
+        {
+            Left = left;
+            Top = top;
+            Right = right;
+            Bottom = bottom;
+        }
+
+        public int Left { get; private set; }
+        public int Top { get; private set; }
+        public int Right { get; private set; }
+        public int Bottom { get; private set; }
+    }
+
+    public abstract class LayoutBox
+    {
+        public virtual IEnumerable<LayoutBox> Children
+        {
+            get { return Enumerable.Empty<LayoutBox>(); }
+        }
+    }
+
+    public class InlineLayoutBox : LayoutBox
+    {
+        internal InlineLayoutBox(Inline inline)
+        {
+            AssociatedInline = inline;
+        }
+
+        public Inline AssociatedInline { get; private set; }
+    }
+
+    /// <summary>The box of one page of a section; PageNumber counts from 1.</summary>
+    public class SectionLayoutBox : LayoutBox
+    {
+        internal SectionLayoutBox(int pageNumber)
+        {
+            PageNumber = pageNumber;
+        }
+
+        public int PageNumber { get; private set; }
+    }
+
+    /// <summary>The document's layout: the page it is on while being written (the first page before).</summary>
+    public class DocumentLayoutBox : LayoutBox
+    {
+        private readonly RadDocument document;
+
+        internal DocumentLayoutBox(RadDocument document)
+        {
+            this.document = document;
+        }
+
+        public override IEnumerable<LayoutBox> Children
+        {
+            get
+            {
+                int pages = document.CurrentPageNumber > 0 ? document.CurrentPageNumber : 1;
+                return Enumerable.Range(1, pages).Select(n => (LayoutBox)new SectionLayoutBox(n));
+            }
+        }
+    }
+}
+
+namespace Telerik.Windows.Documents
+{
+    /// <summary>A place in a document: the inline the caret is on.</summary>
+    public class DocumentPosition
+    {
+        private readonly RadDocument document;
+
+        public DocumentPosition(RadDocument document)
+        {
+            this.document = document;
+        }
+
+        public Inline Inline { get; private set; }
+
+        public void MoveToInline(Layout.InlineLayoutBox box, int positionInInline)
+        {
+            Inline = box != null ? box.AssociatedInline : null;
+        }
+
+        /// <summary>The section box of the page this position is on: the page the document is being written on.</summary>
+        public Layout.SectionLayoutBox GetCurrentSectionBox()
+        {
+            return new Layout.SectionLayoutBox(document.CurrentPageNumber > 0 ? document.CurrentPageNumber : 1);
+        }
+    }
+}
+
+namespace Telerik.Windows.Documents.DocumentStructure
+{
+    public static class DocumentStructureCollection
+    {
+        public static int GetChildrenCount(Layout.LayoutBox box)
+        {
+            return box == null ? 0 : box.Children.Count();
+        }
+    }
+}
+
+namespace Telerik.Windows.Documents.Model.Styles { internal static class NamespaceMarker { } }
+namespace Telerik.Windows.Documents.FormatProviders.Txt { internal static class NamespaceMarker { } }
+namespace Telerik.Windows.Documents.FormatProviders.Xaml { internal static class NamespaceMarker { } }
+namespace Telerik.Windows.Documents.Flow { internal static class NamespaceMarker { } }
+namespace Telerik.Windows.Documents.Flow.FormatProviders.Pdf { internal static class NamespaceMarker { } }
+namespace Telerik.Windows.Controls.FormatProviders.Pdf { internal static class NamespaceMarker { } }
+namespace Telerik.Windows.Controls.FixedDataDocument { internal static class NamespaceMarker { } }
