@@ -76,6 +76,61 @@ namespace BRIROTOR
         //------------------------------------------------------------------------------
         public void SearchBtnComplete(Object state)
         {
+            searchThreadData.isThreadAlive = false;
+            if (state.ToString() != "Error")
+            {
+                ContentFrame.Navigate(new CertificateLookup(identification, panTicketNumber, certNumber, servicePoint, customerConfig, certType, isProofed, isPrinted, startDate, endDate, this, searchThreadData.results));
+            }
+            else
+            {
+                Cursor = Cursors.Arrow;
+                RadWindow.Alert(new DialogParameters() { Content = "Error searching certificates. Please try again later.", Owner = this });
+            }
+        }
+        //------------------------------------------------------------------------------
+        // SearchBtn_Click
+        //
+        // Starts the search thread with the search bar's fields.
+        //------------------------------------------------------------------------------
+        private void SearchBtn_Click(object sender, RoutedEventArgs e)
+        {
+            // Only one search runs at a time.
+            if (searchThreadData.isThreadAlive)
+                return;
+            Cursor = Cursors.Wait;
+            inspectionCompanyId = App.myGlobals.currentCompanyConfig.InspectionCompany.InspectionCompanyId;
+            identification = IdentificationTxt.Text;
+            panTicketNumber = PanTicketNumTxt.Text;
+            certNumber = CertNumTxt.Text;
+            servicePoint = ServicePointComboBox.SelectedItem as POCO_Entities.ServicePoint;
+            customerConfig = companyList.SelectedItem as CustomerConfig;
+            certType = CertTypeComboBox.SelectedItem as CertificateTypeServiceType;
+            // Neither radio button checked leaves the flag out of the search.
+            isProofed = ProofedYesBtn.IsChecked == true ? true : ProofedNoBtn.IsChecked == true ? false : (bool?)null;
+            isPrinted = PrintedYesBtn.IsChecked == true ? true : PrintedNoBtn.IsChecked == true ? false : (bool?)null;
+            startDate = StartDatePicker.SelectedDate;
+            endDate = EndDatePicker.SelectedDate;
+
+            // The worker reads only searchThreadData, never the controls.
+            searchThreadData.inspectionCompanyId = inspectionCompanyId;
+            searchThreadData.identification = identification;
+            searchThreadData.panTicketNumber = panTicketNumber;
+            searchThreadData.certNumber = certNumber;
+            searchThreadData.servicePoint = servicePoint;
+            searchThreadData.customerConfig = customerConfig;
+            searchThreadData.certType = certType;
+            searchThreadData.isProofed = isProofed;
+            searchThreadData.isPrinted = isPrinted;
+            searchThreadData.startDate = startDate;
+            searchThreadData.endDate = endDate;
+
+            searchThread = new SearchThread(searchThreadData, this);
+            searchThread_Thread = new Thread(searchThread.Search);
+            searchThread_Thread.IsBackground = true;
+            searchThread_Thread.Name = "SearchThread";
+            searchThreadData.searchThread = searchThread_Thread;
+            searchThread_Thread.Start();
+            searchThreadData.isThreadAlive = true;
         }
         //------------------------------------------------------------------------------
         // SearchBarItem_GotFocus
@@ -101,7 +156,9 @@ namespace BRIROTOR
         {
             // Only the visible inputs are reset. The ItemsSource bindings from GotFocus stay in
             // place.
+            PanTicketNumTxt.Text = "";
             CertNumTxt.Text = "";
+            IdentificationTxt.Text = "";
             ServicePointComboBox.Text = "";
             companyList.Text = "";
             CertTypeComboBox.Text = "";

@@ -398,8 +398,7 @@ namespace BRIROTOR
             EndDatePicker = new RadDatePicker();
             searchPanel.Children.Add(EndDatePicker);
             ClearBtn = CreatePanelButton(searchPanel, "Clear", ClearBtn_Click);
-            SearchBtn = new RadButton { Content = "Search" };
-            searchPanel.Children.Add(SearchBtn);
+            SearchBtn = CreatePanelButton(searchPanel, "Search", SearchBtn_Click);
 
             // Content area
             CC = new ScrollViewer { HorizontalScrollBarVisibility = ScrollBarVisibility.Auto, VerticalScrollBarVisibility = ScrollBarVisibility.Auto };
