@@ -350,7 +350,7 @@ namespace BRIROTOR
             // Applicant, location and sample
             var applicantRow = NewRow(form);
             AddTo(applicantRow, new Label { Content = "Applicant" });
-            companyList = AddTo(applicantRow, new RadComboBox { Width = 200, IsEditable = true });
+            companyList = AddTo(applicantRow, new RadComboBox { Width = 200, IsEditable = true, DisplayMemberPath = "Name", SelectedValuePath = "CustomerConfigId" });
             companyList.GotFocus += customerList_GotFocus;
             companyList.SelectionChanged += companyList_SelectionChanged;
             companyList.KeyUp += CustomerListKeyUp;
@@ -358,7 +358,7 @@ namespace BRIROTOR
             companyList.LostFocus += companyList_LostFocus;
             companyList.DropDownOpened += companyList_DropDownOpened;
             locationListLabel = AddTo(applicantRow, new Label { Content = "Location" });
-            locationList = AddTo(applicantRow, new RadComboBox { Width = 200, IsEditable = true });
+            locationList = AddTo(applicantRow, new RadComboBox { Width = 200, IsEditable = true, DisplayMemberPath = "Location", SelectedValuePath = "CustomerConfigId" });
             locationList.GotFocus += locationList_GotFocus;
             locationList.KeyUp += LocationListKeyUp;
             locationList.PreviewKeyDown += locationList_PreviewKeyDown;
@@ -378,7 +378,7 @@ namespace BRIROTOR
             Identification.LostFocus += Identification_LostFocus;
             Identification.TextChanged += Identification_TextChanged;
             AddTo(sampleRow, new Label { Content = "Consignee" });
-            consigneeList = AddTo(sampleRow, new RadComboBox { Width = 200, IsEditable = true });
+            consigneeList = AddTo(sampleRow, new RadComboBox { Width = 200, IsEditable = true, DisplayMemberPath = "Name", SelectedValuePath = "ConsigneeId" });
             consigneeList.KeyUp += ConsigneeListKeyUp;
             consigneeList.PreviewKeyDown += consigneeList_PreviewKeyDown;
             consigneeList.SelectionChanged += consigneeList_SelectionChanged;
@@ -412,26 +412,26 @@ namespace BRIROTOR
             // Carrier and sampling
             var carrierRow = NewRow(form);
             carrierLabel = AddTo(carrierRow, new Label { Content = "Carrier" });
-            carrierList = AddTo(carrierRow, new RadComboBox { Width = 150 });
+            carrierList = AddTo(carrierRow, new RadComboBox { Width = 150, DisplayMemberPath = "CarrierType", SelectedValuePath = "GrainCarrierId" });
             carrierList.PreviewKeyDown += carrierList_PreviewKeyDown;
             carrierList.SelectionChanged += carrierList_SelectionChanged;
             carrierList.LostFocus += carrierList_LostFocus;
             sampleMethodLabel = AddTo(carrierRow, new Label { Content = "Sample Method" });
-            SampleMethodComboBox = AddTo(carrierRow, new RadComboBox { Width = 150 });
+            SampleMethodComboBox = AddTo(carrierRow, new RadComboBox { Width = 150, DisplayMemberPath = "ProbeMethod", SelectedValuePath = "SampleMethodId" });
             SampleMethodComboBox.PreviewKeyDown += SampleMethodComboBox_PreviewKeyDown;
             SampleMethodComboBox.SelectionChanged += SampleMethodComboBox_SelectionChanged;
             SampleMethodComboBox.KeyDown += SampleMethodComboBox_KeyDown;
             SampleMethodComboBox.LostFocus += SampleMethodComboBox_LostFocus;
 
             bushelsStackGrid = AddTo(form, new StackPanel { Orientation = Orientation.Horizontal });
-            CarrierLabel = AddTo(bushelsStackGrid, new Label { Content = "Carrier ID" });
-            CarrierInput = AddTo(bushelsStackGrid, new TextBox { Width = 100 });
+            CarrierLabel = AddTo(bushelsStackGrid, new Label { Content = "Carrier ID", Visibility = Visibility.Collapsed });
+            CarrierInput = AddTo(bushelsStackGrid, new TextBox { Width = 100, Visibility = Visibility.Collapsed });
             CarrierInput.PreviewKeyDown += CarrierInput_PreviewKeyDown;
             BoolTop = AddTo(bushelsStackGrid, new CheckBox { Content = "Top" });
             BoolTop.Click += BoolTop_Click;
             BoolTop.PreviewKeyDown += BoolTop_PreviewKeyDown;
-            SampleDepthLabel = AddTo(bushelsStackGrid, new Label { Content = "Sample Depth" });
-            SampleDepth = AddTo(bushelsStackGrid, new TextBox { Width = 60 });
+            SampleDepthLabel = AddTo(bushelsStackGrid, new Label { Content = "Sample Depth", Visibility = Visibility.Collapsed });
+            SampleDepth = AddTo(bushelsStackGrid, new TextBox { Width = 60, Visibility = Visibility.Collapsed });
             SampleDepth.PreviewKeyDown += SampleDepth_PreviewKeyDown;
             BoolUserFee = AddTo(bushelsStackGrid, new CheckBox { Content = "User Fee" });
             BoolUserFee.PreviewKeyDown += BoolUserFee_PreviewKeyDown;
@@ -460,15 +460,15 @@ namespace BRIROTOR
             grainCode.LostFocus += grainCode_LostFocus;
             grainCode.PreviewKeyDown += grainCode_PreviewKeyDown;
             TypeLbl = AddTo(commodityRow, new Label { Content = "Type" });
-            CommodityComboBox = AddTo(commodityRow, new RadComboBox { Width = 150 });
+            CommodityComboBox = AddTo(commodityRow, new RadComboBox { Width = 150, DisplayMemberPath = "Name", SelectedValuePath = "CommodityId" });
             CommodityComboBox.PreviewKeyDown += CommodityComboBox_PreviewKeyDown;
             CommodityComboBox.SelectionChanged += CommodityComboBox_SelectionChanged;
-            ClassLbl = AddTo(commodityRow, new Label { Content = "Class" });
-            ClassComboBox = AddTo(commodityRow, new RadComboBox { Width = 150 });
+            ClassLbl = AddTo(commodityRow, new Label { Content = "Class", Visibility = Visibility.Hidden });
+            ClassComboBox = AddTo(commodityRow, new RadComboBox { Width = 150, DisplayMemberPath = "Name", SelectedValuePath = "ClassId", Visibility = Visibility.Hidden });
             ClassComboBox.PreviewKeyDown += ClassComboBox_PreviewKeyDown;
             ClassComboBox.SelectionChanged += ClassComboBox_SelectionChanged;
-            SubclassLbl = AddTo(commodityRow, new Label { Content = "Subclass" });
-            SubclassComboBox = AddTo(commodityRow, new RadComboBox { Width = 150 });
+            SubclassLbl = AddTo(commodityRow, new Label { Content = "Subclass", Visibility = Visibility.Hidden });
+            SubclassComboBox = AddTo(commodityRow, new RadComboBox { Width = 150, DisplayMemberPath = "Name", SelectedValuePath = "SubclassId", Visibility = Visibility.Hidden });
             SubclassComboBox.SelectionChanged += SubclassComboBox_SelectionChanged;
             SubclassComboBox.PreviewKeyDown += SubclassComboBox_PreviewKeyDown;
 
@@ -508,7 +508,7 @@ namespace BRIROTOR
             exemptionChckBox = AddTo(exemptionRow, new CheckBox { Content = "Exemption" });
             exemptionChckBox.Checked += exemptionChckBox_Checked;
             exemptionChckBox.Unchecked += exemptionChckBox_Unchecked;
-            asIsCheckBoxGroup = AddTo(exemptionRow, new GroupBox());
+            asIsCheckBoxGroup = AddTo(exemptionRow, new GroupBox { Visibility = Visibility.Collapsed });
             var asIsPanel = new StackPanel { Orientation = Orientation.Horizontal };
             asIsCheckBoxGroup.Content = asIsPanel;
             asIsLabel = AddTo(asIsPanel, new Label { Content = "As Is" });
@@ -518,10 +518,10 @@ namespace BRIROTOR
             specifiedCheckBox = AddTo(asIsPanel, new CheckBox { Content = "Specified" });
             specifiedCheckBox.Checked += specifiedCheckBox_Checked;
             specifiedCheckBox.Unchecked += specifiedCheckBox_Unchecked;
-            SpecifiedTextBox = AddTo(asIsPanel, new TextBox { Width = 150 });
+            SpecifiedTextBox = AddTo(asIsPanel, new TextBox { Width = 150, Visibility = Visibility.Collapsed });
             SpecifiedTextBox.TextChanged += SpecifiedTextBox_TextChanged;
 
-            VomitoxinPanel = AddTo(form, new Grid());
+            VomitoxinPanel = AddTo(form, new Grid { Visibility = Visibility.Collapsed });
 
             HotkeyPanel = AddTo(form, new Grid());
             var hotkeyStack = AddTo(HotkeyPanel, new StackPanel { Orientation = Orientation.Horizontal });
@@ -531,17 +531,17 @@ namespace BRIROTOR
             // Grade
             GradeDesignationPanel = AddTo(form, new Grid());
             var gradeStack = AddTo(GradeDesignationPanel, new StackPanel { Orientation = Orientation.Horizontal });
-            UnofficialGradeComboBox = AddTo(gradeStack, new RadComboBox { Width = 150 });
+            UnofficialGradeComboBox = AddTo(gradeStack, new RadComboBox { Width = 150, DisplayMemberPath = "GradeValue", SelectedValuePath = "GradeValue" });
             UnofficialGradeComboBox.SelectionChanged += UnofficialGradeComboBox_SelectionChanged;
             SpecialGrades = AddTo(gradeStack, NewButton("Special Grades"));
             SpecialGrades.Click += SpecialGrades_Click;
             ForceToSampleGradeCheckbox = AddTo(gradeStack, new CheckBox { Content = "Force to Sample Grade" });
             ForceToSampleGradeCheckbox.Checked += ForceToSampleGradeCheckbox_Checked;
             ForceToSampleGradeCheckbox.Unchecked += ForceToSampleGradeCheckbox_Unchecked;
-            SyradexBlackLightLabel = AddTo(gradeStack, new TextBlock { Text = "Black Light", VerticalAlignment = VerticalAlignment.Center });
-            SyradexBlackLightPositiveCheckbox = AddTo(gradeStack, new CheckBox { Content = "Positive" });
+            SyradexBlackLightLabel = AddTo(gradeStack, new TextBlock { Text = "Black Light", VerticalAlignment = VerticalAlignment.Center, Visibility = Visibility.Collapsed });
+            SyradexBlackLightPositiveCheckbox = AddTo(gradeStack, new CheckBox { Content = "Positive", Visibility = Visibility.Collapsed });
             SyradexBlackLightPositiveCheckbox.Click += SyradexBlackLightCheckbox_Click;
-            SyradexBlackLightNegativeCheckbox = AddTo(gradeStack, new CheckBox { Content = "Negative" });
+            SyradexBlackLightNegativeCheckbox = AddTo(gradeStack, new CheckBox { Content = "Negative", Visibility = Visibility.Collapsed });
             SyradexBlackLightNegativeCheckbox.Click += SyradexBlackLightCheckbox_Click;
             GrainGrade = AddTo(gradeStack, new TextBox { Width = 300, IsReadOnly = true });
 
@@ -552,8 +552,8 @@ namespace BRIROTOR
             BoolComposite = AddTo(quantityRow, new CheckBox { Content = "Composite" });
             BoolComposite.PreviewKeyDown += BoolComposite_PreviewKeyDown;
             BoolComposite.Click += BoolComposite_Click;
-            countryLabel = AddTo(quantityRow, new Label { Content = "Country" });
-            countryList = AddTo(quantityRow, new RadComboBox { Width = 150 });
+            countryLabel = AddTo(quantityRow, new Label { Content = "Country", Visibility = Visibility.Collapsed });
+            countryList = AddTo(quantityRow, new RadComboBox { Width = 150, DisplayMemberPath = "Country", SelectedValuePath = "ExportCountryId", Visibility = Visibility.Collapsed });
             countryList.PreviewKeyDown += countryList_PreviewKeyDown;
 
             // Remarks and results
@@ -567,7 +567,7 @@ namespace BRIROTOR
             inspectorSericePointGrid = AddTo(form, new Grid());
             var inspectorStack = AddTo(inspectorSericePointGrid, new StackPanel { Orientation = Orientation.Horizontal });
             AddTo(inspectorStack, new Label { Content = "Inspector" });
-            inspectorList = AddTo(inspectorStack, new RadComboBox { Width = 150, IsEditable = true });
+            inspectorList = AddTo(inspectorStack, new RadComboBox { Width = 150, IsEditable = true, DisplayMemberPath = "Name", SelectedValuePath = "InspectorId" });
             inspectorList.KeyUp += InspectorListKeyUp;
             inspectorList.LostFocus += inspectorList_LostFocus;
             inspectorList.GotFocus += inspectorList_GotFocus;
@@ -578,7 +578,7 @@ namespace BRIROTOR
             DateOfService.LostFocus += DateOfService_LostFocus;
             DateOfService.PreviewKeyDown += DateOfService_PreviewKeyDown;
             AddTo(inspectorStack, new Label { Content = "Service Point" });
-            servicePointList = AddTo(inspectorStack, new RadComboBox { Width = 150, IsEditable = true });
+            servicePointList = AddTo(inspectorStack, new RadComboBox { Width = 150, IsEditable = true, DisplayMemberPath = "Name", SelectedValuePath = "ServicePointId" });
             servicePointList.PreviewKeyDown += servicePointList_PreviewKeyDown;
             servicePointList.GotFocus += servicepointList_GotFocus;
             servicePointList.LostFocus += servicePointList_LostFocus;
