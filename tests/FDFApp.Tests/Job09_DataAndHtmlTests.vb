@@ -1,0 +1,56 @@
+Imports System.Data
+
+Public Class Job09_DataAndHtmlTests
+
+    Private Shared Function LotTable() As DataSet
+        Dim table As New DataTable("Lots")
+        table.Columns.Add("Name", GetType(String))
+        table.Columns.Add("Weight", GetType(Integer))
+        table.Rows.Add("Ann", 60)
+        Dim ds As New DataSet()
+        ds.Tables.Add(table)
+        Return ds
+    End Function
+
+    <Fact>
+    Public Sub MovesValuesBetweenDataSetsRowsAndFormData()
+        Dim ds = LotTable()
+        Dim doc As New FDFDoc_Class()
+        Dim summary = doc.FDFSetValuesFromDataSet(ds)
+        Assert.Contains("/T (Weight) /V (60)", summary)
+        Assert.Equal("Ann", doc.FDFGetValue("Name"))
+
+        doc.FDFSetValue("Weight", "61", False, True)
+        doc.FDFSetDataSetFromValues(ds)
+        Assert.Equal(61, ds.Tables(0).Rows(0)("Weight"))
+
+        Dim other As New FDFDoc_Class()
+        other.FDFSetValuesFromDataRow(ds.Tables(0).Rows(0))
+        Assert.Equal("61", other.FDFGetValue("Weight"))
+        Assert.False(doc.FDFHasErrors(), doc.FDFDocErrorsStr())
+        Assert.False(other.FDFHasErrors(), other.FDFDocErrorsStr())
+    End Sub
+
+    <Fact>
+    Public Sub WritesHtmlFormsAndReadsPostedForms()
+        Dim doc As New FDFDoc_Class()
+        doc.FDFSetValue("Name", "Ann & Bob", False, True)
+        Dim html = doc.FDFCreateHTMLFormFromFDF("POST", "save.aspx")
+        Assert.Contains("action=""save.aspx""", html)
+        Assert.Contains("name=""Name""", html)
+        Assert.Contains("Ann &amp; Bob", html)
+        Dim rowHtml = doc.FDFCreateHTMLFormFromDataRow(LotTable().Tables(0).Rows(0))
+        Assert.Contains("60", rowHtml)
+
+        Dim posted = New TestWorkerRequest("Name=Cy&City=Fargo&submit=Save").NewPage()
+        Dim fromPost As New FDFDoc_Class()
+        Assert.True(fromPost.FDFCreateFDFFromHTMLForm(posted), fromPost.FDFDocErrorsStr())
+        Assert.Equal("Fargo", fromPost.FDFGetValue("City"))
+        Assert.Null(fromPost.FDFGetValue("submit"))
+
+        Dim xdp As New FDFDoc_Class()
+        Assert.True(xdp.FDFCreateXDPFromHTMLForm(New TestWorkerRequest("Name=Cy").NewPage(), Nothing, "form1"), xdp.FDFDocErrorsStr())
+        Assert.Equal("Cy", xdp.XDPGetValue("Name", "form1"))
+    End Sub
+
+End Class
