@@ -53,11 +53,6 @@ namespace Telerik.Windows.Controls.GridView
         private readonly GridViewDataGrid grid;
         private bool autoColumns;
 
-        static GridViewDataControl()
-        {
-            FocusableProperty.OverrideMetadata(typeof(GridViewDataControl), new FrameworkPropertyMetadata(false));
-        }
-
         public GridViewDataControl()
         {
             Items = new DataItemCollection();
@@ -234,6 +229,13 @@ namespace Telerik.Windows.Controls.GridView
         public bool CancelEdit()
         {
             return grid.CancelEdit();
+        }
+
+        /// <summary>Focus given to the grid goes on to its rows and cells.</summary>
+        protected override void OnGotKeyboardFocus(KeyboardFocusChangedEventArgs e)
+        {
+            base.OnGotKeyboardFocus(e);
+            if (e.NewFocus == this) grid.Focus();
         }
 
         private void OnItemsSourceChanged(IEnumerable source)

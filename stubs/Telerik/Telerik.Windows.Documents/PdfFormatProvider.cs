@@ -59,7 +59,7 @@ namespace Telerik.Windows.Documents.FormatProviders.Pdf
             Model.Header header = first != null ? first.Headers.Default : null;
             Model.Footer footer = first != null ? first.Footers.Default : null;
 
-            float top = margin.Top * PointsPerPixel + HeightOf(header) ;
+            float top = margin.Top * PointsPerPixel + HeightOf(header);
             float bottom = margin.Bottom * PointsPerPixel + HeightOf(footer);
             var pdf = new Document(pageSize, margin.Left * PointsPerPixel, margin.Right * PointsPerPixel, top, bottom);
             var stream = new NonClosingStream(output);
@@ -243,8 +243,7 @@ namespace Telerik.Windows.Documents.FormatProviders.Pdf
                 }
                 if (footer != null && footer.Body != null)
                 {
-                    float bottom = margin.Bottom * PointsPerPixel;
-                    Write(writer, footer.Body, left, 0, right, pdf.BottomMargin);
+                    Write(writer, footer.Body, left, margin.Bottom * PointsPerPixel, right, pdf.BottomMargin);
                 }
             }
 
