@@ -1152,15 +1152,27 @@ namespace BRIROTOR
         private void exemptionChckBox_Checked(object sender, RoutedEventArgs e)
         {
             // Values outside the validation limits are now accepted, so the grade takes them in.
-            CalculateGrade();
+            // As in Page_Loaded, a value the calculator cannot grade does not stop the page.
+            try
+            {
+                CalculateGrade();
+            }
+            catch (Exception ex)
+            {
+                App.myGlobals.logger.LogError("Certificate.exemptionChckBox_Checked: " + ex.ToString());
+            }
         }
 
         private void exemptionChckBox_Unchecked(object sender, RoutedEventArgs e)
         {
-            // Without the exemption the last factor entered is validated again.
-            if (txtbox != null)
+            // Without the exemption the grade is taken again from the values the limits accept.
+            try
             {
-                TextBox_LostFocus(txtbox, new RoutedEventArgs());
+                CalculateGrade();
+            }
+            catch (Exception ex)
+            {
+                App.myGlobals.logger.LogError("Certificate.exemptionChckBox_Unchecked: " + ex.ToString());
             }
         }
         #endregion
