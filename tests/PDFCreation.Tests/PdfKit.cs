@@ -54,36 +54,26 @@ public abstract class PdfTest : IDisposable
         }
     }
 
-    // Puts an image where the code reads one, and puts back what was there after the test.
+    // Puts an image where the code reads one, and puts back what was there after the test. The
+    // path is given as the code writes it; with MONO_IOMAP its backslashes name folders.
     protected void PlaceImage(string path, int width, int height)
     {
-        string folder = Path.GetDirectoryName(path);
+        string file = Path.GetFullPath(Path.DirectorySeparatorChar == '/' ? path.Replace('\\', '/') : path);
         string created = null;
-        for (string f = folder; !string.IsNullOrEmpty(f) && !Directory.Exists(f); f = Path.GetDirectoryName(f)) created = f;
-        byte[] before = File.Exists(path) ? File.ReadAllBytes(path) : null;
-        Directory.CreateDirectory(folder);
-        File.WriteAllBytes(path, Png(width, height, Color.SteelBlue));
+        for (string f = Path.GetDirectoryName(file); !Directory.Exists(f); f = Path.GetDirectoryName(f)) created = f;
+        byte[] before = File.Exists(file) ? File.ReadAllBytes(file) : null;
+        Directory.CreateDirectory(Path.GetDirectoryName(file));
+        File.WriteAllBytes(file, Png(width, height, Color.SteelBlue));
         cleanup.Add(() =>
         {
-            if (before != null) File.WriteAllBytes(path, before); else File.Delete(path);
+            if (before != null) File.WriteAllBytes(file, before); else File.Delete(file);
             if (created != null) Directory.Delete(created, true);
         });
     }
 
-    // FDFApp writes its MemoryStream's whole buffer, so a merged PDF may end in zero bytes that
-    // iTextSharp cannot read past; the bytes before them are the PDF.
-    protected static PdfReader Open(string pdf)
-    {
-        byte[] bytes = File.ReadAllBytes(pdf);
-        int length = bytes.Length;
-        while (length > 0 && bytes[length - 1] == 0) length--;
-        Array.Resize(ref bytes, length);
-        return new PdfReader(bytes);
-    }
-
     protected static Dictionary<string, string> Fields(string pdf)
     {
-        var reader = Open(pdf);
+        var reader = new PdfReader(pdf);
         var fields = reader.AcroFields.Fields.Keys.Cast<string>().ToDictionary(k => k, k => reader.AcroFields.GetField(k));
         reader.Close();
         return fields;
@@ -92,7 +82,7 @@ public abstract class PdfTest : IDisposable
     // The images stamped on page 1 (their soft masks aside): width, height and the soft mask's bytes (null when opaque).
     protected static List<Tuple<int, int, byte[]>> StampedImages(string pdf)
     {
-        var reader = Open(pdf);
+        var reader = new PdfReader(pdf);
         var xobjects = reader.GetPageN(1).GetAsDict(PdfName.Resources)?.GetAsDict(PdfName.Xobject);
         var images = (xobjects?.Keys.Cast<PdfName>() ?? Enumerable.Empty<PdfName>())
             .Select(name => xobjects.Get(name)).OfType<PdfIndirectReference>()

@@ -1198,6 +1198,7 @@ namespace PDFCreation
             stamper.FormFlattening = false;
             stamper.Close();
             reader.Close();
+            fs.Close();
         }
 
         private string quoteme(string instr)
@@ -1600,6 +1601,7 @@ namespace PDFCreation
             stamper.FormFlattening = false;
             stamper.Close();
             reader.Close();
+            fs.Close();
         }
 
         private void StampDetailStatementImages(string filename, string template, InspectionCompanyConfig inspectionCompanyConfig, string statementImageLocation)
@@ -1621,6 +1623,7 @@ namespace PDFCreation
             stamper.FormFlattening = false;
             stamper.Close();
             reader.Close();
+            fs.Close();
         }
 
         private void StampDetailStatementImages2(string filename, string template, InspectionCompanyConfig inspectionCompanyConfig, string statementImageLocation)
@@ -1642,6 +1645,7 @@ namespace PDFCreation
             stamper.FormFlattening = false;
             stamper.Close();
             reader.Close();
+            fs.Close();
         }
 
         public String StampImageOnBlankPDF(string template, string imageLocation)
@@ -1664,6 +1668,7 @@ namespace PDFCreation
             stamper.FormFlattening = false;
             stamper.Close();
             reader.Close();
+            fs.Close();
 
             return filenameOfPDF;
         }
