@@ -164,6 +164,16 @@ namespace BRIROTOR
                 newCert.OldCertificateNumber = cert.CertificateNumber;
                 newCert.DateOfOldCert = cert.DateOfCertificate;
                 newCert.Invoices = null;
+                // The copied factor and remark rows are new rows of the new inspection, so the
+                // upload does not write over the rows of the certificate being replaced.
+                foreach (InspectionFactorData data in newCert.InspectionFactorDatas)
+                {
+                    data.InsepectionFactorDataId = 0;
+                }
+                foreach (InspectionRemarksSpecialGrades remark in newCert.InspectionRemarksSpecialGrades)
+                {
+                    remark.InspectionRemarksSpecialGradesId = 0;
+                }
                 if (mode.ToLower() == "correct")
                 {
                     newCert.PanTicketNumber = "Cx" + cert.PanTicketNumber;
