@@ -658,7 +658,7 @@ namespace BRIROTOR
                 remarks.Add(new InspectionRemarksSpecialGrades { FactorId = 348, Remarks = odor, OdorYesNo = odorComboBoxYesNoLblSelectedPublic });
             }
             string generalRemarks = AutoRemarks.Text;
-            foreach (InspectionRemarksSpecialGrades r in remarks.Where(x => x.FactorId != 348))
+            foreach (InspectionRemarksSpecialGrades r in remarks)
             {
                 generalRemarks = generalRemarks.Replace(r.Remarks, "");
             }
