@@ -3,6 +3,7 @@
 using System;
 using System.Windows;
 using System.Windows.Controls;
+using System.Windows.Threading;
 
 namespace wyDay.Controls
 {
@@ -57,17 +58,23 @@ namespace wyDay.Controls
             }
         }
 
+        /// <summary>Starts a check; its outcome (cancelled, or up to date) is told once the caller has returned.</summary>
         public bool ForceCheckForUpdate()
         {
             var before = new BeforeArgs();
             if (BeforeChecking != null) BeforeChecking(this, before);
-            if (before.Cancel)
+            Dispatcher.BeginInvoke(DispatcherPriority.Background, new Action(() =>
             {
-                if (Cancelled != null) Cancelled(this, EventArgs.Empty);
-                return false;
-            }
-            if (UpToDate != null) UpToDate(this, new SuccessArgs { Version = Version });
-            return true;
+                if (before.Cancel)
+                {
+                    if (Cancelled != null) Cancelled(this, EventArgs.Empty);
+                }
+                else if (UpToDate != null)
+                {
+                    UpToDate(this, new SuccessArgs { Version = Version });
+                }
+            }));
+            return !before.Cancel;
         }
 
         /// <summary>Nothing is ever ready to install, so there is nothing to do.</summary>
