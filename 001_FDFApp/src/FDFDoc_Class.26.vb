@@ -595,8 +595,9 @@ Partial Public Class FDFDoc_Class
         Try
             Dim client As System.Net.WebClient = New System.Net.WebClient()
             Dim nc As New System.Net.NetworkCredential(Username, Password)
-            client.Credentials = nc
+            ' UseDefaultCredentials replaces Credentials, so it is set first.
             client.UseDefaultCredentials = False
+            client.Credentials = nc
 
             Dim buffer As Byte() = client.DownloadData(PDF_URL)
             memstream.Write(buffer, 0, buffer.Length)
