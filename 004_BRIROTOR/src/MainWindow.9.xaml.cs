@@ -216,6 +216,7 @@ namespace BRIROTOR
             radMenu1.Items.Add(helpMenu);
             CreateMenuItem(helpMenu, "About", About_Click);
             CreateMenuItem(helpMenu, "Help Topics", HelpTopics_Click);
+            CreateMenuItem(helpMenu, "Help", Help_Click);
 
             // Outlook bar
             radOutlookBar1 = new RadOutlookBar();
