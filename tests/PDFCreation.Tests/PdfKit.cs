@@ -54,6 +54,11 @@ public abstract class PdfTest : IDisposable
         }
     }
 
+    protected void DeleteAfter(string path)
+    {
+        cleanup.Add(() => File.Delete(path));
+    }
+
     // Puts an image where the code reads one, and puts back what was there after the test. The
     // path is given as the code writes it; with MONO_IOMAP its backslashes name folders.
     protected void PlaceImage(string path, int width, int height)
