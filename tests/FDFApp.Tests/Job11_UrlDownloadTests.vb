@@ -13,6 +13,8 @@ Public Class Job11_UrlDownloadTests
         Dim listener As New HttpListener()
         listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
         listener.Start()
+        ' The listener stops after count requests, or after 30 seconds at the latest.
+        Task.Delay(30000).ContinueWith(Sub(t) listener.Abort())
         Task.Run(Sub()
                      For i = 1 To count
                          Dim ctx = listener.GetContext()
