@@ -18,6 +18,7 @@ Public Class Job11_UrlDownloadTests
         Task.Run(Sub()
                      For i = 1 To count
                          Dim ctx = listener.GetContext()
+                         ctx.Response.KeepAlive = False
                          Dim expected = "Basic " & Convert.ToBase64String(System.Text.Encoding.ASCII.GetBytes(user & ":pw"))
                          If user IsNot Nothing AndAlso ctx.Request.Headers("Authorization") <> expected Then
                              ctx.Response.StatusCode = 401
@@ -48,7 +49,7 @@ Public Class Job11_UrlDownloadTests
         Assert.Equal(FDFDoc_Class.FDFType.FDF, doc.Determine_Type(url))
 
         Dim secured = Serve(fdf, 2, "inspector")
-        Assert.Equal(fdf.Length, doc.Download_RestrictedFile(secured, "inspector", "pw").Length)
+        Assert.Equal(CLng(fdf.Length), doc.Download_RestrictedFile(secured, "inspector", "pw").Length)
         Assert.False(doc.FDFHasErrors(), doc.FDFDocErrorsStr())
     End Sub
 

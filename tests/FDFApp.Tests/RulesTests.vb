@@ -1,0 +1,73 @@
+Imports System.Data
+Imports iTextSharp.text.pdf
+
+''' <summary>Rules the code's comments state, which the jobs rest on.</summary>
+Public Class RulesTests
+
+    <Fact>
+    Public Sub ReadingAnXdpFormMakesItTheCurrentDocument()
+        Dim doc As New FDFDoc_Class()
+        doc.XDPAddForm("form1", "form.pdf")
+        doc.XDPAddField("Name", "Ann", "form1")
+        doc.XDPAddSubForm(New String() {"form1"}, "lot", "form.pdf")
+        doc.XDPAddField("Weight", "60", "lot")
+
+        Assert.Equal("form1", doc.XDPForm(0).FormName)
+        Assert.Equal("Ann", doc.FDFGetValue("Name"))
+        Assert.Null(doc.FDFGetValue("Weight"))
+        ' An index out of range gives the first form and leaves the current one as it was.
+        doc.XDPForm("lot").ToString()
+        Assert.Equal("form1", doc.XDPForm(9).FormName)
+        Assert.Equal("60", doc.FDFGetValue("Weight"))
+    End Sub
+
+    <Fact>
+    Public Sub MergeFallsBackToTheFirstDocumentsTemplateAndThrowsWhenItCannotOpenIt()
+        Dim template = TestForms.FormFile("Name")
+        Dim doc As New FDFDoc_Class()
+        Assert.Null(doc.PDFMergeFDF2Buf(""))
+        Assert.False(doc.PDFMergeFDF2File(TestForms.TempPath(".pdf")))
+
+        doc.XDPAddForm("form1", template)
+        doc.FDFSetValue("Name", "Ann", False, True)
+        Assert.Equal("Ann", TestForms.FieldValue(doc.PDFMergeFDF2Buf(""), "Name"))
+
+        ' The template is opened outside the recorded Try: a missing file reaches the caller.
+        Assert.ThrowsAny(Of IOException)(Function() doc.PDFMergeFDF2Buf(TestForms.TempPath(".pdf")))
+        Assert.False(doc.FDFHasErrors(), doc.FDFDocErrorsStr())
+    End Sub
+
+    <Fact>
+    Public Sub ValuesAreEscapedForFdfAndReadBackPlain()
+        Dim doc As New FDFDoc_Class()
+        doc.FDFSetValue("Path", "C:\x (y) 'z'", False, True)
+        doc.FDFSetValue("Note", "a" & vbCrLf & "b", False, True)
+
+        Assert.Equal("C:\x (y) 'z'", doc.FDFGetValue("Path"))
+        Assert.Equal("a" & vbCrLf & "b", doc.FDFGetValue("Note"))
+        Dim fdf = doc.FDFSavetoStr(FDFDoc_Class.FDFType.FDF, False)
+        Assert.Contains("/V (C:\\x \(y\) \'z\')", fdf)
+        Assert.Contains("/V (a\rb)", fdf)
+        Assert.Equal("C:\x (y) 'z'", New FdfReader(doc.FDFSavetoBuf(FDFDoc_Class.FDFType.FDF, False)).GetFieldValue("Path"))
+    End Sub
+
+    <Fact>
+    Public Sub BatchFileNamesLoseCharactersThatDoNotBelongInAName()
+        Dim table As New DataTable()
+        table.Columns.Add("Name")
+        table.Columns.Add("City")
+        table.Rows.Add("O'Brien (2)", "St. Paul-West")
+        Dim ds As New DataSet()
+        ds.Tables.Add(table)
+        Dim folder = Directory.CreateDirectory(TestForms.TempPath("")).FullName
+        Dim oldDir = Environment.CurrentDirectory
+        Try
+            Environment.CurrentDirectory = folder
+            Assert.True(New FDFDoc_Class().PDFBatchMergeDataset2PDFFiles(ds, New String() {"Name", "City"}, TestForms.FormFile("Name")))
+        Finally
+            Environment.CurrentDirectory = oldDir
+        End Try
+        Assert.Equal(New String() {"OBrien 2_St Paul_West.pdf"}, Directory.GetFiles(folder).Select(Function(f) Path.GetFileName(f)).ToArray())
+    End Sub
+
+End Class
