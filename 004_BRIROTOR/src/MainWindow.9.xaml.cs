@@ -158,7 +158,7 @@ namespace BRIROTOR
 
         /// <summary>
         /// The whole window is built in code. The order of the Add calls sets the visual order, so
-        /// each certificate-type button is followed directly by its count block.
+        /// each certificate-type button is followed directly by its certificate name block.
         /// </summary>
         public void InitializeComponent()
         {
@@ -232,70 +232,70 @@ namespace BRIROTOR
             radOutlookBar1.Items.Add(dataEntry);
 
             Official = CreateCertTypeButton("Official");
-            tbOfficial = CreateCountBlock();
+            tbOfficial = CreateCertNameBlock("Official");
 
             OfficialStowage = new TextBlock { Text = "Official Stowage Exam" };
             Stowage_Exam = CreateCertTypeButton(OfficialStowage);
-            tbStowage_Exam = CreateCountBlock();
+            tbStowage_Exam = CreateCertNameBlock("Stowage Exam (Official)");
 
             Submitted = CreateCertTypeButton("Submitted");
-            tbSubmitted = CreateCountBlock();
+            tbSubmitted = CreateCertNameBlock("Submitted");
 
             Export = CreateCertTypeButton("Export");
-            tbExport = CreateCountBlock();
+            tbExport = CreateCertNameBlock("Export");
 
             AMACommodity = new TextBlock { Text = "AMA Commodity" };
             Official_Commodity = CreateCertTypeButton(AMACommodity);
-            tbOfficial_Commodity = CreateCountBlock();
+            tbOfficial_Commodity = CreateCertNameBlock("Official Commodity (AMA)");
 
             Commodity_WeightLbl = new TextBlock { Text = "Commodity Weights" };
             Commodity_Weights = CreateCertTypeButton(Commodity_WeightLbl);
-            tbCommodity_Weights = CreateCountBlock();
+            tbCommodity_Weights = CreateCertNameBlock("Commodity Weights (AMA Official)");
 
             SubmittedCommodity = new TextBlock { Text = "Submitted Commodity" };
             Submmitted_Commodity = CreateCertTypeButton(SubmittedCommodity);
-            tbSubmmitted_Commodity = CreateCountBlock();
+            tbSubmmitted_Commodity = CreateCertNameBlock("Submitted Commodity (AMA)");
 
             OfficialTextBlock = new TextBlock { Text = "Official Sample Only" };
             OfficialSampleOnly = CreateCertTypeButton(OfficialTextBlock);
-            tbOfficialSampleOnly = CreateCountBlock();
+            tbOfficialSampleOnly = CreateCertNameBlock("Official Sample Only");
 
             AMACommoditySampleOnly = new TextBlock { Text = "AMA Commodity Sample Only" };
             Official_CommoditySampleOnly = CreateCertTypeButton(AMACommoditySampleOnly);
-            tbOfficial_CommoditySampleOnly = CreateCountBlock();
+            tbOfficial_CommoditySampleOnly = CreateCertNameBlock("Official Commodity (AMA) Sample Only");
 
             WeightsX = new TextBlock { Text = "Class X Weights" };
             ClassX_Weights = CreateCertTypeButton(WeightsX);
-            tbClassX_Weights = CreateCountBlock();
+            tbClassX_Weights = CreateCertNameBlock("Class X Weights (Official)");
 
             WeightsY = new TextBlock { Text = "Class Y Weights" };
             ClassY_Weights = CreateCertTypeButton(WeightsY);
-            tbClassY_Weights = CreateCountBlock();
+            tbClassY_Weights = CreateCertNameBlock("Class Y Weights (Official)");
 
             Weights12 = new TextBlock { Text = "Classified Weights" };
             Classified_Weights = CreateCertTypeButton(Weights12);
-            tbClassified_Weights = CreateCountBlock();
+            tbClassified_Weights = CreateCertNameBlock("Classified Weights 1 and 2 (Unofficial)");
 
             Unofficial = CreateCertTypeButton("Unofficial");
-            tbUnofficial = CreateCountBlock();
+            tbUnofficial = CreateCertNameBlock("Unofficial");
 
             UnnoficialStowage = new TextBlock { Text = "Unofficial Stowage Exam" };
             UnofficialStowageExam = CreateCertTypeButton(UnnoficialStowage);
-            tbUnofficialStowageExam = CreateCountBlock();
+            tbUnofficialStowageExam = CreateCertNameBlock("Unofficial Stowage Exam");
 
             Warehouse = CreateCertTypeButton("Warehouse");
-            tbWarehouse = CreateCountBlock();
+            tbWarehouse = CreateCertNameBlock("Warehouse");
 
             OCISOF = new TextBlock { Text = "OCIS Official" };
             Official_Commercial = CreateCertTypeButton(OCISOF);
-            tbOfficial_Commercial = CreateCountBlock();
+            tbOfficial_Commercial = CreateCertNameBlock("Official Commercial (OCIS)");
 
             OCISSub = new TextBlock { Text = "OCIS Submitted" };
             Submitted_Commercial = CreateCertTypeButton(OCISSub);
-            tbSubmitted_Commercial = CreateCountBlock();
+            tbSubmitted_Commercial = CreateCertNameBlock("Submitted Commercial (OCIS)");
 
             // Proofing
-            proofingBar = new RadOutlookBarItem { Header = "Proofreading" };
+            proofingBar = new RadOutlookBarItem { Header = "Proofing" };
             Grid proofingGrid = new Grid();
             proofingGrid.RowDefinitions.Add(new RowDefinition { Height = GridLength.Auto });
             proofingGrid.RowDefinitions.Add(new RowDefinition());
@@ -313,7 +313,7 @@ namespace BRIROTOR
             radOutlookBar1.Items.Add(proofingBar);
 
             // Printing
-            printingBar = new RadOutlookBarItem { Header = "Certificate Printing" };
+            printingBar = new RadOutlookBarItem { Header = "Printing" };
             Grid printingGrid = new Grid();
             printingGrid.RowDefinitions.Add(new RowDefinition { Height = GridLength.Auto });
             printingGrid.RowDefinitions.Add(new RowDefinition());
@@ -429,6 +429,19 @@ namespace BRIROTOR
             statusPanel.Children.Add(ViewScaleSlider);
             RefreshStatus = new TextBlock { Margin = new Thickness(5, 0, 5, 0) };
             statusPanel.Children.Add(RefreshStatus);
+
+            // Each layout element takes its field's name, as x:Name gives it, so that Name (the
+            // outlook bar items, the certificate-type buttons) and FindName ("tb" + name) work.
+            NameScope.SetNameScope(this, new NameScope());
+            foreach (System.Reflection.FieldInfo field in GetType().GetFields(System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic))
+            {
+                FrameworkElement element = field.GetValue(this) as FrameworkElement;
+                if (field.IsAssembly && element != null)
+                {
+                    element.Name = field.Name;
+                    RegisterName(field.Name, element);
+                }
+            }
         }
 
         /// <summary>
@@ -458,12 +471,12 @@ namespace BRIROTOR
         }
 
         /// <summary>
-        /// The count block is placed right after the button created before it, so calls must come
-        /// in button-then-block pairs.
+        /// The hidden block holds the certificate type (SelectedCertificate) of the button created
+        /// before it; certType_Click finds it as "tb" + the button's name.
         /// </summary>
-        private TextBlock CreateCountBlock()
+        private TextBlock CreateCertNameBlock(string certificate)
         {
-            TextBlock block = new TextBlock();
+            TextBlock block = new TextBlock { Text = certificate, Visibility = Visibility.Collapsed };
             DataEntryPanel.Children.Add(block);
             return block;
         }
@@ -501,8 +514,8 @@ namespace BRIROTOR
             {
 
                 // Cuts the outlook bar item's text down to the part after the first colon and
-                // before " Content:". For example, "X: Certificate Printing Content: ..." becomes
-                // "Certificate Printing". If " Content:" is absent, IndexOf gives -1 and Substring
+                // before " Content:". For example, "X Header:Printing Content: ..." becomes
+                // "Printing". If " Content:" is absent, IndexOf gives -1 and Substring
                 // throws.
                 int indexOfColon = selected.IndexOf(":");
                 selected = selected.Substring(indexOfColon + 1).Trim();
