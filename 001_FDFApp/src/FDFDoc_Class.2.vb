@@ -625,7 +625,7 @@ Partial Public Class FDFDoc_Class
                                          ByVal fdfReader As FdfReader, ByVal fieldname As String, ByVal submitURL As String) _
                                          As PdfStamper
         Dim fields As iTextSharp.text.pdf.AcroFields = pdfStamper.AcroFields
-        Dim hFields As Hashtable = fields.Fields
+        Dim hFields As IDictionary(Of String, AcroFields.Item) = fields.Fields
         ' Every exception is swallowed without being recorded. A button that lacks any step of the
         ' chain is simply left unchanged.
         Try

@@ -387,7 +387,7 @@ Partial Public Class FDFDoc_Class
     Private Sub PDF_iTextSharp_SetSubmitButtonURLs(ByRef myPDFStamer As PdfStamper, _
                                                   ByRef myPDFReader As PdfReader)
         Dim i As Integer
-        Dim kvps As System.Collections.Hashtable
+        Dim kvps As IDictionary(Of String, AcroFields.Item)
         Try
 
             With Me
@@ -457,7 +457,7 @@ Partial Public Class FDFDoc_Class
         myPDFStamer.Writer.AddJavaScript(ja)
 
         Dim mAcroFields = myPDFStamer.AcroFields
-        Dim kvps As System.Collections.Hashtable
+        Dim kvps As IDictionary(Of String, AcroFields.Item)
         kvps = mAcroFields.Fields
         Dim acroFieldItem = mAcroFields.GetFieldItem(buttonName)
         acroFieldItem.widgets.Add(ja)

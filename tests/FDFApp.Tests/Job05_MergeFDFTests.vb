@@ -37,6 +37,18 @@ Public Class Job05_MergeFDFTests
     End Sub
 
     <Fact>
+    Public Sub PointsSubmitButtonsAtTheirActionsUrl()
+        Dim template = TestForms.SubmitFormFile("http://localhost/old")
+        Dim doc As New FDFDoc_Class()
+        doc.FDFSetValue("Name", "Ann", False, True)
+        doc.FDFSetSubmitFormAction("Send", FDFDoc_Class.FDFActionTrigger.FDFUp, "http://localhost/new")
+        Dim merged = doc.PDFMergeFDF2Buf(template)
+        Assert.Equal("http://localhost/new", TestForms.SubmitUrl(merged, "Send"))
+        Assert.Equal("Ann", TestForms.FieldValue(merged, "Name"))
+        Assert.False(doc.FDFHasErrors(), doc.FDFDocErrorsStr())
+    End Sub
+
+    <Fact>
     Public Sub EncryptsWithOpenAndOwnerPasswords()
         Dim template = TestForms.FormFile("Name")
         Dim doc As New FDFDoc_Class()

@@ -61,6 +61,33 @@ Friend Module TestForms
         Return If(node Is Nothing, Nothing, node.InnerText)
     End Function
 
+    ''' <summary>A page with a text field Name and a push button Send that submits to oldUrl.</summary>
+    Function SubmitFormFile(oldUrl As String) As String
+        Using ms As New MemoryStream()
+            Dim doc As New Document(PageSize.A4)
+            Dim writer = PdfWriter.GetInstance(doc, ms)
+            doc.Open()
+            doc.Add(New Paragraph("Submit form"))
+            writer.AddAnnotation(New TextField(writer, New Rectangle(100, 700, 300, 720), "Name").GetTextField())
+            Dim button = New PushbuttonField(writer, New Rectangle(100, 650, 200, 670), "Send").Field
+            button.Action = PdfAction.CreateSubmitForm(oldUrl, Nothing, 0)
+            writer.AddAnnotation(button)
+            doc.Close()
+            Dim path = TempPath(".pdf")
+            File.WriteAllBytes(path, ms.ToArray())
+            Return path
+        End Using
+    End Function
+
+    ''' <summary>The URL the first widget of a submit button posts to.</summary>
+    Function SubmitUrl(pdf As Byte(), buttonName As String) As String
+        Dim reader As New PdfReader(pdf)
+        Dim widget = reader.AcroFields.GetFieldItem(buttonName).GetWidget(0)
+        Dim target = PdfReader.GetPdfObject(widget.GetAsDict(PdfName.A).Get(PdfName.F))
+        If target.IsDictionary() Then target = CType(target, PdfDictionary).Get(PdfName.F)
+        Return target.ToString()
+    End Function
+
     Function TempPath(ext As String) As String
         Return Path.Combine(Path.GetTempPath(), "fdfapp_" & Guid.NewGuid().ToString("N") & ext)
     End Function
