@@ -719,75 +719,19 @@ namespace BRIROTOR
         #region Correction and Reinspection
         private void CorrectBtn_Click(object sender, RoutedEventArgs e)
         {
-            if (rxcxPopup != null)
-            {
-                rxcxPopup.Close();
-            }
-            List<Inspection> inspectionByPanTicket = new List<Inspection>();
-            try
-            {
-                inspectionByPanTicket = App.WCFClient.GetListOfInspectionsByPanTicket(PanTicketNum.Text, App.myGlobals.currentCompanyConfig.InspectionCompanyId, certType.ToLower(), App.myGlobals.session.ActiveSessionId);
-            }
-            catch
-            {
-                RadWindow.Alert(new DialogParameters
-                {
-                    Content = "Network connection was lost -- this Pan Ticket Number could not be corrected.",
-                    Owner = App.myGlobals.BRIROTORMainWindow,
-                    DialogStartupLocation = WindowStartupLocation.CenterOwner
-                });
-                return;
-            }
-            foreach (Inspection insp in inspectionByPanTicket)
-            {
-                if (insp.CertificateTypeServiceType == null)
-                {
-                    insp.CertificateTypeServiceType = App.myGlobals.certificateTypeList.Where(x => x.CertificateTypeServiceTypeId == insp.CertificateTypeServiceTypeId).FirstOrDefault();
-                }
-            }
-            Inspection inspToShow = null;
-            if (inspectionByPanTicket.Count > 1)
-            {
-                DuplicateGrid.ItemsSource = inspectionByPanTicket;
-                duplicatepopupOpen = true;
-                duplicatePopup = new RadWindow();
-                duplicatePopup.SizeChanged += GridHeightHackDPTN;
-                duplicatePopup.Height = 650;
-                duplicatePopup.Header = "Duplicate Pan Ticket Numbers";
-                RadDuplicatePopup.Visibility = Visibility.Visible;
-                duplicatePopup.Content = RadDuplicatePopup;
-                duplicatePopup.Owner = App.myGlobals.BRIROTORMainWindow;
-                duplicatePopup.WindowStartupLocation = WindowStartupLocation.CenterOwner;
-                duplicatePopup.Closed += duplicatePopup_Closed;
-                duplicatePopup.ShowDialog();
-                inspToShow = selectedInspectionFromDuplicates;
-            }
-            else
-            {
-                inspToShow = inspectionByPanTicket.FirstOrDefault();
-            }
-            if (inspToShow != null)
-            {
-                if (inspToShow.BoolPrinted == true)
-                {
-                    Certificate correction = new Certificate(inspToShow, "correct", mainWindow);
-                    mainWindow.DataEntryCert = correction;
-                    mainWindow.DataEntryPanel.IsEnabled = false;
-                    mainWindow.ContentFrame.Navigate(correction);
-                }
-                else
-                {
-                    RadWindow.Alert(new DialogParameters
-                    {
-                        Content = "This ticket has not been printed yet.",
-                        Owner = App.myGlobals.BRIROTORMainWindow,
-                        DialogStartupLocation = WindowStartupLocation.CenterOwner
-                    });
-                }
-            }
+            OpenPrintedTicket("correct", "corrected");
         }
 
         private void ReInspectBtn_Click(object sender, RoutedEventArgs e)
+        {
+            OpenPrintedTicket("reinspect", "reinspected");
+        }
+
+        /// <summary>
+        /// Opens a correction or reinspection of the printed inspection under the entered pan ticket,
+        /// letting the user pick one when the ticket is duplicated.
+        /// </summary>
+        private void OpenPrintedTicket(string copyMode, string verb)
         {
             if (rxcxPopup != null)
             {
@@ -802,7 +746,7 @@ namespace BRIROTOR
             {
                 RadWindow.Alert(new DialogParameters
                 {
-                    Content = "Network connection was lost -- this Pan Ticket Number could not be reinspected.",
+                    Content = "Network connection was lost -- this Pan Ticket Number could not be " + verb + ".",
                     Owner = App.myGlobals.BRIROTORMainWindow,
                     DialogStartupLocation = WindowStartupLocation.CenterOwner
                 });
@@ -840,10 +784,10 @@ namespace BRIROTOR
             {
                 if (inspToShow.BoolPrinted == true)
                 {
-                    Certificate reinspection = new Certificate(inspToShow, "reinspect", mainWindow);
-                    mainWindow.DataEntryCert = reinspection;
+                    Certificate copy = new Certificate(inspToShow, copyMode, mainWindow);
+                    mainWindow.DataEntryCert = copy;
                     mainWindow.DataEntryPanel.IsEnabled = false;
-                    mainWindow.ContentFrame.Navigate(reinspection);
+                    mainWindow.ContentFrame.Navigate(copy);
                 }
                 else
                 {
