@@ -119,7 +119,7 @@ Partial Public Class FDFDoc_Class
 
     '
     ' Writes dataset data to the response output stream using the format specified 
-    ' usually Format.Excel will be used for spreadsheets. Format.XML will create an XML file
+    ' usually ExportFormat.XLS will be used for spreadsheets. ExportFormat.XML will create an XML file
     Private Function ExportDataset(ByRef OutResponse As System.Web.HttpResponse, ByVal dsImport As DataSet, ByVal enFormat As ExportFormat, ByVal strColDelim As String, ByVal strRowDelim As String, ByVal strFileName As String) As Boolean
 
         '  Crate a dataGrid & Bind the dataset
