@@ -176,9 +176,9 @@ Partial Public Class FDFDoc_Class
                     'Reset the MemeoryStream 
                     If msPDF.CanSeek Then msPDF.Position = 0
 
-                    ' PDFData is set from the stream buffer before the file write, so it is
+                    ' PDFData is set from the written bytes before the file write, so it is
                     ' updated even if the write then fails.
-                    PDFData = msPDF.GetBuffer
+                    PDFData = GetUsedBytesOnly(msPDF)
 
                     'Write the file data
                     With fs
@@ -280,7 +280,7 @@ Partial Public Class FDFDoc_Class
                     'Reset the MemeoryStream 
                     If msPDF.CanSeek Then msPDF.Position = 0
 
-                    PDFData = msPDF.GetBuffer
+                    PDFData = GetUsedBytesOnly(msPDF)
 
                     'Write the file data
                     With fs
@@ -752,9 +752,9 @@ Partial Public Class FDFDoc_Class
 
     ''' <summary>
     ''' MemoryStream.GetBuffer returns the whole internal buffer, including unused capacity past
-    ''' Length. This scan walks back from the end to the last nonzero byte, and the result
-    ''' length equals that byte's index. For example, in a 256-byte buffer whose last nonzero
-    ''' byte sits at index 199, the result holds 199 bytes.
+    ''' Length. This scan walks back from the end to the last nonzero byte, and the result ends
+    ''' with that byte. For example, in a 256-byte buffer whose last nonzero byte sits at index
+    ''' 199, the result holds 200 bytes.
     ''' </summary>
     Private Function GetUsedBytesOnly(ByVal m As MemoryStream) As Byte()
         'Create a byte array to contain the data.

@@ -428,10 +428,10 @@ Partial Public Class FDFDoc_Class
                 ' written. FileMode.Create replaces any existing file.
                 Dim newPDFFileStream As FileStream = New FileStream(newPDFFile, FileMode.Create, FileAccess.ReadWrite, FileShare.None)
                 Try
-                    ' The stream is rewound before its buffer is taken, because the stamper leaves
-                    ' the position at the end.
+                    ' The stream is rewound before its bytes are taken, because the stamper leaves
+                    ' the position at the end. Only the written bytes are kept, not the whole buffer.
                     If tmpStreamPDF.CanSeek() Then tmpStreamPDF.Position = 0
-                    PDFData = tmpStreamPDF.GetBuffer
+                    PDFData = GetUsedBytesOnly(tmpStreamPDF)
                     With newPDFFileStream
                         .Write(PDFData, 0, PDFData.Length)
                     End With

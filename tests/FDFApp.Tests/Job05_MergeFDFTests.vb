@@ -33,7 +33,9 @@ Public Class Job05_MergeFDFTests
         doc.FDFSetValue("Name", "Ann", False, True)
         Assert.True(doc.PDFMergeFDF2File(path, path))
         doc.FDFClose()
-        Assert.Equal("Ann", TestForms.FieldValue(File.ReadAllBytes(path), "Name"))
+        Dim merged = File.ReadAllBytes(path)
+        Assert.Equal("Ann", TestForms.FieldValue(merged, "Name"))
+        Assert.EndsWith("%%EOF", System.Text.Encoding.ASCII.GetString(merged).TrimEnd())
     End Sub
 
     <Fact>
