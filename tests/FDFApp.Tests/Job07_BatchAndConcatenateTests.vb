@@ -51,7 +51,18 @@ Public Class Job07_BatchAndConcatenateTests
         Assert.Equal(2, reader.NumberOfPages)
         Assert.Equal("Ann", reader.AcroFields.GetField("Name"))
         Assert.Equal("Fargo", reader.AcroFields.GetField("City"))
+
+        ' The XDP variant fills XFA templates the same way.
+        Dim xfa1 As New FDFDoc_Class()
+        xfa1.FDFSetFile(TestForms.XfaFormFile())
+        Dim xdpDoc As New FDFDoc_Class()
+        xdpDoc.XDPAddForm("form1", "")
+        xdpDoc.XDPAddField("Name", "Bob", "form1")
+        Dim xdpMerged = xdpDoc.PDFMergeXDPConcatenateForms2Buf(New FDFDoc_Class() {xfa1, page2})
+        Assert.True(xdpMerged IsNot Nothing, xdpDoc.FDFDocErrorsStr())
+        Assert.Equal(2, New PdfReader(xdpMerged).NumberOfPages)
         Assert.False(doc.FDFHasErrors(), doc.FDFDocErrorsStr())
+        Assert.False(xdpDoc.FDFHasErrors(), xdpDoc.FDFDocErrorsStr())
     End Sub
 
 End Class
