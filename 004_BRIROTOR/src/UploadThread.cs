@@ -412,10 +412,8 @@ namespace BRIROTOR
 
                                     //After foreach runs we must update the inspection's invoice tab
                                     inspection.Invoices = null;
-                                    // Invoices is set to null on the line above, so this Add
-                                    // dereferences null and throws; nothing in this branch catches
-                                    // it, so the exception escapes SaveData and ends
-                                    // UploadThreadMain, and tryingToSave stays true.
+                                    // The Invoices getter makes a new empty collection once it is
+                                    // null, so this leaves the new invoice as the only one.
                                     inspection.Invoices.Add(runFeeCalc.invoice);
 
                                     foreach (InvoiceLineItem tempLineItem in runFeeCalc.lineItemList)
