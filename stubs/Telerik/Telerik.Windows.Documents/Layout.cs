@@ -10,29 +10,16 @@ namespace Telerik.Windows.Documents.Layout
     {
         Left,
         Center,
-        Right,
-        Justify
+        Right
     }
 
     public struct PointF
     {
         public static readonly PointF Empty = new PointF();
-
-        public PointF(float x, float y)
-            : this()
-        {
-            X = x;
-            Y = y;
-        }
-
-        public float X { get; private set; }
-        public float Y { get; private set; }
     }
 
     public struct SizeF
     {
-        public static readonly SizeF Empty = new SizeF();
-
         public SizeF(float width, float height)
             : this()
         {
@@ -55,19 +42,10 @@ namespace Telerik.Windows.Documents.Layout
 
         public PointF Location { get; private set; }
         public SizeF Size { get; private set; }
-        public float X { get { return Location.X; } }
-        public float Y { get { return Location.Y; } }
-        public float Width { get { return Size.Width; } }
-        public float Height { get { return Size.Height; } }
     }
 
     public struct Padding
     {
-        public Padding(int all)
-            : this(all, all, all, all)
-        {
-        }
-
         public Padding(int left, int top, int right, int bottom)
             : this()
         {

@@ -13,15 +13,12 @@ namespace Telerik.Windows.Documents.Model
 {
     public enum DocumentLayoutMode
     {
-        Flow,
         Paged
     }
 
     public enum FieldDisplayMode
     {
-        Code,
-        Result,
-        DisplayName
+        Result
     }
 
     public enum BorderStyle
@@ -29,7 +26,6 @@ namespace Telerik.Windows.Documents.Model
         None,
         Single,
         Dotted,
-        Dashed,
         Double
     }
 
@@ -63,11 +59,6 @@ namespace Telerik.Windows.Documents.Model
             get { return Count > 0 ? this[0] : null; }
         }
 
-        public T Last
-        {
-            get { return Count > 0 ? this[Count - 1] : null; }
-        }
-
         protected override void InsertItem(int index, T item)
         {
             item.Parent = owner;
@@ -87,24 +78,20 @@ namespace Telerik.Windows.Documents.Model
         public static readonly SizeF MAX_DOCUMENT_SIZE = new SizeF(float.PositiveInfinity, float.PositiveInfinity);
 
         /// <summary>A US Letter page in device-independent pixels (1/96 inch).</summary>
-        public static readonly SizeF DefaultPageSize = new SizeF(816, 1056);
+        internal static readonly SizeF PageSize = new SizeF(816, 1056);
 
         public RadDocument()
         {
             Sections = new DocumentElementCollection<Section>(this);
             SectionDefaultPageMargin = new Padding(96, 96, 96, 96);
-            SectionDefaultPageSize = DefaultPageSize;
             CaretPosition = new DocumentPosition(this);
             DocumentLayoutBox = new DocumentLayoutBox(this);
         }
 
         public DocumentElementCollection<Section> Sections { get; private set; }
         public Padding SectionDefaultPageMargin { get; set; }
-        public SizeF SectionDefaultPageSize { get; set; }
         public DocumentLayoutMode LayoutMode { get; set; }
         public SizeF DesiredSize { get; private set; }
-        public bool IsMeasured { get; private set; }
-        public bool IsArrangeValid { get; private set; }
         public DocumentPosition CaretPosition { get; private set; }
         public DocumentLayoutBox DocumentLayoutBox { get; private set; }
 
@@ -113,15 +100,14 @@ namespace Telerik.Windows.Documents.Model
 
         public void Measure(SizeF availableSize)
         {
-            float width = float.IsInfinity(availableSize.Width) ? SectionDefaultPageSize.Width : Math.Min(availableSize.Width, SectionDefaultPageSize.Width);
-            float height = float.IsInfinity(availableSize.Height) ? SectionDefaultPageSize.Height : Math.Min(availableSize.Height, SectionDefaultPageSize.Height);
+            float width = float.IsInfinity(availableSize.Width) ? PageSize.Width : Math.Min(availableSize.Width, PageSize.Width);
+            float height = float.IsInfinity(availableSize.Height) ? PageSize.Height : Math.Min(availableSize.Height, PageSize.Height);
             DesiredSize = new SizeF(width, height);
-            IsMeasured = true;
         }
 
+        /// <summary>Each page is laid out as it is written, so there is nothing to arrange beforehand.</summary>
         public void Arrange(RectangleF finalRect)
         {
-            IsArrangeValid = IsMeasured;
         }
 
         public void MeasureAndArrangeInDefaultSize()
@@ -140,7 +126,7 @@ namespace Telerik.Windows.Documents.Model
             {
                 if (Sections.Count == 0) Sections.Add(new Section());
                 paragraph = new Paragraph();
-                Sections.Last.Blocks.Add(paragraph);
+                Sections[Sections.Count - 1].Blocks.Add(paragraph);
             }
             int index = at != null ? paragraph.Inlines.IndexOf(at) + 1 : paragraph.Inlines.Count;
             paragraph.Inlines.Insert(index, start);
@@ -206,7 +192,6 @@ namespace Telerik.Windows.Documents.Model
         public DocumentElementCollection<Block> Blocks { get; private set; }
         public Headers Headers { get; private set; }
         public Footers Footers { get; private set; }
-        public Padding? PageMargin { get; set; }
     }
 
     public abstract class HeaderFooterBase
@@ -225,15 +210,11 @@ namespace Telerik.Windows.Documents.Model
     public class Headers
     {
         public Header Default { get; set; }
-        public Header First { get; set; }
-        public Header Even { get; set; }
     }
 
     public class Footers
     {
         public Footer Default { get; set; }
-        public Footer First { get; set; }
-        public Footer Even { get; set; }
     }
 
     public abstract class Block : DocumentElement
@@ -268,9 +249,7 @@ namespace Telerik.Windows.Documents.Model
         public double FontSize { get; set; }
         public double SpacingBefore { get; set; }
         public double SpacingAfter { get; set; }
-        public double LeftIndent { get; set; }
         public double RightIndent { get; set; }
-        public double FirstLineIndent { get; set; }
     }
 
     public abstract class Inline : DocumentElement
@@ -316,8 +295,6 @@ namespace Telerik.Windows.Documents.Model
         public string Text { get; set; }
         public double? FontSize { get; set; }
         public FontWeight FontWeight { get; set; }
-        public System.Windows.FontStyle FontStyle { get; set; }
-        public Color ForeColor { get; set; }
 
         internal override string DisplayText
         {
@@ -351,7 +328,7 @@ namespace Telerik.Windows.Documents.Model
         internal void UpdateResult()
         {
             if (Field.Document == null) Field.Document = Document;
-            shown = DisplayMode == FieldDisplayMode.Result ? Field.GetResult().ToString() : "{" + Field.FieldTypeName + "}";
+            shown = Field.GetResult().ToString();
         }
 
         internal override string DisplayText
@@ -414,12 +391,6 @@ namespace Telerik.Windows.Documents.Model
         {
             factories[fieldTypeName] = factory;
         }
-
-        public static CodeBasedField CreateField(string fieldTypeName)
-        {
-            Func<CodeBasedField> factory;
-            return factories.TryGetValue(fieldTypeName, out factory) ? factory() : null;
-        }
     }
 
     public class Table : Block
@@ -432,7 +403,6 @@ namespace Telerik.Windows.Documents.Model
 
         public DocumentElementCollection<TableRow> Rows { get; private set; }
         public Padding CellPadding { get; set; }
-        public TableWidthUnit PreferredWidth { get; set; }
     }
 
     public class TableRow : DocumentElement
@@ -450,41 +420,25 @@ namespace Telerik.Windows.Documents.Model
         public TableCell()
         {
             Blocks = new DocumentElementCollection<Block>(this);
-            Borders = new TableCellBorders();
+            Borders = new TableCellBorders(0, 0, 0, 0, BorderStyle.None);
             ColumnSpan = 1;
-            RowSpan = 1;
         }
 
         public DocumentElementCollection<Block> Blocks { get; private set; }
         public TableWidthUnit PreferredWidth { get; set; }
         public TableCellBorders Borders { get; set; }
         public int ColumnSpan { get; set; }
-        public int RowSpan { get; set; }
-        public Color Background { get; set; }
         public RadTextAlignment? TextAlignment { get; set; }
     }
 
-    public enum TableWidthUnitType
-    {
-        Auto,
-        Fixed,
-        Percent
-    }
-
+    /// <summary>A fixed width in device-independent pixels.</summary>
     public class TableWidthUnit
     {
         public TableWidthUnit(float value)
-            : this(TableWidthUnitType.Fixed, value)
         {
-        }
-
-        public TableWidthUnit(TableWidthUnitType type, float value)
-        {
-            Type = type;
             Value = value;
         }
 
-        public TableWidthUnitType Type { get; private set; }
         public float Value { get; private set; }
     }
 
@@ -505,11 +459,6 @@ namespace Telerik.Windows.Documents.Model
     /// <summary>A cell's four borders; All is the border they share (the left one when they differ).</summary>
     public class TableCellBorders
     {
-        public TableCellBorders()
-            : this(0, 0, 0, 0, BorderStyle.None)
-        {
-        }
-
         public TableCellBorders(float left, float top, float right, float bottom, BorderStyle style)
             : this(left, top, right, bottom, style, System.Windows.Media.Colors.Black)
         {

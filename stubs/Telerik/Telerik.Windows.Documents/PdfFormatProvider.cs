@@ -9,27 +9,6 @@ using iTextSharp.text.pdf;
 using Telerik.Windows.Documents.Layout;
 using Model = Telerik.Windows.Documents.Model;
 
-namespace Telerik.Windows.Documents.FormatProviders
-{
-    public abstract class DocumentFormatProviderBase
-    {
-        public abstract string Name { get; }
-        public abstract System.Collections.Generic.IEnumerable<string> SupportedExtensions { get; }
-        public virtual bool CanExport { get { return true; } }
-        public virtual bool CanImport { get { return false; } }
-        public abstract void Export(Model.RadDocument document, Stream output);
-
-        public virtual byte[] Export(Model.RadDocument document)
-        {
-            using (var stream = new MemoryStream())
-            {
-                Export(document, stream);
-                return stream.ToArray();
-            }
-        }
-    }
-}
-
 namespace Telerik.Windows.Documents.FormatProviders.Pdf
 {
     /// <summary>
@@ -37,24 +16,14 @@ namespace Telerik.Windows.Documents.FormatProviders.Pdf
     /// default header and footer on every page and page-dependent fields worked out per page.
     /// Sizes are in device-independent pixels (1/96 inch) and become points (1/72 inch).
     /// </summary>
-    public class PdfFormatProvider : DocumentFormatProviderBase
+    public class PdfFormatProvider
     {
         private const float PointsPerPixel = 72f / 96f;
 
-        public override string Name
-        {
-            get { return "PdfFormatProvider"; }
-        }
-
-        public override System.Collections.Generic.IEnumerable<string> SupportedExtensions
-        {
-            get { return new[] { ".pdf" }; }
-        }
-
-        public override void Export(Model.RadDocument document, Stream output)
+        public void Export(Model.RadDocument document, Stream output)
         {
             Padding margin = document.SectionDefaultPageMargin;
-            var pageSize = new iTextSharp.text.Rectangle(document.SectionDefaultPageSize.Width * PointsPerPixel, document.SectionDefaultPageSize.Height * PointsPerPixel);
+            var pageSize = new iTextSharp.text.Rectangle(Model.RadDocument.PageSize.Width * PointsPerPixel, Model.RadDocument.PageSize.Height * PointsPerPixel);
             Model.Section first = document.Sections.First;
             Model.Header header = first != null ? first.Headers.Default : null;
             Model.Footer footer = first != null ? first.Footers.Default : null;
@@ -124,9 +93,7 @@ namespace Telerik.Windows.Documents.FormatProviders.Pdf
                 Alignment = Align(paragraph.TextAlignment),
                 SpacingBefore = (float)paragraph.SpacingBefore * PointsPerPixel,
                 SpacingAfter = (float)paragraph.SpacingAfter * PointsPerPixel,
-                IndentationLeft = (float)paragraph.LeftIndent * PointsPerPixel,
-                IndentationRight = (float)paragraph.RightIndent * PointsPerPixel,
-                FirstLineIndent = (float)paragraph.FirstLineIndent * PointsPerPixel
+                IndentationRight = (float)paragraph.RightIndent * PointsPerPixel
             };
             float leading = 0;
             foreach (Model.Inline inline in paragraph.Inlines)
@@ -212,7 +179,6 @@ namespace Telerik.Windows.Documents.FormatProviders.Pdf
             {
                 case RadTextAlignment.Center: return Element.ALIGN_CENTER;
                 case RadTextAlignment.Right: return Element.ALIGN_RIGHT;
-                case RadTextAlignment.Justify: return Element.ALIGN_JUSTIFIED;
                 default: return Element.ALIGN_LEFT;
             }
         }
