@@ -1,6 +1,5 @@
 // Stand-in for Telerik.Windows.Controls.GridView (Telerik UI for WPF): grid columns, their widths and cell positions.
 using System;
-using System.Collections.ObjectModel;
 using System.ComponentModel;
 using System.Globalization;
 using System.Reflection;
@@ -24,11 +23,6 @@ namespace Telerik.Windows.Controls
         {
         }
 
-        public GridViewLength(double value, GridViewLengthUnitType type)
-            : this(new DataGridLength(value, (DataGridLengthUnitType)type))
-        {
-        }
-
         internal GridViewLength(DataGridLength length)
             : this()
         {
@@ -37,24 +31,11 @@ namespace Telerik.Windows.Controls
 
         internal DataGridLength Length { get; private set; }
 
-        public double Value
-        {
-            get { return Length.Value; }
-        }
 
         public static GridViewLength Auto
         {
             get { return new GridViewLength(DataGridLength.Auto); }
         }
-    }
-
-    public enum GridViewLengthUnitType
-    {
-        Auto = 0,
-        Pixel = 1,
-        SizeToCells = 2,
-        SizeToHeader = 3,
-        Star = 4
     }
 
     public class GridViewLengthConverter : TypeConverter
@@ -88,8 +69,6 @@ namespace Telerik.Windows.Controls
         }
 
         internal GridViewCellColumn DataColumn { get; private set; }
-
-        public GridViewDataControl DataControl { get; internal set; }
 
         public object Header
         {
@@ -128,12 +107,6 @@ namespace Telerik.Windows.Controls
             }
         }
 
-        public bool IsSortable
-        {
-            get { return DataColumn.CanUserSort; }
-            set { DataColumn.CanUserSort = value; }
-        }
-
         public int DisplayIndex
         {
             get { return DataColumn.OwnerGrid != null ? DataColumn.DisplayIndex : displayIndex; }
@@ -158,16 +131,14 @@ namespace Telerik.Windows.Controls
         }
 
         public DataTemplate CellTemplate { get; set; }
-        public DataTemplate CellEditTemplate { get; set; }
         public TextAlignment TextAlignment { get; set; }
         public TextAlignment HeaderTextAlignment { get; set; }
 
         /// <summary>The element a cell of this column shows for the item.</summary>
         internal virtual FrameworkElement CreateCellElement(object dataItem, bool editing)
         {
-            DataTemplate template = editing && CellEditTemplate != null ? CellEditTemplate : CellTemplate;
-            if (template == null) return new TextBlock();
-            return template.LoadContent() as FrameworkElement ?? new ContentPresenter { Content = dataItem, ContentTemplate = template };
+            if (CellTemplate == null) return new TextBlock();
+            return CellTemplate.LoadContent() as FrameworkElement ?? new ContentPresenter { Content = dataItem, ContentTemplate = CellTemplate };
         }
 
         internal virtual void CommitEdit(FrameworkElement editingElement)
@@ -249,21 +220,6 @@ namespace Telerik.Windows.Controls
 
     public class GridViewDataColumn : GridViewBoundColumnBase
     {
-    }
-
-    public class GridViewColumnCollection : ObservableCollection<GridViewColumn>
-    {
-        public GridViewColumn this[string uniqueName]
-        {
-            get
-            {
-                foreach (GridViewColumn column in this)
-                {
-                    if (column.UniqueName == uniqueName) return column;
-                }
-                return null;
-            }
-        }
     }
 
     public class GridViewCellInfo

@@ -2,6 +2,7 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
+using System.Collections.ObjectModel;
 using System.Collections.Specialized;
 using System.Linq;
 using System.Reflection;
@@ -16,19 +17,8 @@ using Telerik.Windows.Data;
 
 namespace Telerik.Windows.Controls
 {
-    public enum GridViewEditAction
-    {
-        Cancel,
-        Commit
-    }
-
     public class GridViewCellEditEndedEventArgs : RadRoutedEventArgs
     {
-        public GridViewCell Cell { get; internal set; }
-        public GridViewEditAction EditAction { get; internal set; }
-        public FrameworkElement EditingElement { get; internal set; }
-        public object NewData { get; internal set; }
-        public object OldData { get; internal set; }
     }
 
     public class RadGridView : GridViewDataControl
@@ -56,7 +46,7 @@ namespace Telerik.Windows.Controls.GridView
         public GridViewDataControl()
         {
             Items = new DataItemCollection();
-            Columns = new GridViewColumnCollection();
+            Columns = new ObservableCollection<GridViewColumn>();
             Columns.CollectionChanged += ColumnsChanged;
             AutoGenerateColumns = true;
             ShowColumnHeaders = true;
@@ -77,12 +67,12 @@ namespace Telerik.Windows.Controls.GridView
             AddLogicalChild(grid);
         }
 
-        public event SelectionChangedEventHandler SelectionChanged;
+
         public event EventHandler<GridViewCellEditEndedEventArgs> CellEditEnded;
         public event EventHandler<EventArgs> DataLoaded;
 
         public DataItemCollection Items { get; private set; }
-        public GridViewColumnCollection Columns { get; private set; }
+        public ObservableCollection<GridViewColumn> Columns { get; private set; }
 
         public GroupDescriptorCollection GroupDescriptors
         {
@@ -146,7 +136,7 @@ namespace Telerik.Windows.Controls.GridView
         public bool ShowColumnFooters { get; set; }
         public bool ShowColumnSortIndexes { get; set; }
 
-        public IKeyboardCommandProvider KeyboardCommandProvider { get; set; }
+        public DefaultKeyboardCommandProvider KeyboardCommandProvider { get; set; }
 
         public ItemContainerGenerator ItemContainerGenerator
         {
@@ -211,24 +201,9 @@ namespace Telerik.Windows.Controls.GridView
             grid.SelectAll();
         }
 
-        public void UnselectAll()
-        {
-            grid.UnselectAll();
-        }
-
         public bool BeginEdit()
         {
             return grid.BeginEdit();
-        }
-
-        public bool CommitEdit()
-        {
-            return grid.CommitEdit();
-        }
-
-        public bool CancelEdit()
-        {
-            return grid.CancelEdit();
         }
 
         /// <summary>Focus given to the grid goes on to its rows and cells.</summary>
@@ -281,7 +256,6 @@ namespace Telerik.Windows.Controls.GridView
             grid.Columns.Clear();
             foreach (GridViewColumn column in Columns)
             {
-                column.DataControl = this;
                 grid.Columns.Add(column.DataColumn);
             }
         }
@@ -306,31 +280,14 @@ namespace Telerik.Windows.Controls.GridView
                 SelectedItem = grid.SelectedItem;
                 syncingSelection = false;
             }
-            if (SelectionChanged != null) SelectionChanged(this, new SelectionChangedEventArgs(System.Windows.Controls.Primitives.Selector.SelectionChangedEvent, e.RemovedItems, e.AddedItems) { Source = this });
         }
 
         private void InnerCellEditEnding(object sender, DataGridCellEditEndingEventArgs e)
         {
-            var column = e.Column as GridViewCellColumn;
-            var cell = e.EditingElement as GridViewCell;
-            var bound = column != null ? column.Owner as GridViewBoundColumnBase : null;
-            object oldData = bound != null ? bound.GetValueForItem(e.Row.Item) : null;
-            object item = e.Row.Item;
-            var action = e.EditAction == DataGridEditAction.Commit ? GridViewEditAction.Commit : GridViewEditAction.Cancel;
             // The value is written to the item after this event; CellEditEnded tells of the edit once it is.
             Dispatcher.BeginInvoke(DispatcherPriority.Background, new Action(() =>
             {
-                if (CellEditEnded == null) return;
-                var row = grid.ItemContainerGenerator.ContainerFromItem(item) as GridViewRow;
-                var shown = row != null && column != null ? row.Cells.FirstOrDefault(c => c.Column == column.Owner) : cell;
-                CellEditEnded(this, new GridViewCellEditEndedEventArgs
-                {
-                    Cell = shown ?? cell,
-                    EditAction = action,
-                    EditingElement = cell != null ? cell.Content as FrameworkElement : null,
-                    OldData = oldData,
-                    NewData = bound != null ? bound.GetValueForItem(item) : null
-                });
+                if (CellEditEnded != null) CellEditEnded(this, new GridViewCellEditEndedEventArgs());
             }));
         }
 
@@ -383,7 +340,7 @@ namespace Telerik.Windows.Controls.GridView
 
             protected override void OnKeyDown(KeyEventArgs e)
             {
-                IKeyboardCommandProvider provider = owner.KeyboardCommandProvider;
+                DefaultKeyboardCommandProvider provider = owner.KeyboardCommandProvider;
                 if (provider != null)
                 {
                     bool byDefault = new DefaultKeyboardCommandProvider(owner).ProvideCommandsForKey(e.Key).Any();

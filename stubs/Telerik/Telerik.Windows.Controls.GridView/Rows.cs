@@ -14,16 +14,8 @@ namespace Telerik.Windows.Controls
 
 namespace Telerik.Windows.Controls.GridView
 {
-    public class GridViewRowItem : RadRowItem
-    {
-        public GridViewDataControl GridViewDataControl
-        {
-            get { return this.ParentOfType<GridViewDataControl>(); }
-        }
-    }
-
     /// <summary>A grid row; its Cells are the GridViewCells its columns made for its item.</summary>
-    public class GridViewRow : GridViewRowItem
+    public class GridViewRow : RadRowItem
     {
         public IList<GridViewCell> Cells
         {
@@ -38,21 +30,13 @@ namespace Telerik.Windows.Controls.GridView
     }
 
     /// <summary>The row a grid shows for adding an item; this grid adds items from code only, so it shows none.</summary>
-    public class GridViewNewRow : GridViewRowItem
-    {
-    }
-
-    public class GridViewCellBase : ContentControl
+    public class GridViewNewRow : RadRowItem
     {
     }
 
     /// <summary>A grid cell: holds the element its column made (the CellTemplate's content or the value's text).</summary>
-    public class GridViewCell : GridViewCellBase
+    public class GridViewCell : ContentControl
     {
-        public GridViewCell()
-        {
-        }
-
         internal GridViewCell(GridViewColumn column, FrameworkElement element)
         {
             Column = column;
@@ -80,82 +64,37 @@ namespace Telerik.Windows.Controls.GridView
             return grid != null && grid.CommitEdit(DataGridEditingUnit.Cell, true);
         }
 
-        public GridViewRow ParentRow
-        {
-            get { return this.ParentOfType<GridViewRow>(); }
-        }
 
-        public object Value
-        {
-            get
-            {
-                var bound = Column as GridViewBoundColumnBase;
-                return bound != null && ParentRow != null ? bound.GetValueForItem(ParentRow.Item) : null;
-            }
-        }
-    }
-
-    public interface IKeyboardCommandProvider
-    {
-        IEnumerable<ICommand> ProvideCommandsForKey(Key key);
-    }
-
-    public static class RadGridViewCommands
-    {
-        public static readonly RoutedUICommand MoveNext = new RoutedUICommand("MoveNext", "MoveNext", typeof(RadGridViewCommands));
-        public static readonly RoutedUICommand MovePrevious = new RoutedUICommand("MovePrevious", "MovePrevious", typeof(RadGridViewCommands));
-        public static readonly RoutedUICommand MoveUp = new RoutedUICommand("MoveUp", "MoveUp", typeof(RadGridViewCommands));
-        public static readonly RoutedUICommand MoveDown = new RoutedUICommand("MoveDown", "MoveDown", typeof(RadGridViewCommands));
-        public static readonly RoutedUICommand MoveLeft = new RoutedUICommand("MoveLeft", "MoveLeft", typeof(RadGridViewCommands));
-        public static readonly RoutedUICommand MoveRight = new RoutedUICommand("MoveRight", "MoveRight", typeof(RadGridViewCommands));
-        public static readonly RoutedUICommand BeginEdit = new RoutedUICommand("BeginEdit", "BeginEdit", typeof(RadGridViewCommands));
-        public static readonly RoutedUICommand CommitEdit = new RoutedUICommand("CommitEdit", "CommitEdit", typeof(RadGridViewCommands));
-        public static readonly RoutedUICommand CancelRowEdit = new RoutedUICommand("CancelRowEdit", "CancelRowEdit", typeof(RadGridViewCommands));
     }
 
     /// <summary>
-    /// Tells which commands a key runs in the grid. The grid does its own handling of a key only
-    /// while its provider gives commands for it; a key given none is left to the grid's owner.
+    /// Tells which commands the grid runs for Tab (move to the next or previous cell) and Return
+    /// (commit the edit, move down); the hosted DataGrid handles the other keys. A key the grid's
+    /// provider gives no commands for, though this one does, is left to the grid's owner.
     /// </summary>
-    public class DefaultKeyboardCommandProvider : IKeyboardCommandProvider
+    public class DefaultKeyboardCommandProvider
     {
+        private static readonly RoutedUICommand MoveNext = new RoutedUICommand("MoveNext", "MoveNext", typeof(DefaultKeyboardCommandProvider));
+        private static readonly RoutedUICommand MovePrevious = new RoutedUICommand("MovePrevious", "MovePrevious", typeof(DefaultKeyboardCommandProvider));
+        private static readonly RoutedUICommand CommitEdit = new RoutedUICommand("CommitEdit", "CommitEdit", typeof(DefaultKeyboardCommandProvider));
+        private static readonly RoutedUICommand MoveDown = new RoutedUICommand("MoveDown", "MoveDown", typeof(DefaultKeyboardCommandProvider));
+
+        /// <summary>The commands do not depend on the grid, so it is not kept.</summary>
         public DefaultKeyboardCommandProvider(GridViewDataControl grid)
         {
-            Grid = grid;
         }
-
-        protected GridViewDataControl Grid { get; private set; }
 
         public virtual IEnumerable<ICommand> ProvideCommandsForKey(Key key)
         {
             var commands = new List<ICommand>();
-            switch (key)
+            if (key == Key.Tab)
             {
-                case Key.Tab:
-                    commands.Add(Keyboard.Modifiers == ModifierKeys.Shift ? RadGridViewCommands.MovePrevious : RadGridViewCommands.MoveNext);
-                    break;
-                case Key.Return:
-                    commands.Add(RadGridViewCommands.CommitEdit);
-                    commands.Add(RadGridViewCommands.MoveDown);
-                    break;
-                case Key.Up:
-                    commands.Add(RadGridViewCommands.MoveUp);
-                    break;
-                case Key.Down:
-                    commands.Add(RadGridViewCommands.MoveDown);
-                    break;
-                case Key.Left:
-                    commands.Add(RadGridViewCommands.MoveLeft);
-                    break;
-                case Key.Right:
-                    commands.Add(RadGridViewCommands.MoveRight);
-                    break;
-                case Key.F2:
-                    commands.Add(RadGridViewCommands.BeginEdit);
-                    break;
-                case Key.Escape:
-                    commands.Add(RadGridViewCommands.CancelRowEdit);
-                    break;
+                commands.Add(Keyboard.Modifiers == ModifierKeys.Shift ? MovePrevious : MoveNext);
+            }
+            else if (key == Key.Return)
+            {
+                commands.Add(CommitEdit);
+                commands.Add(MoveDown);
             }
             return commands;
         }
