@@ -74,7 +74,7 @@ namespace Telerik.Windows.Controls.GridView
         public DataItemCollection Items { get; private set; }
         public ObservableCollection<GridViewColumn> Columns { get; private set; }
 
-        public GroupDescriptorCollection GroupDescriptors
+        public ObservableCollection<GroupDescriptorBase> GroupDescriptors
         {
             get { return Items.GroupDescriptors; }
         }

@@ -11,7 +11,7 @@ namespace Telerik.Windows.Data
 {
     /// <summary>
     /// The items a grid shows: its source (or the items added to it), cut into pages of PageSize
-    /// (0 = one page) and, while GroupDescriptors hold any, grouped by their members.
+    /// (0 = one page) and, while GroupDescriptors hold any, grouped by the keys they give.
     /// </summary>
     public class DataItemCollection : IList, INotifyCollectionChanged, INotifyPropertyChanged
     {
@@ -23,17 +23,16 @@ namespace Telerik.Windows.Data
 
         public DataItemCollection()
         {
-            GroupDescriptors = new GroupDescriptorCollection();
+            GroupDescriptors = new ObservableCollection<GroupDescriptorBase>();
             GroupDescriptors.CollectionChanged += (s, e) => Refresh();
         }
 
         public event NotifyCollectionChangedEventHandler CollectionChanged;
         public event PropertyChangedEventHandler PropertyChanged;
-        public event EventHandler PageChanged;
 
-        public GroupDescriptorCollection GroupDescriptors { get; private set; }
+        public ObservableCollection<GroupDescriptorBase> GroupDescriptors { get; private set; }
 
-        public IEnumerable SourceCollection
+        private IEnumerable SourceCollection
         {
             get { return source ?? ownItems; }
         }
@@ -80,11 +79,6 @@ namespace Telerik.Windows.Data
             get { return All().Count; }
         }
 
-        public int ItemCount
-        {
-            get { return page.Count; }
-        }
-
         public int PageCount
         {
             get
@@ -100,7 +94,6 @@ namespace Telerik.Windows.Data
             if (index < 0 || (index >= PageCount && index != 0)) return false;
             pageIndex = index;
             Refresh();
-            if (PageChanged != null) PageChanged(this, EventArgs.Empty);
             return true;
         }
 
@@ -126,7 +119,7 @@ namespace Telerik.Windows.Data
             GroupDescriptorBase descriptor = GroupDescriptors[level];
             var groups = items.GroupBy(i => descriptor != null ? descriptor.GetKey(i) : null).ToList();
             var result = new List<QueryableCollectionViewGroup>();
-            foreach (var g in descriptor != null && descriptor.SortDirection == ListSortDirection.Descending ? groups.OrderByDescending(g => g.Key) : groups.OrderBy(g => g.Key))
+            foreach (var g in groups.OrderBy(g => g.Key))
             {
                 var group = new QueryableCollectionViewGroup(g.Key, g.ToList(), parent);
                 if (level + 1 < GroupDescriptors.Count)

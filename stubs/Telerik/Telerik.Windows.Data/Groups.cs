@@ -1,22 +1,14 @@
 // Stand-in for Telerik.Windows.Data (Telerik UI for WPF): groups and group descriptors.
-using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
-using System.ComponentModel;
 using System.Linq;
-using System.Reflection;
 
 namespace Telerik.Windows.Data
 {
     public interface IGroup
     {
-        object Key { get; }
         IGroup ParentGroup { get; }
-        bool HasSubgroups { get; }
-        ReadOnlyCollection<IGroup> Subgroups { get; }
-        IList Items { get; }
-        int ItemCount { get; }
     }
 
     public class QueryableCollectionViewGroup : IGroup
@@ -28,7 +20,7 @@ namespace Telerik.Windows.Data
             Key = key;
             Items = items;
             ParentGroup = parent;
-            AggregateResults = new AggregateResultCollection();
+            AggregateResults = new ReadOnlyCollection<AggregateResult>(new AggregateResult[0]);
         }
 
         public object Key { get; private set; }
@@ -37,7 +29,7 @@ namespace Telerik.Windows.Data
         public int ItemCount { get { return Items.Count; } }
         public bool HasSubgroups { get { return subgroups.Count > 0; } }
         public ReadOnlyCollection<IGroup> Subgroups { get { return subgroups; } }
-        public AggregateResultCollection AggregateResults { get; private set; }
+        public ReadOnlyCollection<AggregateResult> AggregateResults { get; private set; }
 
         internal void SetSubgroups(IEnumerable<QueryableCollectionViewGroup> groups)
         {
@@ -45,55 +37,22 @@ namespace Telerik.Windows.Data
         }
     }
 
+    /// <summary>
+    /// A group's aggregate value. Aggregates come from the aggregate functions of the grid's columns;
+    /// this grid's columns have none, so a group's AggregateResults is always empty.
+    /// </summary>
     public class AggregateResult
     {
-        public AggregateResult(object value, string caption, string formatString)
+        private AggregateResult()
         {
-            Value = value;
-            Caption = caption;
-            FormatString = formatString;
         }
 
-        public object Value { get; private set; }
-        public string Caption { get; private set; }
-        public string FormatString { get; private set; }
-
-        public object FormattedValue
-        {
-            get { return string.IsNullOrEmpty(FormatString) ? Value : string.Format(FormatString, Value); }
-        }
+        public object FormattedValue { get; private set; }
     }
 
-    public class AggregateResultCollection : Collection<AggregateResult>
-    {
-    }
-
+    /// <summary>Tells the key an item is grouped under.</summary>
     public abstract class GroupDescriptorBase
     {
-        public ListSortDirection? SortDirection { get; set; }
         public abstract object GetKey(object item);
-    }
-
-    /// <summary>Groups items by the value of a (dotted) property path.</summary>
-    public class GroupDescriptor : GroupDescriptorBase
-    {
-        public string Member { get; set; }
-
-        public override object GetKey(object item)
-        {
-            object value = item;
-            if (string.IsNullOrEmpty(Member)) return value;
-            foreach (string part in Member.Split('.'))
-            {
-                if (value == null) return null;
-                PropertyInfo property = value.GetType().GetProperty(part);
-                value = property != null ? property.GetValue(value, null) : null;
-            }
-            return value;
-        }
-    }
-
-    public class GroupDescriptorCollection : ObservableCollection<GroupDescriptorBase>
-    {
     }
 }
