@@ -2,22 +2,23 @@ Imports FDFType = FDFApp.FDFDoc_Class.FDFType
 
 Public Class Job04_SaveTests
 
-    Private Shared Function Doc() As FDFDoc_Class
-        Dim d As New FDFDoc_Class()
-        d.FDFSetValue("Name", "Ann", False, True)
-        d.FDFSetValue("City", "Fargo", False, True)
-        Return d
-    End Function
+    Private Const PathValue = "C:\x (y) 'z'" & vbCrLf & "b"
 
     <Fact>
     Public Sub SavesEachFormatToStringBytesStreamAndFileAndTellsItsType()
-        Dim d = Doc()
+        Dim d As New FDFDoc_Class()
+        d.FDFSetValue("Name", "Ann", False, True)
+        d.FDFSetValue("City", "Fargo", False, True)
+        d.FDFSetValue("Path", PathValue, False, True)
         Dim fdf = d.FDFSavetoStr(FDFType.FDF, False)
         Dim xfdf = d.FDFSavetoStr(FDFType.XFDF)
         Dim xml = d.FDFSavetoStr(FDFType.XML)
         Dim xdp = d.FDFSavetoStr(FDFType.XDP)
 
         Assert.Contains("<< /T (City) /V (Fargo)", fdf)
+        ' FDF escapes backslashes, parentheses, quotes and line breaks; reading gives the plain text.
+        Assert.Contains("/V (C:\\x \(y\) \'z\'\rb)", fdf)
+        Assert.Equal(PathValue, d.FDFGetValue("Path"))
         Assert.Contains("<field name=""Name""><value>Ann</value></field>", xfdf)
         Assert.Contains("Fargo", xml)
         Assert.Equal(FDFType.FDF, d.Determine_Type(fdf))
@@ -35,7 +36,9 @@ Public Class Job04_SaveTests
         Dim path2 = TestForms.TempPath(".fdf")
         Assert.True(d.FDFSave(path2, FDFType.FDF, False))
         Assert.Equal(FDFType.FDF, d.Determine_Type(path2))
-        Assert.Equal("Ann", New iTextSharp.text.pdf.FdfReader(path2).GetFieldValue("Name"))
+        Dim saved As New iTextSharp.text.pdf.FdfReader(path2)
+        Assert.Equal("Ann", saved.GetFieldValue("Name"))
+        Assert.Equal("C:\x (y) 'z'" & vbCr & "b", saved.GetFieldValue("Path"))
         Assert.False(d.FDFHasErrors(), d.FDFDocErrorsStr())
     End Sub
 

@@ -5,7 +5,8 @@ Public Class Job05_MergeFDFTests
     <Fact>
     Public Sub MergesFormDataIntoAPdfFormToBytesStreamAndFile()
         Dim template = TestForms.FormFile("Name", "City")
-        Dim doc As New FDFDoc_Class()
+        Dim doc = New FDFApp_Class().FDFCreate()
+        doc.FDFSetFile(template)
         doc.FDFSetValue("Name", "Ann (North)", False, True)
         doc.FDFSetValue("City", "Fargo", False, True)
 
@@ -19,22 +20,12 @@ Public Class Job05_MergeFDFTests
         stream.CopyTo(flat)
         Assert.Equal(0, TestForms.FieldCount(flat.ToArray()))
 
-        Dim outFile = TestForms.TempPath(".pdf")
-        Assert.True(doc.PDFMergeFDF2File(outFile, template))
-        Assert.Equal("Fargo", TestForms.FieldValue(File.ReadAllBytes(outFile), "City"))
+        ' As PDFCreation calls it: the template is also the output file.
+        Assert.True(doc.PDFMergeFDF2File(template, template))
         Assert.False(doc.FDFHasErrors(), doc.FDFDocErrorsStr())
-    End Sub
-
-    <Fact>
-    Public Sub MergesOntoTheTemplateItselfAsPDFCreationDoes()
-        Dim path = TestForms.FormFile("Name")
-        Dim doc = New FDFApp_Class().FDFCreate()
-        doc.FDFSetFile(path)
-        doc.FDFSetValue("Name", "Ann", False, True)
-        Assert.True(doc.PDFMergeFDF2File(path, path))
         doc.FDFClose()
-        Dim merged = File.ReadAllBytes(path)
-        Assert.Equal("Ann", TestForms.FieldValue(merged, "Name"))
+        Dim merged = File.ReadAllBytes(template)
+        Assert.Equal("Fargo", TestForms.FieldValue(merged, "City"))
         Assert.EndsWith("%%EOF", System.Text.Encoding.ASCII.GetString(merged).TrimEnd())
     End Sub
 

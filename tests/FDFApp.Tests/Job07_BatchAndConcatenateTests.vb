@@ -8,7 +8,7 @@ Public Class Job07_BatchAndConcatenateTests
         Dim table As New DataTable("Lots")
         table.Columns.Add("Name")
         table.Columns.Add("City")
-        table.Rows.Add("Ann", "Fargo")
+        table.Rows.Add("O'Brien (2)", "St. Paul-West")
         table.Rows.Add("Bob", "Minot")
         Dim ds As New DataSet()
         ds.Tables.Add(table)
@@ -22,7 +22,9 @@ Public Class Job07_BatchAndConcatenateTests
         Finally
             Environment.CurrentDirectory = oldDir
         End Try
-        Assert.Equal("Fargo", TestForms.FieldValue(File.ReadAllBytes(Path.Combine(folder, "Ann_Fargo.pdf")), "City"))
+        ' The file names lose the characters that do not belong in a name.
+        Assert.Equal(New String() {"Bob_Minot.pdf", "OBrien 2_St Paul_West.pdf"}, Directory.GetFiles(folder).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray())
+        Assert.Equal("St. Paul-West", TestForms.FieldValue(File.ReadAllBytes(Path.Combine(folder, "OBrien 2_St Paul_West.pdf")), "City"))
         Assert.Equal("Bob", TestForms.FieldValue(File.ReadAllBytes(Path.Combine(folder, "Bob_Minot.pdf")), "Name"))
         Assert.False(doc.FDFHasErrors(), doc.FDFDocErrorsStr())
     End Sub

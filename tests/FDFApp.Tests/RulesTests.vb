@@ -1,6 +1,3 @@
-Imports System.Data
-Imports iTextSharp.text.pdf
-
 ''' <summary>Rules the code's comments state, which the jobs rest on.</summary>
 Public Class RulesTests
 
@@ -35,39 +32,6 @@ Public Class RulesTests
         ' The template is opened outside the recorded Try: a missing file reaches the caller.
         Assert.ThrowsAny(Of IOException)(Function() doc.PDFMergeFDF2Buf(TestForms.TempPath(".pdf")))
         Assert.False(doc.FDFHasErrors(), doc.FDFDocErrorsStr())
-    End Sub
-
-    <Fact>
-    Public Sub ValuesAreEscapedForFdfAndReadBackPlain()
-        Dim doc As New FDFDoc_Class()
-        doc.FDFSetValue("Path", "C:\x (y) 'z'", False, True)
-        doc.FDFSetValue("Note", "a" & vbCrLf & "b", False, True)
-
-        Assert.Equal("C:\x (y) 'z'", doc.FDFGetValue("Path"))
-        Assert.Equal("a" & vbCrLf & "b", doc.FDFGetValue("Note"))
-        Dim fdf = doc.FDFSavetoStr(FDFDoc_Class.FDFType.FDF, False)
-        Assert.Contains("/V (C:\\x \(y\) \'z\')", fdf)
-        Assert.Contains("/V (a\rb)", fdf)
-        Assert.Equal("C:\x (y) 'z'", New FdfReader(doc.FDFSavetoBuf(FDFDoc_Class.FDFType.FDF, False)).GetFieldValue("Path"))
-    End Sub
-
-    <Fact>
-    Public Sub BatchFileNamesLoseCharactersThatDoNotBelongInAName()
-        Dim table As New DataTable()
-        table.Columns.Add("Name")
-        table.Columns.Add("City")
-        table.Rows.Add("O'Brien (2)", "St. Paul-West")
-        Dim ds As New DataSet()
-        ds.Tables.Add(table)
-        Dim folder = Directory.CreateDirectory(TestForms.TempPath("")).FullName
-        Dim oldDir = Environment.CurrentDirectory
-        Try
-            Environment.CurrentDirectory = folder
-            Assert.True(New FDFDoc_Class().PDFBatchMergeDataset2PDFFiles(ds, New String() {"Name", "City"}, TestForms.FormFile("Name")))
-        Finally
-            Environment.CurrentDirectory = oldDir
-        End Try
-        Assert.Equal(New String() {"OBrien 2_St Paul_West.pdf"}, Directory.GetFiles(folder).Select(Function(f) Path.GetFileName(f)).ToArray())
     End Sub
 
 End Class
