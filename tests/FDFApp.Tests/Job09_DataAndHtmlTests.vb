@@ -2,6 +2,11 @@ Imports System.Data
 
 Public Class Job09_DataAndHtmlTests
 
+    Public Sub New()
+        ' The DataSet's numbers are read and written under the current culture: pin it.
+        Globalization.CultureInfo.CurrentCulture = Globalization.CultureInfo.InvariantCulture
+    End Sub
+
     Private Shared Function LotTable() As DataSet
         Dim table As New DataTable("Lots")
         table.Columns.Add("Name", GetType(String))

@@ -1,5 +1,6 @@
 using System;
 using System.Data.SQLite;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Text.RegularExpressions;
@@ -15,6 +16,8 @@ namespace ModelContextTests
         public ModelContextTests()
         {
             SchemaResources.Hook();
+            // The tests read dates and numbers back from the database: pin the culture.
+            CultureInfo.CurrentCulture = CultureInfo.InvariantCulture;
             Directory.CreateDirectory(dir);
             // App.config's connection string names |DataDirectory|ModelContext.db.
             AppDomain.CurrentDomain.SetData("DataDirectory", dir + Path.DirectorySeparatorChar);
