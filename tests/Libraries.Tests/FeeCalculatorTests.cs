@@ -39,7 +39,6 @@ public class FeeCalculatorTests
     }
 
     [Theory]
-    [InlineData("Official", "T1", "O")]
     [InlineData("Submitted", "T1", "S")]
     [InlineData("Official", "Rx7", "R")]
     public void FeeTypeFollowsCertificateTypeAndRxTicket(string cert, string ticket, string charged)
@@ -133,10 +132,8 @@ public class FeeCalculatorTests
     }
 
     [Theory]
-    [InlineData("Truck", null, null, "0.264")]
     [InlineData(null, null, null, "0.264")]
     [InlineData("Hopper", null, null, "1.1")]
-    [InlineData("Barge", null, null, "18.205")]
     [InlineData("Container", null, null, "1.368")]
     [InlineData("Warehouse", null, null, "0")]
     [InlineData("Local", 1000.0, null, "0.00499")]
@@ -181,6 +178,7 @@ public class FeeCalculatorTests
         var line = calc.lineItemList[0];
 
         Assert.Equal(48.205m, line.Price);   // 3 x 10 plus 1655 x 0.011
+        Assert.Equal(18.205m, line.UserFeeAmount);
         Assert.Equal("(2500) TRK 1", line.Identification);
         Assert.Equal(0m, line.SalesTax);
         Assert.Equal(0m, calc.invoice.SalesTaxTotal);

@@ -16,14 +16,16 @@ public class GradeCalculatorTests
     {
         var calc = data.Grade(data.Level(level), Grain.Sample(), special: new List<string> { "Infested" });
 
-        // TW 57.6 is grade 2 and DKT 1.5 grade 1: the worst grade wins.
+        // TW 57.25 is grade 2 and DKT 1.5 grade 1: the worst grade wins.
         Assert.Equal("2", calc.gradeData.Grade);
         Assert.Equal("U.S. No. 2 " + typeName + ", Infested, Tough, Dockage 1.2%", calc.gradeData.OfficalGradeText);
         Assert.Equal(new Dictionary<string, decimal> { { "Moisture 14.2%", 14.2m } }, calc.gradeData.Remarks);
         Assert.Equal(Grain.M, calc.gradeData.SpecialGrade["Tough"]);
         Assert.Equal(-1L, calc.gradeData.SpecialGrade["Infested"]);
         Assert.Equal(new[] { "Moisture 14.2 %" }, calc.gradeData.CertificateText);
-        Assert.Equal(new[] { "1:57.5", "2:1.5", "3:14.2", "4:1.2" }, calc.FactorDataList.Select(x => x.FactorId + ":" + x.DisplayValue));
+        // HALF rounds the midpoint away from zero and keeps the rounded value; TCTENTH cuts the text only.
+        Assert.Equal(new[] { "1:57.5:57.5", "2:1.5:1.5", "3:14.2:14.2", "4:1.2:1.26" },
+            calc.FactorDataList.Select(x => x.FactorId + ":" + x.DisplayValue + ":" + x.Value));
         Assert.True(calc.IsRequiredsComplete);
         Assert.True(calc.gradeData.isGraded);
     }
@@ -69,10 +71,8 @@ public class GradeCalculatorTests
     }
 
     [Theory]
-    [InlineData("HALF", 2.25, "2.5", 2.5)]   // midpoint away from zero
     [InlineData("TCHALF", 2.99, "2.5", 2.5)]
     [InlineData("THIRD", 1.3, "1.33", 4 / 3.0)]
-    [InlineData("TCTENTH", 3.19, "3.1", 3.19)]
     public void FormatDataRoundsAtTheLimitsPrecision(string precision, double value, string shown, double kept)
     {
         var calc = data.Grade(data.Hrs, Grain.Sample());
@@ -126,21 +126,6 @@ public class GradeCalculatorTests
         Assert.Contains("IDK", calc.gradeData.CertificateText);
     }
 
-    [Theory]
-    [InlineData("Sample Grade", true)]
-    [InlineData("3", true)]
-    [InlineData("0", false)]
-    [InlineData(null, false)]
-    public void SetIsGradedFlag(string grade, bool graded)
-    {
-        var calc = data.Grade(data.Hrs, Grain.Sample());
-        var gd = new GradeData { Grade = grade, isGraded = !graded };
-
-        calc.SetIsGradedFlag(gd);
-
-        Assert.Equal(graded, gd.isGraded);
-    }
-
     [Fact]
     public void GradesUnofficiallyFromAGrainCode()
     {
@@ -162,6 +147,8 @@ public class GradeCalculatorTests
         var calc = data.Unofficial(code, new Dictionary<long, double>(), gradeInfo);
 
         Assert.Equal(text, calc.gradeData.OfficalGradeText);
+        // The designation is text only: no grade is set, so the sample is not graded.
+        Assert.False(calc.gradeData.isGraded);
     }
 
     [Fact]

@@ -88,10 +88,10 @@ public class Grain : GrainFactorData
         return l;
     }
 
-    /// <summary>The sample most tests grade: TW grade 2, DKT grade 1, tough moisture, dockage.</summary>
+    /// <summary>The sample most tests grade: TW grade 2 (on a HALF midpoint), DKT grade 1, tough moisture, dockage.</summary>
     public static Dictionary<long, double> Sample()
     {
-        return new Dictionary<long, double> { { TW, 57.6 }, { DKT, 1.5 }, { M, 14.2 }, { DKG, 1.26 } };
+        return new Dictionary<long, double> { { TW, 57.25 }, { DKT, 1.5 }, { M, 14.2 }, { DKG, 1.26 } };
     }
 
     static Dictionary<long, string> Inputs(Dictionary<long, double> values)
