@@ -47,7 +47,6 @@ namespace Telerik.Windows.Controls
             root.Children.Add(presenter);
             root.Children.Add(overlay);
             presenter.SetBinding(ContentPresenter.ContentProperty, new Binding("Content") { Source = this });
-            BusyContent = "Loading...";
             Template = null;
             AddVisualChild(root);
         }
@@ -58,11 +57,9 @@ namespace Telerik.Windows.Controls
             set { SetValue(IsBusyProperty, value); }
         }
 
-        public object BusyContent { get; set; }
-
         private void UpdateBusy()
         {
-            message.Text = BusyContent == null ? string.Empty : BusyContent.ToString();
+            message.Text = "Loading...";
             overlay.Visibility = IsBusy ? Visibility.Visible : Visibility.Collapsed;
         }
 
@@ -113,13 +110,7 @@ namespace Telerik.Windows.Controls
     /// </summary>
     public class RadTreeView : System.Windows.Controls.TreeView
     {
-        public RadTreeView()
-        {
-            PathSeparator = "\\";
-        }
-
         public bool IsOptionElementsEnabled { get; set; }
-        public string PathSeparator { get; set; }
 
         /// <summary>The checked items, as they stand in the Items of the tree and its items.</summary>
         public IList<object> CheckedItems
@@ -185,11 +176,6 @@ namespace Telerik.Windows.Controls
             }
             return found;
         }
-
-        public RadTreeViewItem GetItemByPath(string path)
-        {
-            return GetItemByPath(path, PathSeparator);
-        }
     }
 
     /// <summary>A tree item with a check box (shown while its tree enables option elements).</summary>
@@ -204,17 +190,11 @@ namespace Telerik.Windows.Controls
             {
                 if (e.OriginalSource == this && Selected != null) Selected(this, new RadRoutedEventArgs(e.RoutedEvent, this));
             };
-            base.Unselected += (s, e) =>
-            {
-                if (e.OriginalSource == this && Unselected != null) Unselected(this, new RadRoutedEventArgs(e.RoutedEvent, this));
-            };
             Loaded += (s, e) => ShowCheckBox();
         }
 
         public event EventHandler<RadRoutedEventArgs> Checked;
-        public event EventHandler<RadRoutedEventArgs> Unchecked;
         public new event EventHandler<RadRoutedEventArgs> Selected;
-        public new event EventHandler<RadRoutedEventArgs> Unselected;
 
         public bool? IsChecked
         {
@@ -222,12 +202,7 @@ namespace Telerik.Windows.Controls
             set { SetValue(IsCheckedProperty, value); }
         }
 
-        public RadTreeView ParentTreeView
-        {
-            get { return this.ParentOfType<RadTreeView>(); }
-        }
-
-        public RadTreeViewItem ParentItem
+        private RadTreeViewItem ParentItem
         {
             get { return ItemsControl.ItemsControlFromItemContainer(this) as RadTreeViewItem ?? Parent as RadTreeViewItem; }
         }
@@ -237,38 +212,28 @@ namespace Telerik.Windows.Controls
             get { return ParentItem == null; }
         }
 
-        /// <summary>The headers from the root to this item, joined by the tree's PathSeparator.</summary>
+        /// <summary>The headers from the root to this item, joined by backslashes.</summary>
         public string FullPath
         {
             get
             {
-                RadTreeView tree = ParentTreeView;
-                string separator = tree != null ? tree.PathSeparator : "\\";
                 var headers = new List<string>();
                 for (RadTreeViewItem item = this; item != null; item = item.ParentItem)
                 {
                     headers.Insert(0, item.Header != null ? item.Header.ToString() : string.Empty);
                 }
-                return string.Join(separator, headers);
+                return string.Join("\\", headers);
             }
         }
 
         private void OnIsCheckedChanged(bool? isChecked)
         {
-            var args = new RadRoutedEventArgs(null, this);
-            if (isChecked == true)
-            {
-                if (Checked != null) Checked(this, args);
-            }
-            else if (Unchecked != null)
-            {
-                Unchecked(this, args);
-            }
+            if (isChecked == true && Checked != null) Checked(this, new RadRoutedEventArgs(null, this));
         }
 
         private void ShowCheckBox()
         {
-            RadTreeView tree = ParentTreeView;
+            RadTreeView tree = this.ParentOfType<RadTreeView>();
             if (tree == null || !tree.IsOptionElementsEnabled || HeaderTemplate != null) return;
             var panel = new FrameworkElementFactory(typeof(StackPanel));
             panel.SetValue(StackPanel.OrientationProperty, Orientation.Horizontal);
@@ -284,10 +249,15 @@ namespace Telerik.Windows.Controls
         }
     }
 
-    public class RadTabControl : TabControl
+    public class RadTabItem : TabItem
     {
-        public RadTabControl()
+    }
+
+    public class RadOutlookBar : TabControl
+    {
+        public RadOutlookBar()
         {
+            TabStripPlacement = Dock.Bottom;
             base.SelectionChanged += (s, e) =>
             {
                 if (e.OriginalSource == this && SelectionChanged != null)
@@ -300,38 +270,13 @@ namespace Telerik.Windows.Controls
         public new event RadSelectionChangedEventHandler SelectionChanged;
     }
 
-    public class RadTabItem : TabItem
-    {
-    }
-
-    public class RadOutlookBar : RadTabControl
-    {
-        public RadOutlookBar()
-        {
-            TabStripPlacement = Dock.Bottom;
-        }
-    }
-
     public class RadOutlookBarItem : RadTabItem
     {
     }
 
+    /// <summary>Which parts the pager shows; this pager always shows all of them.</summary>
     public enum PagerDisplayModes
     {
-        None = 0,
-        First = 1,
-        Previous = 2,
-        Numeric = 4,
-        Next = 8,
-        Last = 16,
-        Text = 32,
-        FirstLastNumeric = First | Numeric | Last,
-        FirstLastPreviousNext = First | Previous | Next | Last,
-        FirstLastPreviousNextNumeric = First | Previous | Numeric | Next | Last,
-        FirstPreviousNext = First | Previous | Next,
-        FirstPreviousNextNumeric = First | Previous | Numeric | Next,
-        PreviousNext = Previous | Next,
-        PreviousNextNumeric = Previous | Numeric | Next,
-        All = First | Previous | Numeric | Next | Last | Text
+        All
     }
 }

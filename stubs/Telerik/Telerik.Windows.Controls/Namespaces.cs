@@ -1,6 +1,5 @@
 // Stand-in for Telerik.Windows.Controls (Telerik UI for WPF): namespaces the program imports and uses nothing from
 // (besides the calendar's date-changed arguments).
-using System;
 using System.Windows;
 
 namespace Telerik.Windows.Controls.Navigation { internal static class NamespaceMarker { } }
@@ -15,15 +14,8 @@ namespace Telerik.Windows.Media.Imaging { internal static class NamespaceMarker 
 
 namespace Telerik.Windows.Controls.Calendar
 {
+    /// <summary>The program only names this type in a handler it wires to nothing.</summary>
     public class CalendarDateChangedEventArgs : RoutedEventArgs
     {
-        public CalendarDateChangedEventArgs(DateTime? removedDate, DateTime? addedDate)
-        {
-            RemovedDate = removedDate;
-            AddedDate = addedDate;
-        }
-
-        public DateTime? RemovedDate { get; private set; }
-        public DateTime? AddedDate { get; private set; }
     }
 }

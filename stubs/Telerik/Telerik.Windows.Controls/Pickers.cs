@@ -12,7 +12,6 @@ namespace Telerik.Windows.Controls
 {
     public class RadWatermarkTextBox : TextBox
     {
-        public object WatermarkContent { get; set; }
     }
 
     public class PickerTextBox : RadWatermarkTextBox
@@ -218,7 +217,7 @@ namespace Telerik.Windows.Controls
         }
 
         /// <summary>The text in the box; setting it reads it as a date.</summary>
-        public string Text
+        public string DateTimeText
         {
             get { return textBox.Text; }
             set
@@ -226,18 +225,6 @@ namespace Telerik.Windows.Controls
                 textBox.Text = value;
                 ReadText();
             }
-        }
-
-        public string DateTimeText
-        {
-            get { return Text; }
-            set { Text = value; }
-        }
-
-        public bool IsDropDownOpen
-        {
-            get { return popup.IsOpen; }
-            set { button.IsChecked = value; }
         }
 
         public bool IsReadOnly

@@ -22,7 +22,6 @@ namespace Telerik.Windows.Controls
 
         public RadDataPager()
         {
-            DisplayMode = PagerDisplayModes.FirstLastPreviousNextNumeric;
             var panel = new StackPanel { Orientation = Orientation.Horizontal };
             panel.Children.Add(PagerButton("|<", () => MoveToPage(0)));
             panel.Children.Add(PagerButton("<", () => MoveToPage(PageIndex - 1)));
@@ -58,7 +57,7 @@ namespace Telerik.Windows.Controls
             get { return Source as DataItemCollection; }
         }
 
-        public int PageIndex
+        private int PageIndex
         {
             get { return Items != null ? Items.PageIndex : 0; }
         }
@@ -68,12 +67,11 @@ namespace Telerik.Windows.Controls
             get { return Items != null ? Items.PageCount : 0; }
         }
 
-        public bool MoveToPage(int index)
+        private void MoveToPage(int index)
         {
-            if (Items == null || index < 0 || index >= PageCount) return false;
-            bool moved = Items.MoveToPage(index);
+            if (Items == null || index < 0 || index >= PageCount) return;
+            Items.MoveToPage(index);
             UpdateText();
-            return moved;
         }
 
         private void OnSourceChanged()

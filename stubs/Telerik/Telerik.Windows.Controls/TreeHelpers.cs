@@ -63,11 +63,5 @@ namespace Telerik.Windows.Controls
                 Collect(child, found);
             }
         }
-
-        public static T FindChildByType<T>(this DependencyObject element) where T : DependencyObject
-        {
-            foreach (T child in element.ChildrenOfType<T>()) return child;
-            return null;
-        }
     }
 }
