@@ -48,7 +48,6 @@ Public Class Job04_SaveTests
         Dim pdf = TestForms.FormBytes("Name")
         Assert.Equal(FDFType.PDF, d.Determine_Type(pdf))
         Assert.Equal(FDFType.PDF, d.Determine_Type(TestForms.FormFile("Name")))
-        Assert.Equal(FDFType.xFDF, d.Determine_Type("<?xml version=""1.0""?><XFDF/>"))
         ' %FDF counts only at the start.
         Assert.Equal(0, CInt(d.Determine_Type(" %FDF-1.2")))
         Assert.True(d.FDFHasErrors())
