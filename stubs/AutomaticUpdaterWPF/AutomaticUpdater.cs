@@ -9,23 +9,16 @@ namespace wyDay.Controls
 {
     public class BeforeArgs : EventArgs
     {
-        public bool Cancel { get; set; }
     }
 
     public class SuccessArgs : EventArgs
     {
-        public string Version { get; set; }
     }
 
     public class FailArgs : EventArgs
     {
-        public string ErrorTitle { get; set; }
         public string ErrorMessage { get; set; }
     }
-
-    public delegate void BeforeHandler(object sender, BeforeArgs e);
-    public delegate void SuccessHandler(object sender, SuccessArgs e);
-    public delegate void FailHandler(object sender, FailArgs e);
 
     /// <summary>Checks for updates when asked; no update is ever found, so UpToDate is raised.</summary>
     public class AutomaticUpdater : Control
@@ -36,51 +29,32 @@ namespace wyDay.Controls
             Changes = string.Empty;
         }
 
-        public event BeforeHandler BeforeChecking;
+        public event EventHandler<BeforeArgs> BeforeChecking;
         public event EventHandler Cancelled;
-        public event SuccessHandler UpToDate;
+        public event EventHandler<SuccessArgs> UpToDate;
         public event EventHandler UpdateAvailable;
         public event EventHandler ReadyToBeInstalled;
-        public event SuccessHandler UpdateSuccessful;
-        public event FailHandler CheckingFailed;
-        public event FailHandler UpdateFailed;
-        public event FailHandler DownloadingOrExtractingFailed;
+        public event EventHandler<SuccessArgs> UpdateSuccessful;
+        public event EventHandler<FailArgs> CheckingFailed;
+        public event EventHandler<FailArgs> UpdateFailed;
+        public event EventHandler<FailArgs> DownloadingOrExtractingFailed;
 
         /// <summary>What the last installed update changed; empty, as nothing is ever installed.</summary>
         public string Changes { get; private set; }
 
-        public string Version
+        /// <summary>Starts a check; that the program is up to date is told once the caller has returned.</summary>
+        public void ForceCheckForUpdate()
         {
-            get
-            {
-                var entry = System.Reflection.Assembly.GetEntryAssembly();
-                return entry != null ? entry.GetName().Version.ToString() : string.Empty;
-            }
-        }
-
-        /// <summary>Starts a check; its outcome (cancelled, or up to date) is told once the caller has returned.</summary>
-        public bool ForceCheckForUpdate()
-        {
-            var before = new BeforeArgs();
-            if (BeforeChecking != null) BeforeChecking(this, before);
+            if (BeforeChecking != null) BeforeChecking(this, new BeforeArgs());
             Dispatcher.BeginInvoke(DispatcherPriority.Background, new Action(() =>
             {
-                if (before.Cancel)
-                {
-                    if (Cancelled != null) Cancelled(this, EventArgs.Empty);
-                }
-                else if (UpToDate != null)
-                {
-                    UpToDate(this, new SuccessArgs { Version = Version });
-                }
+                if (UpToDate != null) UpToDate(this, new SuccessArgs());
             }));
-            return !before.Cancel;
         }
 
         /// <summary>Nothing is ever ready to install, so there is nothing to do.</summary>
-        public bool InstallNow()
+        public void InstallNow()
         {
-            return false;
         }
     }
 }

@@ -24,13 +24,10 @@ Namespace Encryption
             _bytes = bytes
         End Sub
 
-        Public Property Bytes() As Byte()
+        Public ReadOnly Property Bytes() As Byte()
             Get
                 Return _bytes
             End Get
-            Set(ByVal value As Byte())
-                _bytes = value
-            End Set
         End Property
 
         ''' <summary>The bytes read as UTF-8 text.</summary>
@@ -47,7 +44,6 @@ Namespace Encryption
 
         Private Shared ReadOnly DefaultIV As Byte() = Encoding.ASCII.GetBytes("FDFApp.Symmetric")
         Private ReadOnly _algorithm As SymmetricAlgorithm
-        Private _key As Data
 
         Public Sub New(ByVal provider As Provider, ByVal useDefaultInitializationVector As Boolean)
             _algorithm = New RijndaelManaged()
@@ -55,12 +51,8 @@ Namespace Encryption
         End Sub
 
         ''' <summary>The key text; the cipher key is its SHA-256 hash.</summary>
-        Public Property Key() As Data
-            Get
-                Return _key
-            End Get
+        Public WriteOnly Property Key() As Data
             Set(ByVal value As Data)
-                _key = value
                 Using sha As SHA256 = SHA256.Create()
                     _algorithm.Key = sha.ComputeHash(value.Bytes)
                 End Using

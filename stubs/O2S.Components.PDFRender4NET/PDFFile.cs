@@ -31,7 +31,7 @@ namespace O2S.Components.PDFRender4NET
         }
 
         /// <summary>Page size in points (1/72 inch); pageIndex counts from 0.</summary>
-        public SizeF GetPageSize(int pageIndex)
+        private SizeF GetPageSize(int pageIndex)
         {
             iTextSharp.text.Rectangle size = reader.GetPageSizeWithRotation(pageIndex + 1);
             return new SizeF(size.Width, size.Height);
@@ -89,7 +89,6 @@ namespace O2S.Components.PDFRender4NET.Printing
 {
     public enum PageScaling
     {
-        None,
         FitToPrintableArea,
         PageToPrintableArea,
         PrintSize

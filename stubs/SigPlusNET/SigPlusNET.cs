@@ -28,11 +28,6 @@ namespace Topaz
             tabletState = state;
         }
 
-        public int GetTabletState()
-        {
-            return tabletState;
-        }
-
         public void ClearTablet()
         {
             strokes.Clear();
