@@ -33,15 +33,11 @@ namespace Telerik.Windows.Documents.Layout
 
     public struct RectangleF
     {
+        /// <summary>The rectangle RadDocument.Arrange is given; the document needs none, so it is not kept.</summary>
         public RectangleF(PointF location, SizeF size)
             : this()
         {
-            Location = location;
-            Size = size;
         }
-
-        public PointF Location { get; private set; }
-        public SizeF Size { get; private set; }
     }
 
     public struct Padding
@@ -76,7 +72,7 @@ namespace Telerik.Windows.Documents.Layout
             AssociatedInline = inline;
         }
 
-        public Inline AssociatedInline { get; private set; }
+        internal Inline AssociatedInline { get; private set; }
     }
 
     /// <summary>The box of one page of a section; PageNumber counts from 1.</summary>
@@ -123,7 +119,7 @@ namespace Telerik.Windows.Documents
             this.document = document;
         }
 
-        public Inline Inline { get; private set; }
+        internal Inline Inline { get; private set; }
 
         public void MoveToInline(Layout.InlineLayoutBox box, int positionInInline)
         {

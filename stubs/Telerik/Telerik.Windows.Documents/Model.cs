@@ -31,9 +31,9 @@ namespace Telerik.Windows.Documents.Model
 
     public abstract class DocumentElement
     {
-        public DocumentElement Parent { get; internal set; }
+        internal DocumentElement Parent { get; set; }
 
-        public RadDocument Document
+        internal RadDocument Document
         {
             get
             {
@@ -283,15 +283,6 @@ namespace Telerik.Windows.Documents.Model
 
     public class Span : Inline
     {
-        public Span()
-        {
-        }
-
-        public Span(string text)
-        {
-            Text = text;
-        }
-
         public string Text { get; set; }
         public double? FontSize { get; set; }
         public FontWeight FontWeight { get; set; }
@@ -313,7 +304,7 @@ namespace Telerik.Windows.Documents.Model
     }
 
     /// <summary>Where a field stands in a paragraph; shows the field's result (or code).</summary>
-    public class FieldRangeStart : Inline
+    internal class FieldRangeStart : Inline
     {
         private string shown = string.Empty;
 
@@ -322,8 +313,8 @@ namespace Telerik.Windows.Documents.Model
             Field = field;
         }
 
-        public Field Field { get; private set; }
-        public FieldDisplayMode DisplayMode { get; set; }
+        internal Field Field { get; private set; }
+        internal FieldDisplayMode DisplayMode { get; set; }
 
         internal void UpdateResult()
         {
@@ -345,12 +336,12 @@ namespace Telerik.Windows.Documents.Model
     /// <summary>A piece of document content: here, the text of its paragraphs.</summary>
     public class DocumentFragment
     {
-        public DocumentFragment(string text)
+        internal DocumentFragment(string text)
         {
             Text = text ?? string.Empty;
         }
 
-        public string Text { get; private set; }
+        internal string Text { get; private set; }
 
         public override string ToString()
         {
@@ -439,43 +430,42 @@ namespace Telerik.Windows.Documents.Model
             Value = value;
         }
 
-        public float Value { get; private set; }
+        internal float Value { get; private set; }
     }
 
     public class Border
     {
-        public Border(float thickness, BorderStyle style, Color color)
+        internal Border(float thickness, BorderStyle style)
         {
             Thickness = thickness;
             Style = style;
-            Color = color;
         }
 
-        public float Thickness { get; private set; }
+        internal float Thickness { get; private set; }
         public BorderStyle Style { get; private set; }
-        public Color Color { get; private set; }
     }
 
     /// <summary>A cell's four borders; All is the border they share (the left one when they differ).</summary>
     public class TableCellBorders
     {
         public TableCellBorders(float left, float top, float right, float bottom, BorderStyle style)
-            : this(left, top, right, bottom, style, System.Windows.Media.Colors.Black)
         {
+            Left = new Border(left, style);
+            Top = new Border(top, style);
+            Right = new Border(right, style);
+            Bottom = new Border(bottom, style);
         }
 
+        /// <summary>The colour is not kept: the PDF writer draws every border black.</summary>
         public TableCellBorders(float left, float top, float right, float bottom, BorderStyle style, Color color)
+            : this(left, top, right, bottom, style)
         {
-            Left = new Border(left, style, color);
-            Top = new Border(top, style, color);
-            Right = new Border(right, style, color);
-            Bottom = new Border(bottom, style, color);
         }
 
-        public Border Left { get; private set; }
-        public Border Top { get; private set; }
-        public Border Right { get; private set; }
-        public Border Bottom { get; private set; }
+        internal Border Left { get; private set; }
+        internal Border Top { get; private set; }
+        internal Border Right { get; private set; }
+        internal Border Bottom { get; private set; }
 
         public Border All
         {
