@@ -32,7 +32,7 @@ namespace Telerik.Windows.Controls
         internal DataGridLength Length { get; private set; }
 
 
-        public static GridViewLength Auto
+        internal static GridViewLength Auto
         {
             get { return new GridViewLength(DataGridLength.Auto); }
         }
@@ -230,8 +230,8 @@ namespace Telerik.Windows.Controls
             Column = column;
         }
 
-        public object Item { get; private set; }
-        public GridViewColumn Column { get; private set; }
+        internal object Item { get; private set; }
+        internal GridViewColumn Column { get; private set; }
     }
 
     /// <summary>The DataGrid column that stands for a GridViewColumn: its cells are GridViewCells.</summary>
