@@ -1,4 +1,4 @@
-// Stand-in for Telerik.Windows.Controls.GridView (Telerik UI for WPF): grid rows, cells and keyboard command providers.
+// Stand-in for Telerik.Windows.Controls.GridView (Telerik UI for WPF): grid rows, cells and the keyboard command provider.
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows;

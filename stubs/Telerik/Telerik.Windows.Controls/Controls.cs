@@ -1,5 +1,5 @@
 // Stand-in for Telerik.Windows.Controls (Telerik UI for WPF, with its Navigation assembly): buttons, slider, progress
-// and busy indicators, menus, tree view, tab control and outlook bar, on the WPF controls they resemble.
+// and busy indicators, menus, tree view, tab item and outlook bar, on the WPF controls they resemble.
 using System;
 using System.Collections;
 using System.Collections.Generic;
