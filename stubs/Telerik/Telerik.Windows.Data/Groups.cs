@@ -15,7 +15,7 @@ namespace Telerik.Windows.Data
     {
         private ReadOnlyCollection<IGroup> subgroups = new ReadOnlyCollection<IGroup>(new List<IGroup>());
 
-        public QueryableCollectionViewGroup(object key, IList items, IGroup parent)
+        internal QueryableCollectionViewGroup(object key, IList items, IGroup parent)
         {
             Key = key;
             Items = items;
