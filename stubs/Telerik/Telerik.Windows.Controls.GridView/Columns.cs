@@ -31,7 +31,6 @@ namespace Telerik.Windows.Controls
 
         internal DataGridLength Length { get; private set; }
 
-
         internal static GridViewLength Auto
         {
             get { return new GridViewLength(DataGridLength.Auto); }

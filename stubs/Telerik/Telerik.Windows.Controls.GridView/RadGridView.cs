@@ -67,7 +67,6 @@ namespace Telerik.Windows.Controls.GridView
             AddLogicalChild(grid);
         }
 
-
         public event EventHandler<GridViewCellEditEndedEventArgs> CellEditEnded;
         public event EventHandler<EventArgs> DataLoaded;
 

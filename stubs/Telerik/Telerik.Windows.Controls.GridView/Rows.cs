@@ -63,8 +63,6 @@ namespace Telerik.Windows.Controls.GridView
             DataGrid grid = this.ParentOfType<DataGrid>();
             return grid != null && grid.CommitEdit(DataGridEditingUnit.Cell, true);
         }
-
-
     }
 
     /// <summary>
