@@ -27,8 +27,8 @@ namespace Telerik.Windows.Documents.Layout
             Height = height;
         }
 
-        public float Width { get; private set; }
-        public float Height { get; private set; }
+        internal float Width { get; private set; }
+        internal float Height { get; private set; }
     }
 
     public struct RectangleF
@@ -51,10 +51,10 @@ namespace Telerik.Windows.Documents.Layout
             Bottom = bottom;
         }
 
-        public int Left { get; private set; }
-        public int Top { get; private set; }
-        public int Right { get; private set; }
-        public int Bottom { get; private set; }
+        internal int Left { get; private set; }
+        internal int Top { get; private set; }
+        internal int Right { get; private set; }
+        internal int Bottom { get; private set; }
     }
 
     public abstract class LayoutBox
