@@ -285,7 +285,8 @@ namespace BRIROTOR
                 new RoutedEventHandler(TextBox_GotFocus));
 
             base.OnStartup(e);
-            new MainWindow().Show();
+            // The window shows itself once its lists are loaded (HideLoadingPopup).
+            new MainWindow();
         }
 
         private void TextBox_GotFocus(Object sender, RoutedEventArgs e)

@@ -345,6 +345,7 @@ namespace BRIROTOR
                                 // on that slot's unit label. The slot keeps the first factor.
                                 TextBlock unit = (TextBlock)FactorsPanel.FindName("UnitLbl" + c.DisplayOrder);
                                 unit.Text = " !";
+                                unit.Tag = c.Factor.Name;
                                 unit.Foreground = System.Windows.Media.Brushes.Red;
                                 unit.FontSize = 18;
                             }
@@ -427,6 +428,7 @@ namespace BRIROTOR
                             {
                                 TextBlock unit = (TextBlock)FactorsPanel.FindName("UnitLbl" + c.DisplayOrder);
                                 unit.Text = " !";
+                                unit.Tag = c.Factor.Name;
                                 unit.Foreground = System.Windows.Media.Brushes.Red;
                                 unit.FontSize = 18;
                             }
@@ -510,6 +512,7 @@ namespace BRIROTOR
                             {
                                 TextBlock unit = (TextBlock)FactorsPanel.FindName("UnitLbl" + c.DisplayOrder);
                                 unit.Text = " !";
+                                unit.Tag = c.Factor.Name;
                                 unit.Foreground =System.Windows.Media.Brushes.Red;
                                 unit.FontSize = 18;
                             }

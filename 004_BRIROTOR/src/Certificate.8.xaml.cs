@@ -944,8 +944,8 @@ namespace BRIROTOR
                             // this window is applied.
                             caf = null;
 
-                            // The unit label's Tag holds the factor's enum description. A missing
-                            // Tag throws on ToString and goes to the catch.
+                            // The unit label's Tag holds the factor's enum description, set with
+                            // its " !" marker.
                             List<CommodityAnalyticalFactor> cafSelected = App.myGlobals.cafList.Where(x => x.FactorId == (long)EnumUtils.GetValueFromDescription<FactorValueId>(txtbk1.Tag.ToString())).ToList();
 
                             ((GridViewDataControl)UnitsGrid).ItemsSource = cafSelected;

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using System.Printing;
 using System.Threading;
 using System.Windows;
 using System.Windows.Controls;
@@ -28,10 +27,6 @@ namespace BRIROTOR.ContentPages
             InitializeComponent();
             eomThreadData = new EndOfMonthThreadData();
             eomThreadData.eom = this;
-            // The month to close is the one after the last statement. With no statement yet, the
-            // current month is offered.
-            DateTime? lastStatement = App.myGlobals.currentCompanyConfig.InspectionCompany.DateOfLastStatement;
-            monthPicker.SelectedDate = lastStatement != null ? lastStatement.Value.AddDays(1) : DateTime.Now;
         }
 
         #region Program Logic
@@ -190,34 +185,10 @@ namespace BRIROTOR.ContentPages
 
         private void AdvanceMonthBtn_Click(object sender, RoutedEventArgs e)
         {
-            if (!SetMonth())
-            {
-                return;
-            }
-            RadWindow.Confirm(new DialogParameters
-            {
-                Header = "Confirm Advance Month",
-                Owner = App.myGlobals.BRIROTORMainWindow,
-                DialogStartupLocation = WindowStartupLocation.CenterOwner,
-                Closed = OnConfirmAdvance,
-                Content = "Carry every customer's final balance for " + eomThreadData.currentMonth.ToString("Y") + Environment.NewLine + "forward as the start balance of the next month?",
-                OkButtonContent = "Yes",
-                CancelButtonContent = "No"
-            });
-        }
-
-        void OnConfirmAdvance(object sender, WindowClosedEventArgs e)
-        {
-            if (e.DialogResult == true)
+            if (SetMonth())
             {
                 StartThread("Advancing Month...", t => t.AdvanceMonth);
             }
-        }
-
-        private void PrintBtn_Click(object sender, RoutedEventArgs e)
-        {
-            RadGridView shown = statementGrid.Visibility == Visibility.Visible ? statementGrid : eomGrid;
-            shown.Print(true, PageOrientation.Portrait, PrintExtensions.ZoomType.TwoWide);
         }
     }
 }
