@@ -1151,7 +1151,7 @@ namespace PDFCreation
                         Image LogoImage = Image.GetInstance(imgFolder + "USDA_logo.png");
                         var LogoRect = new iTextSharp.text.Rectangle(LogoPositions[1], LogoPositions[2], LogoPositions[3], LogoPositions[4]);
                         LogoImage.ScaleToFit(LogoRect.Width, LogoRect.Height);
-                        LogoImage.SetAbsolutePosition(LogoPositions[3] - LogoImage.ScaledWidth + (LogoRect.Width - LogoImage.ScaledWidth) / 2, LogoPositions[2] + (LogoRect.Height - LogoImage.ScaledHeight) / 2);
+                        LogoImage.SetAbsolutePosition(LogoPositions[1] + (LogoRect.Width - LogoImage.ScaledWidth) / 2, LogoPositions[2] + (LogoRect.Height - LogoImage.ScaledHeight) / 2);
                         cb.AddImage(LogoImage);
                     }
                     else
@@ -1160,7 +1160,7 @@ namespace PDFCreation
                         Image LogoImage = Image.GetInstance(inspection.InspectionCompanyConfig.Logo);
                         var LogoRect = new iTextSharp.text.Rectangle(LogoPositions[1], LogoPositions[2], LogoPositions[3], LogoPositions[4]);
                         LogoImage.ScaleToFit(LogoRect.Width, LogoRect.Height);
-                        LogoImage.SetAbsolutePosition(LogoPositions[3] - LogoImage.ScaledWidth + (LogoRect.Width - LogoImage.ScaledWidth) / 2, LogoPositions[2] + (LogoRect.Height - LogoImage.ScaledHeight) / 2);
+                        LogoImage.SetAbsolutePosition(LogoPositions[1] + (LogoRect.Width - LogoImage.ScaledWidth) / 2, LogoPositions[2] + (LogoRect.Height - LogoImage.ScaledHeight) / 2);
                         cb.AddImage(LogoImage);
                     }
                 }
@@ -1170,7 +1170,7 @@ namespace PDFCreation
                     Image LogoImage = Image.GetInstance(imgFolder + "USDA_logo.png");
                     var LogoRect = new iTextSharp.text.Rectangle(LogoPositions[1], LogoPositions[2], LogoPositions[3], LogoPositions[4]);
                     LogoImage.ScaleToFit(LogoRect.Width, LogoRect.Height);
-                    LogoImage.SetAbsolutePosition(LogoPositions[3] - LogoImage.ScaledWidth + (LogoRect.Width - LogoImage.ScaledWidth) / 2, LogoPositions[2] + (LogoRect.Height - LogoImage.ScaledHeight) / 2);
+                    LogoImage.SetAbsolutePosition(LogoPositions[1] + (LogoRect.Width - LogoImage.ScaledWidth) / 2, LogoPositions[2] + (LogoRect.Height - LogoImage.ScaledHeight) / 2);
                     cb.AddImage(LogoImage);
                 }
             }
@@ -1180,7 +1180,7 @@ namespace PDFCreation
                 Image LogoImage = Image.GetInstance(imgFolder + "USDA_logo.png");
                 var LogoRect = new iTextSharp.text.Rectangle(LogoPositions[1], LogoPositions[2], LogoPositions[3], LogoPositions[4]);
                 LogoImage.ScaleToFit(LogoRect.Width, LogoRect.Height);
-                LogoImage.SetAbsolutePosition(LogoPositions[3] - LogoImage.ScaledWidth + (LogoRect.Width - LogoImage.ScaledWidth) / 2, LogoPositions[2] + (LogoRect.Height - LogoImage.ScaledHeight) / 2);
+                LogoImage.SetAbsolutePosition(LogoPositions[1] + (LogoRect.Width - LogoImage.ScaledWidth) / 2, LogoPositions[2] + (LogoRect.Height - LogoImage.ScaledHeight) / 2);
                 cb.AddImage(LogoImage);
             }
 
@@ -1191,7 +1191,7 @@ namespace PDFCreation
                 Image SigImage = Image.GetInstance(inspection.Inspector.Signature);
                 var SigRect = new iTextSharp.text.Rectangle(SigPositions[1], SigPositions[2], SigPositions[3], SigPositions[4]);
                 SigImage.ScaleToFit(SigRect.Width, SigRect.Height);
-                SigImage.SetAbsolutePosition(SigPositions[3] - SigImage.ScaledWidth + (SigRect.Width - SigImage.ScaledWidth) / 2, SigPositions[2] + (SigRect.Height - SigImage.ScaledHeight) / 2);
+                SigImage.SetAbsolutePosition(SigPositions[1] + (SigRect.Width - SigImage.ScaledWidth) / 2, SigPositions[2] + (SigRect.Height - SigImage.ScaledHeight) / 2);
                 cb.AddImage(SigImage);
             }
 
@@ -1573,7 +1573,7 @@ namespace PDFCreation
                 Image LogoImage = Image.GetInstance(inspectionCompanyConfig.Logo);
                 var LogoRect = new iTextSharp.text.Rectangle(LogoPositions[1], LogoPositions[2], LogoPositions[3], LogoPositions[4]);
                 LogoImage.ScaleToFit(LogoRect.Width, LogoRect.Height);
-                LogoImage.SetAbsolutePosition(LogoPositions[3] - LogoImage.ScaledWidth + (LogoRect.Width - LogoImage.ScaledWidth) / 2 + 10, LogoPositions[2] + (LogoRect.Height - LogoImage.ScaledHeight) / 2);
+                LogoImage.SetAbsolutePosition(LogoPositions[1] + (LogoRect.Width - LogoImage.ScaledWidth) / 2 + 10, LogoPositions[2] + (LogoRect.Height - LogoImage.ScaledHeight) / 2);
                 cb.AddImage(LogoImage);
             }
 
@@ -1587,7 +1587,7 @@ namespace PDFCreation
                 float[] WatermarkPositions = fields.GetFieldPositions("Watermark");
                 var WatermarkRect = new iTextSharp.text.Rectangle(WatermarkPositions[1], WatermarkPositions[2], WatermarkPositions[3], WatermarkPositions[4]);
                 WatermarkImage.ScaleToFit(WatermarkRect.Width, WatermarkRect.Height);
-                WatermarkImage.SetAbsolutePosition(WatermarkPositions[3] - WatermarkImage.ScaledWidth + (WatermarkRect.Width - WatermarkImage.ScaledWidth) / 2, WatermarkPositions[2] + (WatermarkRect.Height - WatermarkImage.ScaledHeight) / 2);
+                WatermarkImage.SetAbsolutePosition(WatermarkPositions[1] + (WatermarkRect.Width - WatermarkImage.ScaledWidth) / 2, WatermarkPositions[2] + (WatermarkRect.Height - WatermarkImage.ScaledHeight) / 2);
                 cb.AddImage(WatermarkImage);
             }
 
