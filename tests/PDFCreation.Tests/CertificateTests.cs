@@ -87,6 +87,15 @@ public class CertificateTests : PdfTest
         Assert.Equal("Pat Grader", fields["SignatureText"]);
         // the signature (60 wide) and, with no company logo, the USDA logo (180 wide)
         Assert.Equal(new[] { 60, 180 }, StampedImages(creator.filename).Select(i => i.Item1));
+        // each is centred in its box: logo first, then the signature
+        var placed = ImagePlacements(creator.filename);
+        var boxes = new[] { FieldBox(creator.filename, "Logo"), FieldBox(creator.filename, "SignatureImage") };
+        Assert.Equal(2, placed.Count);
+        for (int i = 0; i < 2; i++)
+        {
+            Assert.Equal((boxes[i][0] + boxes[i][2]) / 2, placed[i][0] + placed[i][2] / 2, 2);
+            Assert.Equal((boxes[i][1] + boxes[i][3]) / 2, placed[i][1] + placed[i][3] / 2, 2);
+        }
     }
 
     [Fact]

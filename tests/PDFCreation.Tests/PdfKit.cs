@@ -103,4 +103,22 @@ public abstract class PdfTest : IDisposable
         reader.Close();
         return result;
     }
+
+    // Where page 1 draws its images (left, bottom, width, height), and the box of a field.
+    protected static List<float[]> ImagePlacements(string pdf)
+    {
+        var reader = new PdfReader(pdf);
+        string content = System.Text.Encoding.ASCII.GetString(reader.GetPageContent(1));
+        reader.Close();
+        return System.Text.RegularExpressions.Regex.Matches(content, @"(\S+) 0 0 (\S+) (\S+) (\S+) cm /\w+ Do").Cast<System.Text.RegularExpressions.Match>()
+            .Select(m => new[] { 3, 4, 1, 2 }.Select(g => float.Parse(m.Groups[g].Value, CultureInfo.InvariantCulture)).ToArray()).ToList();
+    }
+
+    protected static float[] FieldBox(string pdf, string field)
+    {
+        var reader = new PdfReader(pdf);
+        float[] positions = reader.AcroFields.GetFieldPositions(field);
+        reader.Close();
+        return positions.Skip(1).ToArray();
+    }
 }
