@@ -1023,11 +1023,18 @@ namespace GradeCalculation
                                             if (limit.Remarks.Contains("%%value%%"))
                                             {
                                                 remark = limit.Remarks.Replace("%%value%%", ifd.DisplayValue);
+                                                if (!data.Remarks.ContainsKey(remark))
+                                                {
+                                                    data.Remarks.Add(remark, Convert.ToDecimal(ifd.Value));
+                                                }
                                             }
-                                            // Unlike the other branches this Add has no key check
-                                            // and stores the factor id, so a repeated remark
-                                            // throws.
-                                            data.Remarks.Add(remark, limit.FactorId);
+                                            else
+                                            {
+                                                if (!data.Remarks.ContainsKey(remark))
+                                                {
+                                                    data.Remarks.Add(remark, 0);
+                                                }
+                                            }
                                         }
                                         if (!string.IsNullOrWhiteSpace(limit.SpecialGrade))
                                         {

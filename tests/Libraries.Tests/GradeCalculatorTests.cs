@@ -19,7 +19,8 @@ public class GradeCalculatorTests
         // TW 57.25 is grade 2 and DKT 1.5 grade 1: the worst grade wins.
         Assert.Equal("2", calc.gradeData.Grade);
         Assert.Equal("U.S. No. 2 " + typeName + ", Infested, Tough, Dockage 1.2%", calc.gradeData.OfficalGradeText);
-        Assert.Equal(new Dictionary<string, decimal> { { "Moisture 14.2%", 14.2m } }, calc.gradeData.Remarks);
+        // M and DKG both pass a no-grade max limit remarked "Checked": it is kept once, at 0.
+        Assert.Equal(new Dictionary<string, decimal> { { "Moisture 14.2%", 14.2m }, { "Checked", 0m } }, calc.gradeData.Remarks);
         Assert.Equal(Grain.M, calc.gradeData.SpecialGrade["Tough"]);
         Assert.Equal(-1L, calc.gradeData.SpecialGrade["Infested"]);
         Assert.Equal(new[] { "Moisture 14.2 %" }, calc.gradeData.CertificateText);

@@ -50,6 +50,8 @@ public class Grain : GrainFactorData
             Lim(a, M, "None", "", "", "TENTH", "%").Remarks = "Moisture %%value%%%";
             Lim(a, M, "None", "min", "13.6", "TENTH", "%").SpecialGrade = "Tough";
             Lim(a, DKG, "None", "", "", "TCTENTH", "%").SpecialGrade = "Dockage XX%";
+            Lim(a, M, "None", "max", "20", "TENTH", "%").Remarks = "Checked";
+            Lim(a, DKG, "None", "max", "20", "TCTENTH", "%").Remarks = "Checked";
             Lim(a, STONES, "Sample", "max", "4", "WHOLE", "ct");
             Lim(a, STONES, "Sample", "max", "0.1", "TENTH", "%");
             Lim(a, IDK, "Sample", "min_Stage1", "1", "WHOLE", "ct");
