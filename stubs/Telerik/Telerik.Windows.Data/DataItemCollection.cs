@@ -1,22 +1,19 @@
-// Stand-in for Telerik.Windows.Data (Telerik UI for WPF): the paged, grouped item view behind a RadGridView.
+// Stand-in for Telerik.Windows.Data (Telerik UI for WPF): the paged item view behind a RadGridView.
 using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Collections.Specialized;
-using System.ComponentModel;
 using System.Linq;
 
 namespace Telerik.Windows.Data
 {
     /// <summary>
-    /// The items a grid shows: its source (or the items added to it), cut into pages of PageSize
-    /// (0 = one page) and, while GroupDescriptors hold any, grouped by the keys they give.
+    /// The items a grid shows: its source, cut into pages of PageSize (0 = one page).
     /// </summary>
-    public class DataItemCollection : IList, INotifyCollectionChanged, INotifyPropertyChanged
+    public class DataItemCollection : IList, INotifyCollectionChanged
     {
         private IEnumerable source;
-        private readonly ArrayList ownItems = new ArrayList();
         private List<object> page = new List<object>();
         private int pageSize;
         private int pageIndex;
@@ -24,17 +21,15 @@ namespace Telerik.Windows.Data
         public DataItemCollection()
         {
             GroupDescriptors = new ObservableCollection<GroupDescriptorBase>();
-            GroupDescriptors.CollectionChanged += (s, e) => Refresh();
         }
 
         public event NotifyCollectionChangedEventHandler CollectionChanged;
-        public event PropertyChangedEventHandler PropertyChanged;
 
         public ObservableCollection<GroupDescriptorBase> GroupDescriptors { get; private set; }
 
         private IEnumerable SourceCollection
         {
-            get { return source ?? ownItems; }
+            get { return source ?? new object[0]; }
         }
 
         public void SetSource(IEnumerable newSource)
@@ -97,38 +92,14 @@ namespace Telerik.Windows.Data
             return true;
         }
 
-        /// <summary>Top-level groups of the current page, or null while nothing is grouped.</summary>
-        public ReadOnlyCollection<object> Groups { get; private set; }
+        /// <summary>Always null: the grid has no group panel, so nothing is grouped.</summary>
+        public ReadOnlyCollection<object> Groups { get; }
 
         public void Refresh()
         {
             List<object> all = All();
             page = pageSize > 0 ? all.Skip(pageIndex * pageSize).Take(pageSize).ToList() : all;
-            Groups = GroupDescriptors.Count > 0 ? new ReadOnlyCollection<object>(BuildGroups(page, 0, null).Cast<object>().ToList()) : null;
             if (CollectionChanged != null) CollectionChanged(this, new NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Reset));
-            if (PropertyChanged != null)
-            {
-                PropertyChanged(this, new PropertyChangedEventArgs("Count"));
-                PropertyChanged(this, new PropertyChangedEventArgs("Item[]"));
-                PropertyChanged(this, new PropertyChangedEventArgs("PageCount"));
-            }
-        }
-
-        private List<QueryableCollectionViewGroup> BuildGroups(IEnumerable<object> items, int level, QueryableCollectionViewGroup parent)
-        {
-            GroupDescriptorBase descriptor = GroupDescriptors[level];
-            var groups = items.GroupBy(i => descriptor != null ? descriptor.GetKey(i) : null).ToList();
-            var result = new List<QueryableCollectionViewGroup>();
-            foreach (var g in groups.OrderBy(g => g.Key))
-            {
-                var group = new QueryableCollectionViewGroup(g.Key, g.ToList(), parent);
-                if (level + 1 < GroupDescriptors.Count)
-                {
-                    group.SetSubgroups(BuildGroups(g, level + 1, group));
-                }
-                result.Add(group);
-            }
-            return result;
         }
 
         public object this[int index]
@@ -144,17 +115,12 @@ namespace Telerik.Windows.Data
 
         public int Add(object value)
         {
-            IList list = SourceCollection as IList;
-            int index = list.Add(value);
-            if (!(list is INotifyCollectionChanged)) Refresh();
-            return index;
+            throw new NotSupportedException();
         }
 
         public void Clear()
         {
-            IList list = SourceCollection as IList;
-            list.Clear();
-            if (!(list is INotifyCollectionChanged)) Refresh();
+            throw new NotSupportedException();
         }
 
         public bool Contains(object value)
@@ -169,9 +135,7 @@ namespace Telerik.Windows.Data
 
         public void Insert(int index, object value)
         {
-            IList list = SourceCollection as IList;
-            list.Insert(pageIndex * pageSize + index, value);
-            if (!(list is INotifyCollectionChanged)) Refresh();
+            throw new NotSupportedException();
         }
 
         public void Remove(object value)

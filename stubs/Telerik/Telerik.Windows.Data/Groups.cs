@@ -1,8 +1,6 @@
 // Stand-in for Telerik.Windows.Data (Telerik UI for WPF): groups and group descriptors.
 using System.Collections;
-using System.Collections.Generic;
 using System.Collections.ObjectModel;
-using System.Linq;
 
 namespace Telerik.Windows.Data
 {
@@ -11,30 +9,20 @@ namespace Telerik.Windows.Data
         IGroup ParentGroup { get; }
     }
 
+    /// <summary>A group of a grid's items. Nothing is grouped (see DataItemCollection.Groups), so none is made.</summary>
     public class QueryableCollectionViewGroup : IGroup
     {
-        private ReadOnlyCollection<IGroup> subgroups = new ReadOnlyCollection<IGroup>(new List<IGroup>());
-
-        internal QueryableCollectionViewGroup(object key, IList items, IGroup parent)
+        private QueryableCollectionViewGroup()
         {
-            Key = key;
-            Items = items;
-            ParentGroup = parent;
-            AggregateResults = new ReadOnlyCollection<AggregateResult>(new AggregateResult[0]);
         }
 
         public object Key { get; private set; }
         public IGroup ParentGroup { get; private set; }
         public IList Items { get; private set; }
         public int ItemCount { get { return Items.Count; } }
-        public bool HasSubgroups { get { return subgroups.Count > 0; } }
-        public ReadOnlyCollection<IGroup> Subgroups { get { return subgroups; } }
+        public bool HasSubgroups { get; private set; }
+        public ReadOnlyCollection<IGroup> Subgroups { get; private set; }
         public ReadOnlyCollection<AggregateResult> AggregateResults { get; private set; }
-
-        internal void SetSubgroups(IEnumerable<QueryableCollectionViewGroup> groups)
-        {
-            subgroups = new ReadOnlyCollection<IGroup>(groups.Cast<IGroup>().ToList());
-        }
     }
 
     /// <summary>
@@ -50,9 +38,8 @@ namespace Telerik.Windows.Data
         public object FormattedValue { get; private set; }
     }
 
-    /// <summary>Tells the key an item is grouped under.</summary>
+    /// <summary>A grid's group descriptor; no kind of it exists, so GroupDescriptors stays empty.</summary>
     public abstract class GroupDescriptorBase
     {
-        public abstract object GetKey(object item);
     }
 }
