@@ -30,11 +30,6 @@ namespace Telerik.Windows.Controls
         }
 
         internal DataGridLength Length { get; private set; }
-
-        internal static GridViewLength Auto
-        {
-            get { return new GridViewLength(DataGridLength.Auto); }
-        }
     }
 
     public class GridViewLengthConverter : TypeConverter
@@ -58,10 +53,6 @@ namespace Telerik.Windows.Controls
     /// </summary>
     public class GridViewColumn : FrameworkContentElement
     {
-        private GridViewLength width = GridViewLength.Auto;
-        private bool isVisible = true;
-        private int displayIndex = -1;
-
         public GridViewColumn()
         {
             DataColumn = new GridViewCellColumn(this);
@@ -77,12 +68,7 @@ namespace Telerik.Windows.Controls
 
         public GridViewLength Width
         {
-            get { return width; }
-            set
-            {
-                width = value;
-                DataColumn.Width = value.Length;
-            }
+            set { DataColumn.Width = value.Length; }
         }
 
         public double ActualWidth
@@ -98,22 +84,12 @@ namespace Telerik.Windows.Controls
 
         public bool IsVisible
         {
-            get { return isVisible; }
-            set
-            {
-                isVisible = value;
-                DataColumn.Visibility = value ? Visibility.Visible : Visibility.Collapsed;
-            }
+            set { DataColumn.Visibility = value ? Visibility.Visible : Visibility.Collapsed; }
         }
 
         public int DisplayIndex
         {
-            get { return DataColumn.OwnerGrid != null ? DataColumn.DisplayIndex : displayIndex; }
-            set
-            {
-                displayIndex = value;
-                if (DataColumn.OwnerGrid != null) DataColumn.DisplayIndex = value;
-            }
+            get { return DataColumn.OwnerGrid != null ? DataColumn.DisplayIndex : -1; }
         }
 
         private string uniqueName;

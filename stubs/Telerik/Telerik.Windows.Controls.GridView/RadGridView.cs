@@ -29,7 +29,7 @@ namespace Telerik.Windows.Controls
 namespace Telerik.Windows.Controls.GridView
 {
     /// <summary>
-    /// The grid: shows Items (its ItemsSource, paged and grouped by DataItemCollection) in the
+    /// The grid: shows Items (its ItemsSource, paged by DataItemCollection) in the
     /// columns of Columns, through a DataGrid whose rows are GridViewRows.
     /// </summary>
     public class GridViewDataControl : Control
@@ -160,7 +160,6 @@ namespace Telerik.Windows.Controls.GridView
 
         public GridViewCellInfo CurrentCellInfo
         {
-            get { return new GridViewCellInfo(grid.CurrentCell.Item, CurrentColumn); }
             set
             {
                 if (value == null || value.Item == null || value.Column == null) return;
