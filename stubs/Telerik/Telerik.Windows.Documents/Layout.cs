@@ -86,23 +86,11 @@ namespace Telerik.Windows.Documents.Layout
         public int PageNumber { get; private set; }
     }
 
-    /// <summary>The document's layout: the page it is on while being written (the first page before).</summary>
+    /// <summary>The document's layout; its children are never read, only counted by a caller that drops the count.</summary>
     public class DocumentLayoutBox : LayoutBox
     {
-        private readonly RadDocument document;
-
-        internal DocumentLayoutBox(RadDocument document)
+        internal DocumentLayoutBox()
         {
-            this.document = document;
-        }
-
-        public override IEnumerable<LayoutBox> Children
-        {
-            get
-            {
-                int pages = document.CurrentPageNumber > 0 ? document.CurrentPageNumber : 1;
-                return Enumerable.Range(1, pages).Select(n => (LayoutBox)new SectionLayoutBox(n));
-            }
         }
     }
 }

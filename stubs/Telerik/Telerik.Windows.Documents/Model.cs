@@ -64,12 +64,6 @@ namespace Telerik.Windows.Documents.Model
             item.Parent = owner;
             base.InsertItem(index, item);
         }
-
-        protected override void SetItem(int index, T item)
-        {
-            item.Parent = owner;
-            base.SetItem(index, item);
-        }
     }
 
     public class RadDocument : DocumentElement
@@ -85,7 +79,7 @@ namespace Telerik.Windows.Documents.Model
             Sections = new DocumentElementCollection<Section>(this);
             SectionDefaultPageMargin = new Padding(96, 96, 96, 96);
             CaretPosition = new DocumentPosition(this);
-            DocumentLayoutBox = new DocumentLayoutBox(this);
+            DocumentLayoutBox = new DocumentLayoutBox();
         }
 
         public DocumentElementCollection<Section> Sections { get; private set; }
@@ -376,11 +370,9 @@ namespace Telerik.Windows.Documents.Model
 
     public static class CodeBasedFieldFactory
     {
-        private static readonly Dictionary<string, Func<CodeBasedField>> factories = new Dictionary<string, Func<CodeBasedField>>(StringComparer.OrdinalIgnoreCase);
-
+        /// <summary>Nothing looks a field type up, so the registration is not kept.</summary>
         public static void RegisterFieldType(string fieldTypeName, Func<CodeBasedField> factory)
         {
-            factories[fieldTypeName] = factory;
         }
     }
 
