@@ -1,6 +1,5 @@
 // Stand-in for SigPlusNET, the signature pad's Windows Forms control (namespace Topaz).
 // No pad is attached: while the tablet is on, the mouse drawn over the control gives the signature's points.
-using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Drawing.Drawing2D;
@@ -15,7 +14,6 @@ namespace Topaz
         private int imageXSize = 250;
         private int imageYSize = 75;
         private int penWidth = 1;
-        private int justifyMode;
 
         public SigPlusNET()
         {
@@ -47,7 +45,6 @@ namespace Topaz
 
         public void SetJustifyMode(int mode)
         {
-            justifyMode = mode;
         }
 
         public void SetImageXSize(int size)
@@ -77,7 +74,7 @@ namespace Topaz
         {
         }
 
-        /// <summary>The strokes drawn so far, on an image of the set size; justify mode 5 fits them to it.</summary>
+        /// <summary>The strokes drawn so far, scaled from the control to an image of the set size.</summary>
         public Image GetSigImage()
         {
             var bitmap = new Bitmap(imageXSize, imageYSize);
@@ -88,28 +85,11 @@ namespace Topaz
                 g.SmoothingMode = SmoothingMode.AntiAlias;
                 float scaleX = Width > 0 ? (float)imageXSize / Width : 1f;
                 float scaleY = Height > 0 ? (float)imageYSize / Height : 1f;
-                float offsetX = 0, offsetY = 0;
-                if (justifyMode == 5 && NumberOfTabletPoints() > 1)
-                {
-                    int minX = int.MaxValue, minY = int.MaxValue, maxX = int.MinValue, maxY = int.MinValue;
-                    foreach (List<Point> stroke in strokes)
-                    {
-                        foreach (Point p in stroke)
-                        {
-                            minX = Math.Min(minX, p.X); maxX = Math.Max(maxX, p.X);
-                            minY = Math.Min(minY, p.Y); maxY = Math.Max(maxY, p.Y);
-                        }
-                    }
-                    float scale = Math.Min((float)imageXSize / Math.Max(1, maxX - minX), (float)imageYSize / Math.Max(1, maxY - minY));
-                    scaleX = scaleY = scale;
-                    offsetX = -minX * scale;
-                    offsetY = -minY * scale;
-                }
                 foreach (List<Point> stroke in strokes)
                 {
                     for (int i = 1; i < stroke.Count; i++)
                     {
-                        g.DrawLine(pen, stroke[i - 1].X * scaleX + offsetX, stroke[i - 1].Y * scaleY + offsetY, stroke[i].X * scaleX + offsetX, stroke[i].Y * scaleY + offsetY);
+                        g.DrawLine(pen, stroke[i - 1].X * scaleX, stroke[i - 1].Y * scaleY, stroke[i].X * scaleX, stroke[i].Y * scaleY);
                     }
                 }
             }
