@@ -535,5 +535,4 @@ namespace POCO_Entities
         private ObjectSet<POCO_Entities.WebCertificateNotification> _webCertificateNotifications;
     }
 
-
 }
