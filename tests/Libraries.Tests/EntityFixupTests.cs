@@ -42,29 +42,15 @@ public class EntityFixupTests
     }
 
     [Fact]
-    public void ChangingAKeyDropsANavigationThatNoLongerMatches()
-    {
-        var acc = new ACCAbbreviation { ACCAbbreviationId = 2 };
-        var insp = new Inspection { ACCAbbreviation = acc };
-        Assert.Equal(2, insp.ACCAbbreviationId);
-        Assert.Contains(insp, acc.Inspections);
-
-        insp.ACCAbbreviationId = 2;
-        Assert.Same(acc, insp.ACCAbbreviation);
-
-        insp.ACCAbbreviationId = 3;
-        Assert.Null(insp.ACCAbbreviation);
-        Assert.DoesNotContain(insp, acc.Inspections);
-        Assert.Equal(3, insp.ACCAbbreviationId);
-    }
-
-    [Fact]
-    public void ANullableKeyKeepsTheAssignedValueAndFollowsAClearedNavigation()
+    public void AChangedKeyDropsItsNavigationAndAClearedNavigationClearsTheKey()
     {
         var dns = new Subclass { SubclassId = 30 };
         var acc = new ACCAbbreviation { Subclass = dns };
         Assert.Equal(30, acc.SubclassId);
         Assert.Contains(acc, dns.ACCAbbreviations);
+
+        acc.SubclassId = 30;
+        Assert.Same(dns, acc.Subclass);
 
         acc.SubclassId = 31;
         Assert.Null(acc.Subclass);

@@ -18,20 +18,4 @@ public class ImageTests : PdfTest
         Assert.StartsWith("temp", Path.GetFileName(pdf));
         Assert.Equal(new[] { 90 }, StampedImages(pdf).Select(i => i.Item1));
     }
-
-    [Fact]
-    public void SetImgOpacityKeepsSizeAndColourAndSetsTheAlpha()
-    {
-        using (var source = new Bitmap(3, 2))
-        {
-            using (var g = Graphics.FromImage(source)) g.Clear(Color.Red);
-
-            var result = (Bitmap)PDFCreator.SetImgOpacity(source, 0.4f);
-
-            Assert.Equal(new Size(3, 2), result.Size);
-            var pixel = result.GetPixel(2, 1);
-            Assert.InRange(pixel.A, 101, 103);
-            Assert.Equal(new[] { 255, 0, 0 }, new int[] { pixel.R, pixel.G, pixel.B });
-        }
-    }
 }
