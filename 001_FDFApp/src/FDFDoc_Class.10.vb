@@ -132,7 +132,7 @@ Partial Public Class FDFDoc_Class
                 For Each aFDFField In _FDF(_CurFDFDoc).struc_FDFFields
                     If CaseSensitive Then
                         If aFDFField.FieldName = FieldName Then
-                            argFDFValues = aFDFField.FieldValue
+                            argFDFValues = aFDFField.FieldValue?.Clone()
                             ' A single empty value falls through to the Else and returns Nothing
                             ' rather than an array.
                             If argFDFValues.Length = 1 And argFDFValues(0) <> "" Then
@@ -143,9 +143,6 @@ Partial Public Class FDFDoc_Class
 
                                 Return argFDFValues
                             ElseIf argFDFValues.Length > 1 Then
-                                ' Keeps every entry but the last, so a field holding 3 values
-                                ' returns its first 2.
-                                ReDim Preserve argFDFValues(argFDFValues.Length - 2)
                                 ' arrTo only drives the count; each pass trims argFDFValues(arr)
                                 ' by index. arr starts at 0 here because every match returns
                                 ' before this loop could run a second time.
@@ -164,7 +161,7 @@ Partial Public Class FDFDoc_Class
                         ' Case-insensitive matching also skips fields whose value array is Nothing
                         ' and keeps searching.
                         If LCase(aFDFField.FieldName) = LCase(FieldName) And aFDFField.FieldValue IsNot Nothing Then
-                            argFDFValues = aFDFField.FieldValue
+                            argFDFValues = aFDFField.FieldValue.Clone()
                             If argFDFValues.Length > 0 Then
                                 If argFDFValues.Length = 1 And argFDFValues(0) <> "" Then
                                     argFDFValues(0) = argFDFValues(0).TrimStart(Chr(40)) 'Trim chr(40)
@@ -172,7 +169,6 @@ Partial Public Class FDFDoc_Class
 
                                     Return argFDFValues
                                 ElseIf argFDFValues.Length > 1 Then
-                                    ReDim Preserve argFDFValues(argFDFValues.Length - 2)
                                     For Each arrTo In argFDFValues
                                         argFDFValues(arr) = argFDFValues(arr).TrimStart(Chr(40)) 'Trim chr(40)
                                         argFDFValues(arr) = argFDFValues(arr).TrimEnd(Chr(41)) 'Trim chr(41)
@@ -224,14 +220,13 @@ Partial Public Class FDFDoc_Class
                     For Each aFDFField In .struc_FDFFields
                         If CaseSensitive Then
                             If aFDFField.FieldName = FieldName Then
-                                argFDFValues = aFDFField.FieldValue
+                                argFDFValues = aFDFField.FieldValue?.Clone()
                                 If argFDFValues.Length = 1 And argFDFValues(0) <> "" Then
                                     argFDFValues(0) = argFDFValues(0).TrimStart(Chr(40)) 'Trim chr(40)
                                     argFDFValues(0) = argFDFValues(0).TrimEnd(Chr(41)) 'Trim chr(41)
 
                                     Return argFDFValues
                                 ElseIf argFDFValues.Length > 1 Then
-                                    ReDim Preserve argFDFValues(argFDFValues.Length - 2)
                                     For Each arrTo In argFDFValues
                                         argFDFValues(arr) = argFDFValues(arr).TrimStart(Chr(40)) 'Trim chr(40)
                                         argFDFValues(arr) = argFDFValues(arr).TrimEnd(Chr(41)) 'Trim chr(41)
@@ -245,7 +240,7 @@ Partial Public Class FDFDoc_Class
                             End If
                         Else
                             If LCase(aFDFField.FieldName) = LCase(FieldName) And aFDFField.FieldValue IsNot Nothing Then
-                                argFDFValues = aFDFField.FieldValue
+                                argFDFValues = aFDFField.FieldValue.Clone()
                                 If argFDFValues.Length > 0 Then
                                     If argFDFValues.Length = 1 And argFDFValues(0) <> "" Then
                                         argFDFValues(0) = argFDFValues(0).TrimStart(Chr(40)) 'Trim chr(40)
@@ -253,7 +248,6 @@ Partial Public Class FDFDoc_Class
 
                                         Return argFDFValues
                                     ElseIf argFDFValues.Length > 1 Then
-                                        ReDim Preserve argFDFValues(argFDFValues.Length - 2)
                                         For Each arrTo In argFDFValues
                                             argFDFValues(arr) = argFDFValues(arr).TrimStart(Chr(40)) 'Trim chr(40)
                                             argFDFValues(arr) = argFDFValues(arr).TrimEnd(Chr(41)) 'Trim chr(41)
@@ -307,14 +301,13 @@ Partial Public Class FDFDoc_Class
                             ' comparing, in both matching modes.
                             If Not (String_IsNullOrEmpty(aFDFField.FieldName)) Then
                                 If aFDFField.FieldName = FieldName Then
-                                    argFDFValues = aFDFField.FieldValue
+                                    argFDFValues = aFDFField.FieldValue?.Clone()
                                     If argFDFValues.Length = 1 And argFDFValues(0) <> "" Then
                                         argFDFValues(0) = argFDFValues(0).TrimStart(Chr(40)) 'Trim chr(40)
                                         argFDFValues(0) = argFDFValues(0).TrimEnd(Chr(41)) 'Trim chr(41)
 
                                         Return argFDFValues
                                     ElseIf argFDFValues.Length > 1 Then
-                                        ReDim Preserve argFDFValues(argFDFValues.Length - 2)
                                         For Each arrTo In argFDFValues
                                             argFDFValues(arr) = argFDFValues(arr).TrimStart(Chr(40)) 'Trim chr(40)
                                             argFDFValues(arr) = argFDFValues(arr).TrimEnd(Chr(41)) 'Trim chr(41)
@@ -330,7 +323,7 @@ Partial Public Class FDFDoc_Class
                         Else
                             If Not (String_IsNullOrEmpty(aFDFField.FieldName)) Then
                                 If LCase(aFDFField.FieldName) = LCase(FieldName) And aFDFField.FieldValue IsNot Nothing Then
-                                    argFDFValues = aFDFField.FieldValue
+                                    argFDFValues = aFDFField.FieldValue.Clone()
                                     If argFDFValues.Length > 0 Then
                                         If argFDFValues.Length = 1 And argFDFValues(0) <> "" Then
                                             argFDFValues(0) = argFDFValues(0).TrimStart(Chr(40)) 'Trim chr(40)
@@ -338,7 +331,6 @@ Partial Public Class FDFDoc_Class
 
                                             Return argFDFValues
                                         ElseIf argFDFValues.Length > 1 Then
-                                            ReDim Preserve argFDFValues(argFDFValues.Length - 2)
                                             For Each arrTo In argFDFValues
                                                 argFDFValues(arr) = argFDFValues(arr).TrimStart(Chr(40)) 'Trim chr(40)
                                                 argFDFValues(arr) = argFDFValues(arr).TrimEnd(Chr(41)) 'Trim chr(41)

@@ -452,8 +452,7 @@ Partial Public Class FDFDoc_Class
             ' This assumes _CurFDFDoc pointed at the last slot, so that it now points at the one
             ' just added.
             _CurFDFDoc = _CurFDFDoc + 1
-            ' Each new template starts with one-element field, action and script arrays, and index
-            ' 0 is the placeholder FDFFieldCount leaves out.
+            ' Each new template starts with one-element field, action and script arrays.
             ReDim _FDF(_CurFDFDoc).struc_FDFFields(0)
             ReDim _FDF(_CurFDFDoc).struc_FDFActions(0)
             ReDim _FDF(_CurFDFDoc).struc_DocScript(0)
@@ -488,8 +487,7 @@ Partial Public Class FDFDoc_Class
         If _FDF(_CurFDFDoc).struc_FDFFields Is Nothing Then
             Return 0
         Else
-            ' One entry is excluded from the count. A freshly created one-element array gives 0.
-            Return _FDF(_CurFDFDoc).struc_FDFFields.Length - 1
+            Return _FDF(_CurFDFDoc).struc_FDFFields.Length
         End If
     End Function
     Public Function XDPFieldCount() As Integer

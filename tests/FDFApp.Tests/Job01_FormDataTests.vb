@@ -4,23 +4,24 @@ Public Class Job01_FormDataTests
     Public Sub BuildsEditsAndReadsBackFormData()
         Dim doc = New FDFApp_Class().FDFCreate()
         doc.FDFSetValue("Name", "Ann", False, True)
-        doc.FDFAddField("City", "Fargo")
-        doc.FDFSetValues("Grains", New String() {"Wheat", "Corn"})
+        doc.FDFAddField("City", "Fargo (West)")
+        doc.FDFSetValues("Grains", New String() {"Wheat", "Corn", "Oats"})
         doc.FDFAddOptField("Agree", "Yes")
         doc.FDFSetOpt("Size", "L", "Large")
         doc.FDFSetValue("Name", "Bob", False, True)
 
         Assert.Equal("Bob", doc.FDFGetValue("Name"))
-        Assert.Equal("Fargo", doc.FDFGetValue("city"))
-        Assert.Equal(New String() {"Wheat", "Corn"}, doc.FDFGetFields("Grains")(0).FieldValue)
-        Assert.Equal(New String() {"Fargo"}, doc.FDFGetValues("City"))
+        ' FDFGetValues trims the value's outer brackets in what it returns, not in the field.
+        Assert.Equal(New String() {"Fargo (West"}, doc.FDFGetValues("City"))
+        Assert.Equal("Fargo (West)", doc.FDFGetValue("city"))
+        Assert.Equal(New String() {"Wheat", "Corn", "Oats"}, doc.FDFGetValues("Grains"))
+        Assert.Equal(New String() {"Wheat", "Corn", "Oats"}, doc.FDFGetFields("Grains")(0).FieldValue)
         Assert.Equal("Yes", doc.FDFGetFields("Agree")(0).DisplayValue(0))
         Assert.Equal("Large", doc.FDFGetFields("Size")(0).DisplayName(0))
         Assert.Equal(New String() {"Name", "City", "Grains", "Agree", "Size"}, doc.FDFGetFields("").Select(Function(f) f.FieldName).ToArray())
         Assert.Equal("City", doc.FDFNextFieldName("Name"))
         Assert.Equal("", doc.FDFNextFieldName("Size"))
-        ' FDFFieldCount leaves out one entry (the first one, by its own rule), so it counts one less.
-        Assert.Equal(4, doc.FDFFieldCount())
+        Assert.Equal(5, doc.FDFFieldCount())
         Assert.False(doc.FDFHasErrors())
     End Sub
 
