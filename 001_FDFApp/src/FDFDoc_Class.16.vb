@@ -260,8 +260,8 @@ Partial Public Class FDFDoc_Class : Implements IDisposable
                                                 ' Names and values are passed through
                                                 ' CheckXMLReservedWords so quotes and angle brackets
                                                 ' cannot end the attribute or element early.
-                                                tmpString = tmpString & "<field name=""" & CheckXMLReservedWords(sFDFField.FieldName & "") & """><value>" & CheckXMLReservedWords(sFDFField.FieldValue(0) & "") & "</value></field>"
-                                            Case FieldType.FldOption And Not sFDFField.FieldValue Is Nothing
+                                                tmpString = tmpString & "<field name=""" & CheckXMLReservedWords(sFDFField.FieldName & "") & """><value>" & CheckXMLReservedWords(FDFCheckCharReverse(sFDFField.FieldValue(0) & "")) & "</value></field>"
+                                            Case FieldType.FldOption And Not sFDFField.FieldValue Is Nothing, FieldType.FldMultiSelect And Not sFDFField.FieldValue Is Nothing
                                                 tString = ""
                                                 xStrArray = sFDFField.FieldValue
                                                 xCounter = 0
@@ -286,7 +286,7 @@ Partial Public Class FDFDoc_Class : Implements IDisposable
                                             ' FieldValue for Nothing, so a textual field with no
                                             ' value throws and empties the whole section.
                                             Case FieldType.FldTextual
-                                                tmpString = tmpString & "<field name=""" & CheckXMLReservedWords(sFDFField.FieldName & "") & """><value>" & CheckXMLReservedWords(sFDFField.FieldValue(0) & "") & "</value></field>"
+                                                tmpString = tmpString & "<field name=""" & CheckXMLReservedWords(sFDFField.FieldName & "") & """><value>" & CheckXMLReservedWords(FDFCheckCharReverse(sFDFField.FieldValue(0) & "")) & "</value></field>"
                                         End Select
                                     End If
                                 Next

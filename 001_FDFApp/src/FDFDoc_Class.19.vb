@@ -130,9 +130,9 @@ Partial Public Class FDFDoc_Class
                                             ' hit, so with several fields of the same name only
                                             ' the earliest one is replaced.
                                             If FieldName.ToLower() = xField.FieldName.ToLower() Then
-                                                ' A replaced value always goes through XDPCheckChar
-                                                ' and is never split on "|", whatever the FieldType.
-                                                xField.FieldValue = New String() {XDPCheckChar(FieldValue)}
+                                                ' A replaced value is never split on "|", whatever
+                                                ' the FieldType.
+                                                xField.FieldValue = New String() {FieldValue}
                                                 xField.FieldEnabled = FieldEnabled
                                                 xField.FieldNum = FieldNum
                                                 xField.FieldType = FieldType
@@ -395,7 +395,7 @@ Partial Public Class FDFDoc_Class
                                     For Each xField In _FDF(FDFDoc).struc_FDFFields
                                         If Not xField.FieldName Is Nothing Then
                                             If FieldName.ToLower() = xField.FieldName.ToLower() Then
-                                                xField.FieldValue = New String() {XDPCheckChar(FieldValue)}
+                                                xField.FieldValue = New String() {FieldValue}
                                                 xField.FieldEnabled = FieldEnabled
                                                 xField.FieldNum = FieldNum
                                                 xField.FieldType = FieldType

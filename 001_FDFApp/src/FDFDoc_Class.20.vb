@@ -92,10 +92,9 @@ Partial Public Class FDFDoc_Class
                                         ' match is replaced; later entries with the same name keep
                                         ' their old values.
                                         If FieldName.ToLower = xField.FieldName.ToLower Then
-                                            ' Replaced values go through XDPCheckChar and are
-                                            ' stored as one string, without the multi-select
-                                            ' wrapping that appended values get.
-                                            xField.FieldValue = New String() {XDPCheckChar(FieldValue)}
+                                            ' Replaced values are stored as one string, without
+                                            ' the multi-select wrapping that appended values get.
+                                            xField.FieldValue = New String() {FieldValue}
                                             xField.FieldEnabled = FieldEnabled
                                             xField.FieldType = FieldType
                                             _FDF(FormNumber).struc_FDFFields(intFld) = xField
@@ -156,8 +155,7 @@ Partial Public Class FDFDoc_Class
                         ReDim _FDF(FormNumber).struc_FDFFields(0)
                         ReDim _FDF(FormNumber).struc_FDFFields(0).FieldValue(0)
                         _FDF(FormNumber).struc_FDFFields(0).FieldName = FieldName
-                        ' Stored through XDPCheckChar here, as with replacements, unlike the
-                        ' append branch above.
+                        ' Stored through XDPCheckChar here, unlike the append branch above.
                         _FDF(FormNumber).struc_FDFFields(0).FieldValue(0) = XDPCheckChar(FieldValue)
                         _FDF(FormNumber).struc_FDFFields(0).FieldType = FieldType
                         _FDF(FormNumber).struc_FDFFields(0).FieldEnabled = FieldEnabled
@@ -246,7 +244,7 @@ Partial Public Class FDFDoc_Class
                                 For Each xField In _FDF(intFormNum).struc_FDFFields
                                     If Not (xField.FieldName Is Nothing) Then
                                         If FieldName.ToLower = xField.FieldName.ToLower Then
-                                            xField.FieldValue = New String() {XDPCheckChar(FieldValue)}
+                                            xField.FieldValue = New String() {FieldValue}
                                             xField.FieldEnabled = FieldEnabled
                                             xField.FieldType = FieldType
                                             _FDF(intFormNum).struc_FDFFields(intFld) = xField
@@ -377,7 +375,7 @@ Partial Public Class FDFDoc_Class
                                             ' numbered 0, while a newly added entry would get
                                             ' FieldNum 2.
                                             If FieldNumber = xField.FieldNum Then
-                                                xField.FieldValue = New String() {XDPCheckChar(FieldValue)}
+                                                xField.FieldValue = New String() {FieldValue}
                                                 xField.FieldEnabled = FieldEnabled
                                                 xField.FieldType = FieldType
                                                 _FDF(intFormNum).struc_FDFFields(intFld) = xField

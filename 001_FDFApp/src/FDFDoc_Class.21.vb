@@ -596,7 +596,7 @@ Partial Public Class FDFDoc_Class
                                                     If String_IsNullOrEmpty(fdfField.FieldValue(0)) = True Then
                                                         strXML &= "<" & fdfField.FieldName & "></" & fdfField.FieldName & ">"
                                                     Else
-                                                        strXML &= "<" & fdfField.FieldName & ">" & XDPCheckChar(fdfField.FieldValue(0)) & "</" & fdfField.FieldName & ">"
+                                                        strXML &= "<" & fdfField.FieldName & ">" & XDPCheckChar(FDFCheckCharReverse(fdfField.FieldValue(0))) & "</" & fdfField.FieldName & ">"
                                                     End If
                                                 End If
                                             End If

@@ -81,7 +81,7 @@ Partial Public Class FDFDoc_Class
                                                         ' Only the first value is written, and it goes
                                                         ' through XDPCheckChar before being placed between
                                                         ' the tags.
-                                                        outStr1 = outStr1 & "<" & fdffld.FieldName & ">" & XDPCheckChar(fdffld.FieldValue(0)) & "</" & fdffld.FieldName & ">"
+                                                        outStr1 = outStr1 & "<" & fdffld.FieldName & ">" & XDPCheckChar(FDFCheckCharReverse(fdffld.FieldValue(0))) & "</" & fdffld.FieldName & ">"
                                                     End If
                                                 End If
                                             End If

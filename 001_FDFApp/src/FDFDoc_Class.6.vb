@@ -204,15 +204,14 @@ Partial Public Class FDFDoc_Class
             XDPForm = Me.XDPForm(FormName)
             ' When the form has no FormName or no fields, nothing is changed and no error is
             ' recorded. A missing field, or a form with only one field, goes to XDPAddField
-            ' under the FormName of _FDF(_CurFDFDoc), which may differ from FormName, with
-            ' FieldValue not passed through FDFCheckChar.
+            ' under the FormName of _FDF(_CurFDFDoc), which may differ from FormName.
             If Not XDPForm.FormName Is Nothing And Not XDPForm.struc_FDFFields Is Nothing Then
                 'Set Xml XDP Field Value by XDP Form Name
                 If XDPForm.struc_FDFFields.Length > 1 Then
                     For i = 0 To XDPForm.struc_FDFFields.Length - 1
                         If XDPForm.struc_FDFFields(i).FieldName = FieldName Then
                             XDPForm.struc_FDFFields(i).FieldValue = New String(0) {}
-                            XDPForm.struc_FDFFields(i).FieldValue(0) = FDFCheckChar(FieldValue)
+                            XDPForm.struc_FDFFields(i).FieldValue(0) = FieldValue
                             XDPForm.struc_FDFFields(i).FieldEnabled = FieldEnabled
                             fieldExists = True
                             Exit Sub
@@ -294,7 +293,7 @@ setValue:
                     If Not Me._FDF(_CurFDFDoc).struc_FDFFields(i).FieldName Is Nothing Then
                         If Me._FDF(_CurFDFDoc).struc_FDFFields(i).FieldName = FieldName Then
                             Me._FDF(_CurFDFDoc).struc_FDFFields(i).FieldValue = New String(0) {}
-                            Me._FDF(_CurFDFDoc).struc_FDFFields(i).FieldValue(0) = FDFCheckChar(FieldValue)
+                            Me._FDF(_CurFDFDoc).struc_FDFFields(i).FieldValue(0) = FieldValue
                             Me._FDF(_CurFDFDoc).struc_FDFFields(i).FieldEnabled = FieldEnabled
                             fieldExists = True
                             Exit Sub
@@ -373,7 +372,7 @@ setValue:
                         If Me._FDF(_CurFDFDoc).struc_FDFFields(i).FieldName = FieldName Then
                             If Me._FDF(_CurFDFDoc).struc_FDFFields(i).FieldNum = FieldNumber Then
                                 Me._FDF(_CurFDFDoc).struc_FDFFields(i).FieldValue = New String(0) {}
-                                Me._FDF(_CurFDFDoc).struc_FDFFields(i).FieldValue(0) = FDFCheckChar(FieldValue)
+                                Me._FDF(_CurFDFDoc).struc_FDFFields(i).FieldValue(0) = FieldValue
                                 Me._FDF(_CurFDFDoc).struc_FDFFields(i).FieldEnabled = FieldEnabled
                                 fieldExists = True
                                 Exit Sub
@@ -424,7 +423,7 @@ setValue:
                             ' records it.
                             If XDPForm.struc_FDFFields(i).FieldName = FieldName Then
                                 Me._FDF(FormNumber).struc_FDFFields(i).FieldValue = New String(0) {}
-                                Me._FDF(FormNumber).struc_FDFFields(i).FieldValue(0) = FDFCheckChar(FieldValue)
+                                Me._FDF(FormNumber).struc_FDFFields(i).FieldValue(0) = FieldValue
                                 Me._FDF(FormNumber).struc_FDFFields(i).FieldEnabled = FieldEnabled
                                 fieldExists = True
                                 Exit Sub

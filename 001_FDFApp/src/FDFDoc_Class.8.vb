@@ -209,7 +209,7 @@ Partial Public Class FDFDoc_Class
                                 Else
                                     'Output a text field
                                     If Not IsDBNull(ColumnField.FieldValue(0)) Then
-                                        ColumnValue = ColumnField.FieldValue(0) & ""
+                                        ColumnValue = FDFCheckCharReverse(ColumnField.FieldValue(0) & "")
                                     Else
                                         ColumnValue = ""
                                     End If
@@ -232,7 +232,7 @@ Partial Public Class FDFDoc_Class
                         Else
                             'Output a text field
                             If Not IsNothing(ColumnField.FieldValue) Then
-                                ColumnValue = ColumnField.FieldValue(0) & ""
+                                ColumnValue = FDFCheckCharReverse(ColumnField.FieldValue(0) & "")
                             Else
                                 ColumnValue = ""
                             End If

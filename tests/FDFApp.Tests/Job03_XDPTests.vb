@@ -8,13 +8,14 @@ Public Class Job03_XDPTests
         doc.XDPAddField("City", "Fargo", "form1")
         doc.XDPAddSubForm(New String() {"form1"}, "lot", "form.pdf")
         doc.XDPAddField("Weight", "60", "lot")
-        doc.XDPSetValue("Name", "Bob & Co", "form1")
+        doc.XDPSetValue("Name", "O'Brien & Co", "form1")
+        doc.XDPAddField("City", "No. 1 (heavy)", "form1")
         doc.XDPSetValue("Weight", "61", "lot")
         Dim png = New Byte() {137, 80, 78, 71, 13, 10, 26, 10, 1, 2, 3}
         doc.XDP_Add_ImageField("Logo", "form1", FDFDoc_Class.ImageFieldMime.PNG, png)
 
-        Assert.Equal("Bob & Co", doc.XDPGetValue("Name", "form1"))
-        Assert.Equal("Fargo", doc.XDPGetValue("city", "form1"))
+        Assert.Equal("O'Brien & Co", doc.XDPGetValue("Name", "form1"))
+        Assert.Equal("No. 1 (heavy)", doc.XDPGetValue("city", "form1"))
         Assert.Equal("61", doc.XDPGetValue("Weight", "lot"))
         Assert.Equal(1, doc.XDPFormNumber(New String() {"form1", "lot"}))
         Assert.Equal("form1/lot", doc.XDPForm("lot").FormLevel)
@@ -27,7 +28,8 @@ Public Class Job03_XDPTests
         xml.LoadXml(xdp)
         Dim ns As New System.Xml.XmlNamespaceManager(xml.NameTable)
         ns.AddNamespace("xfa", "http://www.xfa.org/schema/xfa-data/1.0/")
-        Assert.Equal("Bob & Co", xml.SelectSingleNode("//xfa:data/form1/Name", ns).InnerText)
+        Assert.Equal("O'Brien & Co", xml.SelectSingleNode("//xfa:data/form1/Name", ns).InnerText)
+        Assert.Equal("No. 1 (heavy)", xml.SelectSingleNode("//xfa:data/form1/City", ns).InnerText)
         Assert.Equal("61", xml.SelectSingleNode("//xfa:data/form1/lot/Weight", ns).InnerText)
         Assert.False(doc.FDFHasErrors(), doc.FDFDocErrorsStr())
     End Sub

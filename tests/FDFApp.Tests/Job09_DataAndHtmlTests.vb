@@ -39,11 +39,11 @@ Public Class Job09_DataAndHtmlTests
     <Fact>
     Public Sub WritesHtmlFormsAndReadsPostedForms()
         Dim doc As New FDFDoc_Class()
-        doc.FDFSetValue("Name", "Ann & Bob", False, True)
+        doc.FDFSetValue("Name", "O'Brien & Bob (2)", False, True)
         Dim html = doc.FDFCreateHTMLFormFromFDF("POST", "save.aspx")
         Assert.Contains("action=""save.aspx""", html)
         Assert.Contains("name=""Name""", html)
-        Assert.Contains("Ann &amp; Bob", html)
+        Assert.Contains("value=""O&#39;Brien &amp; Bob (2)""", html)
         Dim rowHtml = doc.FDFCreateHTMLFormFromDataRow(LotTable().Tables(0).Rows(0))
         Assert.Contains("60", rowHtml)
 
