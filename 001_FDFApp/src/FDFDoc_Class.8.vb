@@ -72,7 +72,7 @@ Partial Public Class FDFDoc_Class
                                 _FDF(_CurFDFDoc).struc_FDFFields(I).FieldType = FieldType.FldTextual
                             End If
                             FoundField = True
-                            Return Nothing
+                            Exit For
                         Else
                             FoundOption = False
                         End If

@@ -21,6 +21,8 @@ Public Class Job09_DataAndHtmlTests
     Public Sub MovesValuesBetweenDataSetsRowsAndFormData()
         Dim ds = LotTable()
         Dim doc As New FDFDoc_Class()
+        ' Name is already a field: it takes the column's value, and the next column is still set.
+        doc.FDFSetValue("Name", "Bob", False, True)
         Dim summary = doc.FDFSetValuesFromDataSet(ds)
         Assert.Contains("/T (Weight) /V (60)", summary)
         Assert.Equal("Ann", doc.FDFGetValue("Name"))
