@@ -235,7 +235,7 @@ Partial Public Class FDFDoc_Class
                 If RemoveUsageRights Then ReaderOwner.RemoveUsageRights()
             End If
             pdfStamper = New PdfStamper(ReaderOwner, PDFStream)
-            Set_PDF_Fields_Merge(ReaderOwner, pdfStamper)
+            FDFDocument.Set_PDF_Fields_Merge(ReaderOwner, pdfStamper)
 
             pdfStamper.FormFlattening = Flatten
             pdfStamper.Writer.CloseStream = False
@@ -280,7 +280,7 @@ Partial Public Class FDFDoc_Class
             End If
             pdfStamper = New PdfStamper(ReaderOwner, PDFStream)
             pdfStamper.SetEncryption(EncryptionStrength, OpenPassword, ModificationPassword, Permissions)
-            Set_PDF_Fields_Merge(ReaderOwner, pdfStamper)
+            FDFDocument.Set_PDF_Fields_Merge(ReaderOwner, pdfStamper)
             pdfStamper.FormFlattening = Flatten
             pdfStamper.Writer.CloseStream = False
             pdfStamper.Close()
@@ -598,7 +598,7 @@ Partial Public Class FDFDoc_Class
                 If RemoveUsageRights Then ReaderOwner.RemoveUsageRights()
             End If
             pdfStamper = New PdfStamper(ReaderOwner, PDFStream)
-            Set_PDF_Fields_Merge(ReaderOwner, pdfStamper)
+            FDFDocument.Set_PDF_Fields_Merge(ReaderOwner, pdfStamper)
 
             pdfStamper.FormFlattening = Flatten
             pdfStamper.Writer.CloseStream = False

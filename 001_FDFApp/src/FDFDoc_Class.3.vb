@@ -73,7 +73,7 @@ Partial Public Class FDFDoc_Class
             ' output.
             PDFstamp.SetEncryption(CInt(EncryptionStrength), OpenPassword, ModificationPassword, Permissions)
 
-            Set_PDF_Fields_Merge(iPdfReader, PDFstamp)
+            FDFDocument.Set_PDF_Fields_Merge(iPdfReader, PDFstamp)
 
             PDFstamp.FormFlattening = Flatten
             ' With CloseStream False, PDFstamp.Close() finishes the PDF without closing msPDF,
@@ -371,10 +371,9 @@ Partial Public Class FDFDoc_Class
         Dim pdfstamp As New iTextSharp.text.pdf.PdfStamper(pdfR, msPDF)
         'Set the Encryption on the writer.
         Try
-            ' Encryption and flattening are only set here. They are written when pdfstamp is
-            ' closed.
             pdfstamp.SetEncryption(CInt(EncryptionStrength), OpenPassword, ModificationPassword, Permissions)
             pdfstamp.FormFlattening = Flatten
+            pdfstamp.Close()
         Catch ex As Exception
             ' The .tmp file is deleted on both failure paths and on the success path. When
             ' FileNames is empty it is left in place.
@@ -390,7 +389,7 @@ Partial Public Class FDFDoc_Class
                 Dim _sr As New StreamReader(newPDFFile)
                 Dim _ByteArray() As Byte = New [Byte](CInt(_sr.BaseStream.Length - 1)) {}
                 Dim _b As Integer = 0
-                _sr.BaseStream.Read(_ByteArray, 0, CInt(_sr.BaseStream.Length - 1))
+                _sr.BaseStream.Read(_ByteArray, 0, CInt(_sr.BaseStream.Length))
                 _sr.Close()
                 PDFData = _ByteArray
 
@@ -552,7 +551,7 @@ Partial Public Class FDFDoc_Class
                 Dim _sr As New StreamReader(newPDFFile)
                 Dim _ByteArray() As Byte = New [Byte](CInt(_sr.BaseStream.Length - 1)) {}
                 Dim _b As Integer = 0
-                _sr.BaseStream.Read(_ByteArray, 0, CInt(_sr.BaseStream.Length - 1))
+                _sr.BaseStream.Read(_ByteArray, 0, CInt(_sr.BaseStream.Length))
                 PDFData = _ByteArray
 
                 _sr.Close()
@@ -612,7 +611,7 @@ Partial Public Class FDFDoc_Class
                 Dim _sr As New StreamReader(newPDFFile)
                 Dim _ByteArray() As Byte = New [Byte](CInt(_sr.BaseStream.Length - 1)) {}
                 Dim _b As Integer = 0
-                _sr.BaseStream.Read(_ByteArray, 0, CInt(_sr.BaseStream.Length - 1))
+                _sr.BaseStream.Read(_ByteArray, 0, CInt(_sr.BaseStream.Length))
                 PDFData = _ByteArray
 
                 _sr.Close()
@@ -796,7 +795,7 @@ Partial Public Class FDFDoc_Class
                         Dim tmpMS As New System.IO.MemoryStream
                         Dim pdfByteArray() As Byte
                         pdfByteArray = PDFMergeFDF2Buf(FDFDocs(ix), FDFDocs(ix).FDFGetFile, Flatten, "")
-                        tmpMS.Write(pdfByteArray, 0, pdfByteArray.Length - 1)
+                        tmpMS.Write(pdfByteArray, 0, pdfByteArray.Length)
 
                         ' A new PdfReader is built over the merged bytes for each document, so
                         ' every FDF's output is added as a separate document.
@@ -826,7 +825,7 @@ Partial Public Class FDFDoc_Class
                 Dim _sr As New StreamReader(newPDFFile)
                 Dim _ByteArray() As Byte = New [Byte](CInt(_sr.BaseStream.Length - 1)) {}
                 Dim _b As Integer = 0
-                _sr.BaseStream.Read(_ByteArray, 0, CInt(_sr.BaseStream.Length - 1))
+                _sr.BaseStream.Read(_ByteArray, 0, CInt(_sr.BaseStream.Length))
                 _sr.Close()
                 PDFData = _ByteArray
                 fs.Close()

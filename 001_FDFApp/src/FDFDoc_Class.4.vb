@@ -39,7 +39,7 @@ Partial Public Class FDFDoc_Class
                         Dim msXDP As New MemoryStream
                         'Fill the form data into the PDF street
                         Dim tmp() As Byte = PDFMergeXDP2Buf(FDFDocs(docCount), FDFDocs(docCount).FDFGetFile, Flatten, "")
-                        msXDP.Write(tmp, 0, tmp.Length - 1)
+                        msXDP.Write(tmp, 0, tmp.Length)
                         reader = New PdfReader(msXDP.ToArray)
                         writer.AddDocument(reader)
                     End If
@@ -73,7 +73,7 @@ Partial Public Class FDFDoc_Class
                 Dim sr As New StreamReader(newPDFFile)
                 Dim b(sr.BaseStream.Length - 1) As Byte
                 Dim k As Integer = 0
-                sr.BaseStream.Read(b, 0, sr.BaseStream.Length - 1)
+                sr.BaseStream.Read(b, 0, sr.BaseStream.Length)
                 'Close the final PDF Streamreader 
                 sr.Close()
                 ' PDFData receives the bytes read back from disk, so after a True result the
@@ -114,7 +114,7 @@ Partial Public Class FDFDoc_Class
                         Dim msPDF As New MemoryStream
                         'Fill the form data into the PDF street
                         Dim tmp() As Byte = PDFMergeFDF2Buf(FDFDocs(docCount), PDFFileNames(docCount), Flatten, "")
-                        msPDF.Write(tmp, 0, tmp.Length - 1)
+                        msPDF.Write(tmp, 0, tmp.Length)
                         ' PdfReader reads from the stream's current position, which is the end
                         ' right after Write, so the position is reset to 0.
                         If msPDF.CanSeek Then
@@ -127,7 +127,7 @@ Partial Public Class FDFDoc_Class
                             Dim msXDP As New MemoryStream
                             'Fill the form data into the PDF street
                             Dim tmp() As Byte = PDFMergeFDF2Buf(FDFDocs(docCount), FDFDocs(docCount).FDFGetFile, Flatten, "")
-                            msXDP.Write(tmp, 0, tmp.Length - 1)
+                            msXDP.Write(tmp, 0, tmp.Length)
                             If msXDP.CanSeek Then
                                 msXDP.Position = 0
                             End If
@@ -163,7 +163,7 @@ Partial Public Class FDFDoc_Class
                 Dim sr As New StreamReader(newPDFFile)
                 Dim b(sr.BaseStream.Length - 1) As Byte
                 Dim k As Integer = 0
-                sr.BaseStream.Read(b, 0, sr.BaseStream.Length - 1)
+                sr.BaseStream.Read(b, 0, sr.BaseStream.Length)
                 'Close the final PDF Streamreader 
                 sr.Close()
                 Me.PDFData = b
@@ -199,7 +199,7 @@ Partial Public Class FDFDoc_Class
                         Dim msPDF As New MemoryStream
                         'Fill the form data into the PDF street
                         Dim tmp() As Byte = PDFMergeXDP2Buf(FDFDocs(docCount), PDFFileNames(docCount), Flatten, "")
-                        msPDF.Write(tmp, 0, tmp.Length - 1)
+                        msPDF.Write(tmp, 0, tmp.Length)
                         If msPDF.CanSeek Then
                             msPDF.Position = 0
                         End If
@@ -210,7 +210,7 @@ Partial Public Class FDFDoc_Class
                             Dim msXDP As New MemoryStream
                             'Fill the form data into the PDF street
                             Dim tmp() As Byte = PDFMergeXDP2Buf(FDFDocs(docCount), FDFDocs(docCount).FDFGetFile, Flatten, "")
-                            msXDP.Write(tmp, 0, tmp.Length - 1)
+                            msXDP.Write(tmp, 0, tmp.Length)
                             If msXDP.CanSeek Then
                                 msXDP.Position = 0
                             End If
@@ -244,7 +244,7 @@ Partial Public Class FDFDoc_Class
                 Dim sr As New StreamReader(newPDFFile)
                 Dim b(sr.BaseStream.Length - 1) As Byte
                 Dim k As Integer = 0
-                sr.BaseStream.Read(b, 0, sr.BaseStream.Length - 1)
+                sr.BaseStream.Read(b, 0, sr.BaseStream.Length)
                 'Close the final PDF Streamreader 
                 sr.Close()
                 Me.PDFData = b
@@ -280,7 +280,7 @@ Partial Public Class FDFDoc_Class
                     Dim msXDP As New MemoryStream
                     'Fill the form data into the PDF street
                     Dim tmp() As Byte = PDFMergeFDF2Buf(FDFDocs(docCount), FDFDocs(docCount).FDFGetFile, Flatten, "")
-                    msXDP.Write(tmp, 0, tmp.Length - 1)
+                    msXDP.Write(tmp, 0, tmp.Length)
                     reader = New PdfReader(msXDP.ToArray)
                     'Merge the not filled PDF (FDFDoc.FDFReplaceFileREf=PDF file from template) to the filled PDF streeam
                     writer.AddDocument(reader)
@@ -328,7 +328,7 @@ Partial Public Class FDFDoc_Class
                     Dim msXDP As New MemoryStream
                     'Fill the form data into the PDF street
                     Dim tmp() As Byte = PDFMergeXDP2Buf(FDFDocs(docCount), FDFDocs(docCount).FDFGetFile, Flatten, "")
-                    msXDP.Write(tmp, 0, tmp.Length - 1)
+                    msXDP.Write(tmp, 0, tmp.Length)
                     reader = New PdfReader(msXDP.ToArray)
                     'Merge the not filled PDF (FDFDoc.FDFReplaceFileREf=PDF file from template) to the filled PDF streeam
                     writer.AddDocument(reader)
@@ -376,7 +376,7 @@ Partial Public Class FDFDoc_Class
                     Dim msPDF As New MemoryStream
                     'Fill the form data into the PDF street
                     Dim tmp() As Byte = PDFMergeFDF2Buf(FDFDocs(docCount), xPDFFileName, Flatten, "")
-                    msPDF.Write(tmp, 0, tmp.Length - 1)
+                    msPDF.Write(tmp, 0, tmp.Length)
                     reader = New PdfReader(msPDF.ToArray)
                     'Merge the not filled PDF ( (FDFDoc.FDFGetFile must have content) to the filled PDF streeam
                     writer.AddDocument(reader)
@@ -384,7 +384,7 @@ Partial Public Class FDFDoc_Class
                     Dim msXDP As New MemoryStream
                     'Fill the form data into the PDF street
                     Dim tmp() As Byte = PDFMergeFDF2Buf(FDFDocs(docCount), FDFDocs(docCount).FDFGetFile, Flatten, "")
-                    msXDP.Write(tmp, 0, tmp.Length - 1)
+                    msXDP.Write(tmp, 0, tmp.Length)
                     reader = New PdfReader(msXDP.ToArray)
                     'Merge the not filled PDF (FDFDoc.FDFReplaceFileREf=PDF file from template) to the filled PDF streeam
                     writer.AddDocument(reader)
@@ -431,7 +431,7 @@ Partial Public Class FDFDoc_Class
                     Dim msPDF As New MemoryStream
                     'Fill the form data into the PDF street
                     Dim tmp() As Byte = PDFMergeXDP2Buf(FDFDocs(docCount), xPDFFileName, Flatten, "")
-                    msPDF.Write(tmp, 0, tmp.Length - 1)
+                    msPDF.Write(tmp, 0, tmp.Length)
                     reader = New PdfReader(msPDF.ToArray)
                     'Merge the not filled PDF ( (FDFDoc.FDFGetFile must have content) to the filled PDF streeam
                     writer.AddDocument(reader)
@@ -439,7 +439,7 @@ Partial Public Class FDFDoc_Class
                     Dim msXDP As New MemoryStream
                     'Fill the form data into the PDF street
                     Dim tmp() As Byte = PDFMergeXDP2Buf(FDFDocs(docCount), FDFDocs(docCount).FDFGetFile, Flatten, "")
-                    msXDP.Write(tmp, 0, tmp.Length - 1)
+                    msXDP.Write(tmp, 0, tmp.Length)
                     reader = New PdfReader(msXDP.ToArray)
                     'Merge the not filled PDF (FDFDoc.FDFReplaceFileREf=PDF file from template) to the filled PDF streeam
                     writer.AddDocument(reader)

@@ -40,26 +40,30 @@ Public Class Job07_BatchAndConcatenateTests
         Dim outFile = TestForms.TempPath(".pdf")
         Assert.True(doc.PDFConcatenateForms2File(New Byte()() {File.ReadAllBytes(first), File.ReadAllBytes(second)}, outFile))
         Assert.Equal(2, New PdfReader(outFile).NumberOfPages)
+        Assert.Equal(File.ReadAllBytes(outFile), doc.PDFData)
+        Dim sealedFile = TestForms.TempPath(".pdf")
+        Assert.True(doc.PDFConcatenateForms2File(New String() {first, second}, sealedFile, "open", "owner", PdfWriter.AllowPrinting), doc.FDFDocErrorsStr())
+        Assert.Equal(2, New PdfReader(sealedFile, System.Text.Encoding.ASCII.GetBytes("owner")).NumberOfPages)
+        Assert.Equal(File.ReadAllBytes(sealedFile), doc.PDFData)
 
-        ' Each document names its template; the data comes from the document that merges.
+        ' Each document fills the template it names with its own data, not with the merging document's.
         Dim page1 As New FDFDoc_Class()
         page1.FDFSetFile(first)
+        page1.FDFSetValue("Name", "Ann", False, True)
         Dim page2 As New FDFDoc_Class()
         page2.FDFSetFile(second)
-        doc.FDFSetValue("Name", "Ann", False, True)
-        doc.FDFSetValue("City", "Fargo", False, True)
+        page2.FDFSetValue("City", "Fargo", False, True)
+        doc.FDFSetValue("Name", "Bob", False, True)
         Dim merged = doc.PDFMergeFDFConcatenateForms2Buf(New FDFDoc_Class() {page1, page2})
         Dim reader As New PdfReader(merged)
         Assert.Equal(2, reader.NumberOfPages)
         Assert.Equal("Ann", reader.AcroFields.GetField("Name"))
         Assert.Equal("Fargo", reader.AcroFields.GetField("City"))
 
-        ' The XDP variant fills XFA templates the same way.
+        ' The XDP variant concatenates XFA templates the same way.
         Dim xfa1 As New FDFDoc_Class()
         xfa1.FDFSetFile(TestForms.XfaFormFile())
         Dim xdpDoc As New FDFDoc_Class()
-        xdpDoc.XDPAddForm("form1", "")
-        xdpDoc.XDPAddField("Name", "Bob", "form1")
         Dim xdpMerged = xdpDoc.PDFMergeXDPConcatenateForms2Buf(New FDFDoc_Class() {xfa1, page2})
         Assert.True(xdpMerged IsNot Nothing, xdpDoc.FDFDocErrorsStr())
         Assert.Equal(2, New PdfReader(xdpMerged).NumberOfPages)
