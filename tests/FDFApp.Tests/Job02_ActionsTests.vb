@@ -22,8 +22,7 @@ Public Class Job02_ActionsTests
         Assert.Contains("<< /T (Next)  /A << /S /Named /N /NextPage >>", fdf)
         Assert.Contains("<< /T (Clear)  /A << /S /ResetForm >>", fdf)
         Assert.Contains("<< /T (Help)  /A << /S /URI /URI (http://localhost/help) >>", fdf)
-        Assert.Contains("/JavaScript", fdf)
-        Assert.Contains("var x = 1;", fdf)
+        Assert.Contains("/JavaScript  <<  /Doc [ (Init) (var x = 1;)]", fdf)
         ' iTextSharp reads the saved FDF back.
         Dim reader As New iTextSharp.text.pdf.FdfReader(doc.FDFSavetoBuf(FDFDoc_Class.FDFType.FDF, False))
         Assert.Equal("Ann", reader.GetFieldValue("Name"))
