@@ -21,6 +21,8 @@ Public Class Job09_DataAndHtmlTests
     Public Sub MovesValuesBetweenDataSetsRowsAndFormData()
         Dim ds = LotTable()
         Dim doc As New FDFDoc_Class()
+        ' Name is already a field: it takes the column's value, and the next column is still set.
+        doc.FDFSetValue("Name", "Bob", False, True)
         Dim summary = doc.FDFSetValuesFromDataSet(ds)
         Assert.Contains("/T (Weight) /V (60)", summary)
         Assert.Equal("Ann", doc.FDFGetValue("Name"))
@@ -39,11 +41,11 @@ Public Class Job09_DataAndHtmlTests
     <Fact>
     Public Sub WritesHtmlFormsAndReadsPostedForms()
         Dim doc As New FDFDoc_Class()
-        doc.FDFSetValue("Name", "Ann & Bob", False, True)
+        doc.FDFSetValue("Name", "O'Brien & Bob (2)", False, True)
         Dim html = doc.FDFCreateHTMLFormFromFDF("POST", "save.aspx")
         Assert.Contains("action=""save.aspx""", html)
         Assert.Contains("name=""Name""", html)
-        Assert.Contains("Ann &amp; Bob", html)
+        Assert.Contains("value=""O&#39;Brien &amp; Bob (2)""", html)
         Dim rowHtml = doc.FDFCreateHTMLFormFromDataRow(LotTable().Tables(0).Rows(0))
         Assert.Contains("60", rowHtml)
 
