@@ -1446,47 +1446,37 @@ namespace BRIROTOR
         #endregion
 
         #region Enter moves to the next field
-        private void companyList_PreviewKeyDown(object sender, KeyEventArgs e)
+        /// <summary>
+        /// On Enter, focuses the first of the given fields that is visible (the last one when none
+        /// of the others is) and marks the key handled.
+        /// </summary>
+        private static void MoveOnEnter(KeyEventArgs e, params UIElement[] next)
         {
             if (e.Key == Key.Enter || e.Key == Key.Return)
             {
-                locationList.Focus();
+                (next.FirstOrDefault(x => x.Visibility == Visibility.Visible) ?? next.Last()).Focus();
                 e.Handled = true;
             }
+        }
+
+        private void companyList_PreviewKeyDown(object sender, KeyEventArgs e)
+        {
+            MoveOnEnter(e, locationList);
         }
 
         private void locationList_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            if (e.Key == Key.Enter || e.Key == Key.Return)
-            {
-                DateOfSample.Focus();
-                e.Handled = true;
-            }
+            MoveOnEnter(e, DateOfSample);
         }
 
         private void DateOfSample_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            if (e.Key == Key.Enter || e.Key == Key.Return)
-            {
-                if (PermitNumber.Visibility == Visibility.Visible)
-                {
-                    PermitNumber.Focus();
-                }
-                else
-                {
-                    Identification.Focus();
-                }
-                e.Handled = true;
-            }
+            MoveOnEnter(e, PermitNumber, Identification);
         }
 
         private void PermitNumber_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            if (e.Key == Key.Enter || e.Key == Key.Return)
-            {
-                Identification.Focus();
-                e.Handled = true;
-            }
+            MoveOnEnter(e, Identification);
         }
 
         private void consigneeList_PreviewKeyDown(object sender, KeyEventArgs e)
@@ -1511,11 +1501,7 @@ namespace BRIROTOR
 
         private void carrierList_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            if (e.Key == Key.Enter || e.Key == Key.Return)
-            {
-                SampleMethodComboBox.Focus();
-                e.Handled = true;
-            }
+            MoveOnEnter(e, SampleMethodComboBox);
         }
 
         private void SampleMethodComboBox_PreviewKeyDown(object sender, KeyEventArgs e)
@@ -1530,177 +1516,72 @@ namespace BRIROTOR
 
         private void CarrierInput_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            if (e.Key == Key.Enter || e.Key == Key.Return)
-            {
-                if (BoolTop.Visibility == Visibility.Visible)
-                    BoolTop.Focus();
-                else if (movementList.Visibility == Visibility.Visible)
-                    movementList.Focus();
-                else
-                    grainCode.Focus();
-                e.Handled = true;
-            }
+            MoveOnEnter(e, BoolTop, movementList, grainCode);
         }
 
         private void BoolTop_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            if (e.Key == Key.Enter || e.Key == Key.Return)
-            {
-                if (SampleDepth.Visibility == Visibility.Visible)
-                    SampleDepth.Focus();
-                else if (BoolUserFee.Visibility == Visibility.Visible)
-                    BoolUserFee.Focus();
-                else if (movementList.Visibility == Visibility.Visible)
-                    movementList.Focus();
-                else
-                    grainCode.Focus();
-                e.Handled = true;
-            }
+            MoveOnEnter(e, SampleDepth, BoolUserFee, movementList, grainCode);
         }
 
         private void SampleDepth_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            if (e.Key == Key.Enter || e.Key == Key.Return)
-            {
-                if (BoolUserFee.Visibility == Visibility.Visible)
-                    BoolUserFee.Focus();
-                else if (movementList.Visibility == Visibility.Visible)
-                    movementList.Focus();
-                else
-                    grainCode.Focus();
-                e.Handled = true;
-            }
+            MoveOnEnter(e, BoolUserFee, movementList, grainCode);
         }
 
         private void BoolUserFee_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            if (e.Key == Key.Enter || e.Key == Key.Return)
-            {
-                if (movementList.Visibility == Visibility.Visible)
-                    movementList.Focus();
-                else if (BoolBottomSampled.Visibility == Visibility.Visible)
-                    BoolBottomSampled.Focus();
-                else
-                    grainCode.Focus();
-                e.Handled = true;
-            }
+            MoveOnEnter(e, movementList, BoolBottomSampled, grainCode);
         }
 
         private void movementList_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            if (e.Key == Key.Enter || e.Key == Key.Return)
-            {
-                if (BoolBottomSampled.Visibility == Visibility.Visible)
-                    BoolBottomSampled.Focus();
-                else if (BoolStowageExam.Visibility == Visibility.Visible)
-                    BoolStowageExam.Focus();
-                else
-                    grainCode.Focus();
-                e.Handled = true;
-            }
+            MoveOnEnter(e, BoolBottomSampled, BoolStowageExam, grainCode);
         }
 
         private void BoolBottomSampled_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            if (e.Key == Key.Enter || e.Key == Key.Return)
-            {
-                if (BoolStowageExam.Visibility == Visibility.Visible)
-                    BoolStowageExam.Focus();
-                else if (BoolDelivery.Visibility == Visibility.Visible)
-                    BoolDelivery.Focus();
-                else
-                    grainCode.Focus();
-                e.Handled = true;
-            }
+            MoveOnEnter(e, BoolStowageExam, BoolDelivery, grainCode);
         }
 
         private void BoolStowageExam_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            if (e.Key == Key.Enter || e.Key == Key.Return)
-            {
-                if (BoolDelivery.Visibility == Visibility.Visible)
-                    BoolDelivery.Focus();
-                else
-                    grainCode.Focus();
-                e.Handled = true;
-            }
+            MoveOnEnter(e, BoolDelivery, grainCode);
         }
 
         private void BoolDelivery_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            if (e.Key == Key.Enter || e.Key == Key.Return)
-            {
-                grainCode.Focus();
-                e.Handled = true;
-            }
+            MoveOnEnter(e, grainCode);
         }
 
         private void CommodityComboBox_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            if (e.Key == Key.Enter || e.Key == Key.Return)
-            {
-                if (ClassComboBox.Visibility == Visibility.Visible)
-                    ClassComboBox.Focus();
-                else
-                    TextBox1.Focus();
-                e.Handled = true;
-            }
+            MoveOnEnter(e, ClassComboBox, TextBox1);
         }
 
         private void ClassComboBox_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            if (e.Key == Key.Enter || e.Key == Key.Return)
-            {
-                if (SubclassComboBox.Visibility == Visibility.Visible)
-                    SubclassComboBox.Focus();
-                else
-                    TextBox1.Focus();
-                e.Handled = true;
-            }
+            MoveOnEnter(e, SubclassComboBox, TextBox1);
         }
 
         private void SubclassComboBox_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            if (e.Key == Key.Enter || e.Key == Key.Return)
-            {
-                TextBox1.Focus();
-                e.Handled = true;
-            }
+            MoveOnEnter(e, TextBox1);
         }
 
         private void Quantity_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            if (e.Key == Key.Enter || e.Key == Key.Return)
-            {
-                if (BoolComposite.Visibility == Visibility.Visible)
-                    BoolComposite.Focus();
-                else if (countryList.Visibility == Visibility.Visible)
-                    countryList.Focus();
-                else
-                    Remarks.Focus();
-                e.Handled = true;
-            }
+            MoveOnEnter(e, BoolComposite, countryList, Remarks);
         }
 
         private void BoolComposite_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            if (e.Key == Key.Enter || e.Key == Key.Return)
-            {
-                if (countryList.Visibility == Visibility.Visible)
-                    countryList.Focus();
-                else
-                    Remarks.Focus();
-                e.Handled = true;
-            }
+            MoveOnEnter(e, countryList, Remarks);
         }
 
         private void countryList_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            if (e.Key == Key.Enter || e.Key == Key.Return)
-            {
-                Remarks.Focus();
-                e.Handled = true;
-            }
+            MoveOnEnter(e, Remarks);
         }
 
         private void Remarks_PreviewKeyDown(object sender, KeyEventArgs e)
@@ -1718,44 +1599,22 @@ namespace BRIROTOR
 
         private void inspectorList_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            if (e.Key == Key.Enter || e.Key == Key.Return)
-            {
-                DateOfService.Focus();
-                e.Handled = true;
-            }
+            MoveOnEnter(e, DateOfService);
         }
 
         private void DateOfService_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            if (e.Key == Key.Enter || e.Key == Key.Return)
-            {
-                servicePointList.Focus();
-                e.Handled = true;
-            }
+            MoveOnEnter(e, servicePointList);
         }
 
         private void servicePointList_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            if (e.Key == Key.Enter || e.Key == Key.Return)
-            {
-                if (FreeInspectionCheckbox.Visibility == Visibility.Visible)
-                    FreeInspectionCheckbox.Focus();
-                else
-                    SaveBtn.Focus();
-                e.Handled = true;
-            }
+            MoveOnEnter(e, FreeInspectionCheckbox, SaveBtn);
         }
 
         private void FreeInspectionCheckbox_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            if (e.Key == Key.Enter || e.Key == Key.Return)
-            {
-                if (UnofficialFeesBtn.Visibility == Visibility.Visible)
-                    UnofficialFeesBtn.Focus();
-                else
-                    SaveBtn.Focus();
-                e.Handled = true;
-            }
+            MoveOnEnter(e, UnofficialFeesBtn, SaveBtn);
         }
         #endregion
     }
