@@ -44,8 +44,10 @@ public class StatementTests : PdfTest
         PlaceImage(Personal + "\\StatementImage.png", 100, 130);
         var creator = Creator();
 
-        // one config: the statement goes to the company itself, whatever its id
-        creator.CreateStatement(Company(11, "7015559876"));
+        // one config: the statement goes to the company itself, whatever its id; a logo twice as wide as high
+        var company = Company(11, "7015559876");
+        company.Logo = Png(80, 40, Color.Red);
+        creator.CreateStatement(company);
 
         Assert.StartsWith("statement_", Path.GetFileName(creator.filename));
         var fields = Fields(creator.filename);
@@ -56,9 +58,12 @@ public class StatementTests : PdfTest
         Assert.Equal("Due in 30 days", fields["Comment"]);
         Assert.Equal("Thank you", fields["Comment2"]);
         var images = StampedImages(creator.filename);
-        Assert.Equal(new[] { 40, 50, 100 }, images.Select(i => i.Item1));
+        Assert.Equal(new[] { 50, 80, 100 }, images.Select(i => i.Item1));
         // the watermark is drawn at 5 % opacity
-        Assert.All(images[1].Item3, alpha => Assert.InRange(alpha, 12, 13));
+        Assert.All(images[0].Item3, alpha => Assert.InRange(alpha, 12, 13));
+        // the logo, 10 pt right of its box's centre, ends clear of the company's header
+        float[] logo = ImagePlacements(creator.filename)[0];
+        Assert.All(new[] { "Company", "InfoMail" }, f => Assert.True(logo[0] + logo[2] <= FieldBox(creator.filename, f)[0]));
     }
 
     [Theory]
