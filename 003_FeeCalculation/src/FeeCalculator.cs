@@ -724,9 +724,9 @@ namespace FeeCalculation
                                 continue;
                             }
 
-                            // This only checks that the condition value is true and that the flag
-                            // is set at all. The flag's own value is not compared.
-                            if (!Convert.ToBoolean(condition.Value))
+                            // This checks that the flag is set and that its value equals the
+                            // condition value.
+                            if (insp.BoolBlackLight != Convert.ToBoolean(condition.Value))
                             {
                                 continue;
                             }
@@ -754,15 +754,15 @@ namespace FeeCalculation
 
                 //CXCondition
                 bool cxCheck = true;
-                // A fee can only be blocked here when every one of its conditions, active or not,
+                // A fee can only be blocked here when every one of its active conditions
                 // produced a match. On a Cx ticket it is then blocked unless all of those
                 // conditions are "corrected", so a corrected inspection is charged only by rules
                 // built purely on the corrected check.
-                if (trueCount.Count == fee.FeeConditions.Count && trueCount.Count != 0)
+                if (trueCount.Count == fee.FeeConditions.Where(x => x.BoolActive == true).ToList().Count && trueCount.Count != 0)
                 {
                     if (insp.PanTicketNumber.StartsWith("Cx") || insp.PanTicketNumber.EndsWith("Cx"))
                     {
-                        foreach (FeeCondition condition in fee.FeeConditions)
+                        foreach (FeeCondition condition in fee.FeeConditions.Where(x => x.BoolActive == true))
                         {
                             if (condition.Name.ToLower() != "corrected")
                             {
@@ -784,8 +784,8 @@ namespace FeeCalculation
                     }
                 }
 
-                // This check counts only active conditions, unlike the Cx check above, which
-                // counts all of them. A rule fires when each active condition added exactly one
+                // This check counts only active conditions, like the Cx check above. A rule
+                // fires when each active condition added exactly one
                 // true. An active condition of an unrecognised name, or one that only breaks out
                 // ("exit", "weightcert" and the like), adds nothing, so a rule holding one can
                 // never fire. A rule with no active conditions never fires either.

@@ -67,6 +67,18 @@ public class FeeCalculatorTests
     }
 
     [Theory]
+    [InlineData(false, "")]
+    [InlineData(true, "O")]
+    public void BlacklightConditionComparesTheFlagsValue(bool blacklight, string charged)
+    {
+        var insp = Inspection();
+        insp.BoolBlackLight = blacklight;
+        var fees = new List<FeeDefinition> { Fee(1, "Official", "O", 1m).When("blacklight", "true").Then("add", "1") };
+
+        Assert.Equal(charged, Price(insp, fees).Names());
+    }
+
+    [Theory]
     [InlineData("1", "B,D")]
     [InlineData("ALL", "D")]
     public void CancelRemovesOneRuleOrAllBeforeTheRulesOwnAdd(string cancel, string charged)
@@ -123,7 +135,7 @@ public class FeeCalculatorTests
         insp.IsImported = imported;
         var fees = new List<FeeDefinition>
         {
-            Fee(1, "Official", "A", 1m).When("customer", "9").Then("add", "1"),
+            Fee(1, "Official", "A", 1m).When("customer", "9").When("graincarrier", "77", false).Then("add", "1"),
             Fee(2, "Official", "Correction", 1m).When("corrected", "").Then("add", "2"),
             Fee(3, "Official", "Delivery Charge", 1m),
         };
