@@ -263,6 +263,10 @@ namespace BRIROTOR
                 }
                 else if (element is ComboBox)
                 {
+                    bExpression = ((ComboBox)element).GetBindingExpression(Selector.SelectedValueProperty);
+                }
+                else if (element is RadComboBox)
+                {
                     bExpression = ((RadComboBox)element).GetBindingExpression(Selector.SelectedValueProperty);
                 }
                 else if (element is RadDatePicker)
