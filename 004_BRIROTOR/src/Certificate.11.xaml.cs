@@ -734,7 +734,12 @@ namespace BRIROTOR
 					{
 
 						nextTextBox = (TextBox)FactorsPanel.FindName("TextBox" + ++currentItemID);
-						nextTextBox.Focus();
+						if (nextTextBox != null)
+							nextTextBox.Focus();
+						else if (certType == "Submitted")
+							Remarks.Focus();
+						else
+							Quantity.Focus();
 					}
 				}
 			}
