@@ -103,9 +103,9 @@ namespace BRIROTOR
                                 CalculateGrade();
                                 var contractGrade =
                                         calculate.FactorDataList.Where(x => x.FactorId == 10).FirstOrDefault();
-                                // contractGrade is not checked for null here, unlike in the
-                                // IDWFormat branch. Without a factor 10 entry this line throws.
-                                remark = ar.FormatString.Replace("XX", contractGrade.DisplayValue);
+                                // Without a factor 10 entry, XX stays in the remark, as in the
+                                // IDWFormat branch.
+                                remark = ar.FormatString.Replace("XX", contractGrade != null ? contractGrade.DisplayValue : "XX");
                                 // The last aflatoxin remark is replaced in place so that pressing
                                 // Enter again swaps the remark instead of stacking a second copy.
                                 // The whitespace check stops an empty marker from matching every
@@ -180,7 +180,7 @@ namespace BRIROTOR
                                 CalculateGrade();
                                 var contractGrade =
                                         calculate.FactorDataList.Where(x => x.FactorId == 10).FirstOrDefault();
-                                remark = ar.FormatString.Replace("XX", contractGrade.DisplayValue);
+                                remark = ar.FormatString.Replace("XX", contractGrade != null ? contractGrade.DisplayValue : "XX");
                                 if (AutoRemarks.Text.Contains(lastAflatoxinRemark) && !string.IsNullOrWhiteSpace(lastAflatoxinRemark))
                                 {
                                     AutoRemarks.Text = AutoRemarks.Text.Replace(lastAflatoxinRemark, " " + remark);
@@ -208,13 +208,14 @@ namespace BRIROTOR
 
                         }
                         // Example: txtbox "2500" gives 2500 / 1000 = 2.5, which is put in for WW.
-                        // Convert.ToInt64 throws on empty, fractional or non-numeric text.
+                        // Empty or non-numeric text is treated as 0.
                         if (ar.TestMethod == "ppm")
                         {
                             // The ppm remark is built from FormatString again, which discards any
                             // placeholder text filled in above.
                             remark = ar.FormatString.Replace("XX", txtbox.Text.ToString());
-                            Int64 ppmvalue = Convert.ToInt64(txtbox.Text.ToString());
+                            decimal ppmvalue;
+                            decimal.TryParse(txtbox.Text.ToString(), out ppmvalue);
                             decimal ppmcalc = Convert.ToDecimal(ppmvalue) / 1000;
                             string mgkgvalue = Convert.ToString(ppmcalc);
                             remark = remark.Replace("WW", mgkgvalue);
@@ -253,10 +254,11 @@ namespace BRIROTOR
                             remark = remark.Replace("XX", txtbox.Text.ToString());
                             if (RadComboBoxMGKG.SelectionBoxItem.ToString() == "mg/kg")
                             {
-                                // With mg/kg chosen, the integer input is divided by 1000. For
+                                // With mg/kg chosen, the numeric input is divided by 1000. For
                                 // example, 750 gives "0.75 mg/kg". With µg/kg, the input is kept
                                 // as typed.
-                                Int64 ppmvalue = Convert.ToInt64(txtbox.Text.ToString());
+                                decimal ppmvalue;
+                                decimal.TryParse(txtbox.Text.ToString(), out ppmvalue);
                                 decimal ppmcalc = Convert.ToDecimal(ppmvalue) / 1000;
                                 string mgkgvalue = Convert.ToString(ppmcalc);
                                 remark = remark.Replace("TT", mgkgvalue + " mg/kg");
