@@ -160,10 +160,10 @@ namespace BRIROTOR
                     {
                         // The pan ticket minus its first two characters is sent to the service, so
                         // a "Cx" or "Rx" prefix is stripped before lookup. A ticket matched only
-                        // by the suffix keeps its first two real characters removed instead. The
+                        // by the suffix has its last two characters removed instead. The
                         // result is cached in mostRecentGlobal, so the service is only called when
                         // nothing is cached yet.
-                        mostRecentGlobal = App.WCFClient.CheckInspectionPanTixs(App.myGlobals.currentCompanyConfig.InspectionCompanyId, PanTicketNum.Text.Remove(0,2), null, App.myGlobals.session.ActiveSessionId);
+                        mostRecentGlobal = App.WCFClient.CheckInspectionPanTixs(App.myGlobals.currentCompanyConfig.InspectionCompanyId, (PanTicketNum.Text.ToLower().StartsWith("cx") || PanTicketNum.Text.ToLower().StartsWith("rx")) ? PanTicketNum.Text.Remove(0,2) : PanTicketNum.Text.Remove(PanTicketNum.Text.Length - 2), null, App.myGlobals.session.ActiveSessionId);
                     }
                     if(mostRecentGlobal != null)
                         if (mostRecentGlobal.IsImported == true && mostRecentGlobal.IsImported != null)
@@ -177,15 +177,16 @@ namespace BRIROTOR
                 {
                     // Slots are named TextBox1 to TextBox18, so DisplayOrder 0 has no control. It
                     // is moved to slot 1, where it shares the slot with any factor whose
-                    // DisplayOrder is really 1. The later factor in the list wins the dictionary
-                    // entry.
+                    // DisplayOrder is really 1. The factor whose value fills the box keeps the
+                    // dictionary entry.
                     if (data.DisplayOrder == 0)//Can't find factors that are 0, they are missing.
                         data.DisplayOrder = 1;
                     // The dictionary maps slot number to FactorId. A second factor on the same
-                    // slot replaces the first rather than throwing on a duplicate key.
+                    // slot replaces the first only while the slot's box is still empty.
                     if(factor_textbox_Dictionary.ContainsKey(data.DisplayOrder))
                     {
-                        factor_textbox_Dictionary[data.DisplayOrder] = data.FactorId;
+                        if (String.IsNullOrEmpty(((TextBox)FactorsPanel.FindName("TextBox" + data.DisplayOrder)).Text))
+                            factor_textbox_Dictionary[data.DisplayOrder] = data.FactorId;
                     }
                     else
                     {
@@ -202,7 +203,7 @@ namespace BRIROTOR
                     }
                     // Only an empty box is filled. The earlier loop cleared all 18 boxes, so in
                     // practice the first factor that lands on a slot wins the text, label and
-                    // unit. A later duplicate only updates the dictionary and the GotFocus hook.
+                    // unit. A later duplicate only updates the GotFocus hook.
                     if (String.IsNullOrEmpty(TEXTBOX.Text)) //Do this to not overwrite accepted factors.
                     {
                         // Page_KeyDown was attached to every box during the clear loop. It is
@@ -421,19 +422,23 @@ namespace BRIROTOR
                     {
                         // Any factor whose abbreviation is not already on a label is given the
                         // first empty label. With more than 18 unmatched factors, the extras are
-                        // dropped. A factor with a null Factor would throw here, because this
-                        // branch does not look the factor up from factorList.
+                        // dropped. A null Factor is looked up from factorList first, and is
+                        // skipped if it is still not found.
+                        if (data.Factor == null)
+                        {
+                            data.Factor = App.myGlobals.factorList.Where(x => x.FactorId == data.FactorId).FirstOrDefault();
+                        }
                         bool tempBool = false;
                         for(int i = 1; i <= 18; i++)
                         {
                             TextBox TEMPTEXTBOX = (TextBox)FactorsPanel.FindName("TextBox" + i);
                             TextBlock TEMPLABEL = (TextBlock)FactorsPanel.FindName("Label" + i);
-                            if(TEMPLABEL.Text == data.Factor.Abbreviation)
+                            if(data.Factor != null && TEMPLABEL.Text == data.Factor.Abbreviation)
                             {
                                 tempBool = true;
                             }
                         }
-                        if(tempBool == false)
+                        if(tempBool == false && data.Factor != null)
                         {
                             for (int i = 1; i <= 18; i++)
                             {
@@ -448,22 +453,17 @@ namespace BRIROTOR
                     }
                     foreach (InspectionFactorData data in App.myGlobals.currentInspection.InspectionFactorDatas) //Fills in factors
                     {
-                        // The special-factor assignments below run once for every one of the 18
-                        // slots, not only for the matched slot. The last slot's controls are what
-                        // remain, which matters for fumonisinTxtBox and the reinspected red label.
+                        // The special-factor assignments below run only for the slot whose label
+                        // matches the factor's abbreviation.
                         for (int i = 1; i <= 18; i++)
                         {
                             TextBox TEMPTEXTBOX = (TextBox)FactorsPanel.FindName("TextBox" + i);
                             TextBlock TEMPLABEL = (TextBlock)FactorsPanel.FindName("Label" + i);
-                            // The unit label is chosen by DisplayOrder, with 0 treated as 1 to
-                            // match the main loop. The text box and label are chosen by the
-                            // abbreviation match over i, so the two can point at different slots.
-                            long tempLongHolder = data.DisplayOrder;
-                            if (tempLongHolder == 0)
-                                tempLongHolder = 1;
-                            TextBlock TEMPUNIT = (TextBlock)FactorsPanel.FindName("UnitLbl" + tempLongHolder);
+                            // The unit label, text box and label are all chosen by the
+                            // abbreviation match over i, so they point at the same slot.
+                            TextBlock TEMPUNIT = (TextBlock)FactorsPanel.FindName("UnitLbl" + i);
 
-                            if (data.Factor != null)
+                            if (data.Factor != null && TEMPLABEL.Text == data.Factor.Abbreviation)
                             {
                                 if (TEMPLABEL.Text == data.Factor.Abbreviation)
                                 {
