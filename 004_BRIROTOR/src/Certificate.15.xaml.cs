@@ -463,9 +463,11 @@ namespace BRIROTOR {
                         // threshold + 0.4, which round down to the threshold. For example, with
                         // threshold 2, 2.4 shows "2" and 2.45 shows ">2".
                         case "QuanFum1RadioBtn":
-                            // Convert.ToDecimal throws on text that isn't a number. Nothing in
-                            // this handler catches that.
-                            decimal fum1 = Convert.ToDecimal(fumonisinTxtBox.Text);
+                            // Text that isn't a number leaves the result and remark as they
+                            // were.
+                            decimal fum1;
+                            if (!decimal.TryParse(fumonisinTxtBox.Text, out fum1))
+                                break;
                             if (fum1 <= 0.5M)
                             {
                                 FumonisinIDWValue = "<=0.5";
@@ -490,7 +492,9 @@ namespace BRIROTOR {
                         // Kit 2 keeps one decimal and has no rounding margin. With threshold 2,
                         // 1.24 shows "1.2" and 2.01 shows ">2".
                         case "QuanFum2RadioBtn":
-                            decimal fum2 = Convert.ToDecimal(fumonisinTxtBox.Text);
+                            decimal fum2;
+                            if (!decimal.TryParse(fumonisinTxtBox.Text, out fum2))
+                                break;
                             if (fum2 <= 0.5M)
                             {
                                 // A value at or below 0.5 is reported as not detected. This path
