@@ -276,7 +276,7 @@ namespace BRIROTOR
 						{
 							OdorComboBox.Text = odorRemarks;
 						}
-						else
+						else if (LabelTextBlock.Text == "ODOR")
 						{
 							// Odor codes: none 0, sour 1, musty 2, commercially objectionable
 							// foreign odor 3. Text that matches none of these leaves the row
@@ -519,7 +519,7 @@ namespace BRIROTOR
 
 								    // The odor popup runs after the row is labelled, so the chosen
 								    // code lands in the ODOR row itself.
-								    if (factor.FactorId == 348)	// ODOR factor Id = 348
+								    if (factor.FactorId == 348 && Current <= 18)	// ODOR factor Id = 348
 								    {
 									    // Each new ODOR selection starts from "None".
 									    this.OdorComboBox.Text = "None";
@@ -549,7 +549,7 @@ namespace BRIROTOR
 												    odorFactorTextbox.IsEnabled = true;
 												    odorFactorTextbox.Text = "1";
 												    odorTextValue = odorFactorTextbox.Text;
-												    string odorCommentData = this.odorComboBoxYesNo.SelectedItem.ToString();
+												    string odorCommentData = Convert.ToString(this.odorComboBoxYesNo.SelectedItem);
 												    break;
 
 											    case "musty":
@@ -592,7 +592,14 @@ namespace BRIROTOR
 								    if (Current <= 18)
 								    {
 
-									    if (commAnalyticFactor.FactorId == 348)	// ODOR factor Id = 348
+									    // Rows that already hold a factor are skipped. Current can
+									    // end at 19, which the checks below then reject.
+									    while (this.factor_textbox_Dictionary.ContainsKey(Current) && Current <= 18)
+									    {
+										    Current++;
+									    }
+
+									    if (commAnalyticFactor.FactorId == 348 && Current <= 18)	// ODOR factor Id = 348
 									    {
 										    this.OdorComboBox.Text = "None";
 										    this.OdorComboBox.IsTabStop = true;
@@ -622,7 +629,7 @@ namespace BRIROTOR
 													    OdorFactorTextbox.IsEnabled = true;
 													    OdorFactorTextbox.Text = "1";
 													    odorTextValue = OdorFactorTextbox.Text;
-													    string odorCommentData = this.odorComboBoxYesNo.SelectedItem.ToString();
+													    string odorCommentData = Convert.ToString(this.odorComboBoxYesNo.SelectedItem);
 													    break;
 
 												    case "musty":
@@ -646,13 +653,6 @@ namespace BRIROTOR
 										    }
 									    }
 
-									    // Rows that already hold a factor are skipped. Current can
-									    // end at 19, which the next check then rejects.
-									    while (this.factor_textbox_Dictionary.ContainsKey(Current) && Current <= 18)
-									    {
-										    Current++;
-									    }
-
 									    // Textbox and Label amount of rows in UI are limited to only 18
 									    if (Current <= 18 && !factor_textbox_Dictionary.ContainsValue(commAnalyticFactor.FactorId))	// To prevent to Factor mapping data from being duplicated
 									    {
@@ -671,7 +671,7 @@ namespace BRIROTOR
 											    // After ODOR is placed, focus moves to the next
 											    // row's text box.
 											    TextBox odorAndStarLinkTextbox = (TextBox)this.FactorsPanel.FindName("TextBox" + (Current + 1));
-											    odorAndStarLinkTextbox.Focus();
+											    if (odorAndStarLinkTextbox != null) { odorAndStarLinkTextbox.Focus(); }
 											    e.Handled = true;
 										    }
 									    }
@@ -702,7 +702,7 @@ namespace BRIROTOR
 					Match match = Regex.Match(SenderTextbox.Name, pattern);
 					long Current = Convert.ToInt64(match.Value);
 					TextBox vomitaGradeTextbox = (TextBox)this.FactorsPanel.FindName("TextBox" + (Current + 1));
-					vomitaGradeTextbox.Focus();
+					if (vomitaGradeTextbox != null) { vomitaGradeTextbox.Focus(); }
 					e.Handled = true;
 				}
 			}
