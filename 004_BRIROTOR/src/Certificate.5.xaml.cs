@@ -38,7 +38,7 @@ namespace BRIROTOR {
             {
                 TextBox boxName = (TextBox)FactorsPanel.FindName("TextBox" + i);
                 TextBlock unitLbl = (TextBlock)FactorsPanel.FindName("UnitLbl" + i);
-                Regex regex = new Regex(@"\d+.?\d{0,3}$");
+                Regex regex = new Regex(@"^-?(\d+\.?\d*|\.\d+)$");
 
                 // Blank boxes are skipped, so their factors are left out of all four maps. Later
                 // steps that index those maps by key, such as 216 and 614, throw if the box was
@@ -1262,9 +1262,9 @@ namespace BRIROTOR {
                         }
                         else
                         {
-                            // This throws NullReferenceException when no odor item is selected,
-                            // even though the value it reads is never used.
-                            var odorComboBoxObject = odorComboBoxYesNo.SelectedItem.ToString();
+                            // The value read here is never used, and it is null when no odor
+                            // item is selected.
+                            var odorComboBoxObject = odorComboBoxYesNo.SelectedItem?.ToString();
                             boxName.Text = odorComboBoxYesNoLblSelectedPublic;
                             if (fieldName == "0")
                             {
