@@ -27,9 +27,9 @@ namespace BRIROTOR
                         decimal scabTotal = 0;
                         decimal unDefDec = 0;
 
-                        // A failed TryParse leaves 0, so unreadable text counts as zero instead of
-                        // throwing.
-                        decimal.TryParse(unDEF.Text, out unDefDec);
+                        // Unreadable text throws, so the catch below reports it instead of
+                        // counting it as zero.
+                        unDefDec = decimal.Parse(unDEF.Text);
                         scabTotal = unDefDec;
 
                         // The third value is added only when the second box is filled. For
@@ -37,13 +37,13 @@ namespace BRIROTOR
                         if (!String.IsNullOrWhiteSpace(scab.Text))
                         {
                             decimal scabDecimal = 0;
-                            decimal.TryParse(scab.Text, out scabDecimal);
+                            scabDecimal = decimal.Parse(scab.Text);
                             scabTotal = unDefDec + scabDecimal;
 
                             if (!String.IsNullOrWhiteSpace(braz.Text))
                             {
                                 decimal brazDecimal = 0;
-                                decimal.TryParse(braz.Text, out brazDecimal);
+                                brazDecimal = decimal.Parse(braz.Text);
                                 scabTotal = unDefDec + scabDecimal + brazDecimal;
                             }
                         }
