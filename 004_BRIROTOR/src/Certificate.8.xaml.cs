@@ -592,18 +592,17 @@ namespace BRIROTOR
                             this.IDWValueAFLA = ar.IDWFormat.Replace("ZZ", tempIF.DisplayValue);
 
                         }
-                        // When the format has ZZ but no XX, the else below puts back the raw
-                        // format. That undoes the ZZ replacement just made.
+                        // When the format has neither ZZ nor XX, the branch below puts back the
+                        // raw format.
                         if (ar.IDWFormat.Contains("XX"))
                         {
                             this.CalculateGrade();
                             InspectionFactorData tempIF = calculate.FactorDataList.Where(x => x.FactorId == (long)FactorValueId.Aflatoxin).FirstOrDefault();
                             this.IDWValueAFLA = ar.IDWFormat.Replace("XX", tempIF.DisplayValue);
                         }
-                        else
+                        else if (!ar.IDWFormat.Contains("ZZ"))
                         {
-                            // With no XX, the IDW value is the raw format, whether or not ZZ was
-                            // replaced above.
+                            // With neither XX nor ZZ, the IDW value is the raw format.
                             this.IDWValueAFLA = ar.IDWFormat.ToString();
                         }
                     }
@@ -825,17 +824,16 @@ namespace BRIROTOR
                         {
                             if (AutoRemarks.Text.Contains("HPLC") && !string.IsNullOrWhiteSpace(testMethodType))
                             {
-                                // testMethodType starts with a space, so each swap adds one more
-                                // space before the method name.
-                                AutoRemarks.Text = AutoRemarks.Text.Replace("HPLC", testMethodType);
+                                // The method name is trimmed, so a swap adds no space before it.
+                                AutoRemarks.Text = AutoRemarks.Text.Replace("HPLC", testMethodType.Trim());
                             }
                             if (AutoRemarks.Text.Contains("Quantitative") && !string.IsNullOrWhiteSpace(testMethodType))
                             {
-                                AutoRemarks.Text = AutoRemarks.Text.Replace("Quantitative", testMethodType);
+                                AutoRemarks.Text = AutoRemarks.Text.Replace("Quantitative", testMethodType.Trim());
                             }
                             if (AutoRemarks.Text.Contains("Qualitative") && !string.IsNullOrWhiteSpace(testMethodType))
                             {
-                                AutoRemarks.Text = AutoRemarks.Text.Replace("Qualitative", testMethodType);
+                                AutoRemarks.Text = AutoRemarks.Text.Replace("Qualitative", testMethodType.Trim());
                             }
                         }
                         else
@@ -844,10 +842,9 @@ namespace BRIROTOR
                             // yet.
                             AutoRemarks.Text = autoRemarksString.ToString() + " " + formatString.ToString();
                         }
-                        // From here on testMethodType holds the whole Type remark and not only the
-                        // method name. A later swap writes that whole remark in place of the
-                        // keyword.
-                        testMethodType = " " + formatString;
+                        // testMethodType keeps only the method name with one leading space, so a
+                        // later swap writes just that name in place of the keyword.
+                        testMethodType = string.IsNullOrWhiteSpace(testMethodType) ? testMethodType : " " + testMethodType.Trim();
                     }
                 }
                 //ODOR sets the field's value from the selected odor.
