@@ -204,15 +204,15 @@ namespace BRIROTOR
                             }
 
                             remark = remark.Replace("XX", txtbox.Text.ToString());
-                            remark = remark.Replace("YY", RadComboBoxIsomer.SelectionBoxItem.ToString());
+                            remark = remark.Replace("YY", Convert.ToString(RadComboBoxIsomer.SelectionBoxItem));
                             // B isomers map to group 1 and G isomers to group 2. Any other
                             // selection leaves ZZ in the text.
-                            if (RadComboBoxIsomer.SelectionBoxItem.ToString() == "B1" || RadComboBoxIsomer.SelectionBoxItem.ToString() == "B2")
+                            if (Convert.ToString(RadComboBoxIsomer.SelectionBoxItem) == "B1" || Convert.ToString(RadComboBoxIsomer.SelectionBoxItem) == "B2")
                             {
 
                                 remark = remark.Replace("ZZ", "1");
                             }
-                            if (RadComboBoxIsomer.SelectionBoxItem.ToString() == "G1" || RadComboBoxIsomer.SelectionBoxItem.ToString() == "G2")
+                            if (Convert.ToString(RadComboBoxIsomer.SelectionBoxItem) == "G1" || Convert.ToString(RadComboBoxIsomer.SelectionBoxItem) == "G2")
                             {
                                 remark = remark.Replace("ZZ", "2");
                             }
@@ -269,9 +269,10 @@ namespace BRIROTOR
                     if (ar.TestMethod == "ppm")
                     {
                         remark = ar.FormatString.Replace("XX", txtbox.Text.ToString());
-                        // The entry must be a whole number, or Convert.ToInt64 throws. It is
-                        // divided by 1000 for the WW value, so 2500 gives 2.5.
-                        var PPM = Convert.ToInt64(txtbox.Text.ToString());
+                        // Empty or non-numeric text is treated as 0. The entry is divided by
+                        // 1000 for the WW value, so 2500 gives 2.5.
+                        decimal PPM;
+                        decimal.TryParse(txtbox.Text.ToString(), out PPM);
                         var ppm = (decimal)PPM / 1000;
                         string ppmconvert = Convert.ToString(ppm);
                         remark = remark.Replace("WW", ppmconvert);
@@ -310,16 +311,17 @@ namespace BRIROTOR
                         }
 
                         remark = remark.Replace("XX", txtbox.Text.ToString());
-                        if (RadComboBoxMGKG.SelectionBoxItem.ToString() == "mg/kg")
+                        if (Convert.ToString(RadComboBoxMGKG.SelectionBoxItem) == "mg/kg")
                         {
                             // The entry is taken as µg/kg and divided by 1000 for mg/kg, so 20
                             // gives 0.02 mg/kg.
-                            var MGKG = Convert.ToInt64(txtbox.Text.ToString());
+                            decimal MGKG;
+                            decimal.TryParse(txtbox.Text.ToString(), out MGKG);
                             var mgkg = (decimal)MGKG / 1000;
                             string mgkgconvert = Convert.ToString(mgkg);
                             remark = remark.Replace("TT", mgkgconvert + " mg/kg");
                         }
-                        if (RadComboBoxMGKG.SelectionBoxItem.ToString() == "µg/kg")
+                        if (Convert.ToString(RadComboBoxMGKG.SelectionBoxItem) == "µg/kg")
                         {
                             remark = remark.Replace("TT", txtbox.Text.ToString() + " µg/kg");
                         }
@@ -346,15 +348,15 @@ namespace BRIROTOR
                         {
                             if (AutoRemarks.Text.Contains("HPLC") && !string.IsNullOrWhiteSpace(testMethodType))
                             {
-                                AutoRemarks.Text = AutoRemarks.Text.Replace("HPLC", testMethodType);
+                                AutoRemarks.Text = AutoRemarks.Text.Replace("HPLC", testMethodType.Trim());
                             }
                             if (AutoRemarks.Text.Contains("Quantitative") && !string.IsNullOrWhiteSpace(testMethodType))
                             {
-                                AutoRemarks.Text = AutoRemarks.Text.Replace("Quantitative", testMethodType);
+                                AutoRemarks.Text = AutoRemarks.Text.Replace("Quantitative", testMethodType.Trim());
                             }
                             if (AutoRemarks.Text.Contains("Qualitative") && !string.IsNullOrWhiteSpace(testMethodType))
                             {
-                                AutoRemarks.Text = AutoRemarks.Text.Replace("Qualitative", testMethodType);
+                                AutoRemarks.Text = AutoRemarks.Text.Replace("Qualitative", testMethodType.Trim());
                             }
                         }
 
@@ -362,7 +364,7 @@ namespace BRIROTOR
                         {
                             AutoRemarks.Text = autocertificateremark.ToString() + " " + remark.ToString();
                         }
-                        testMethodType = " " + remark;
+                        testMethodType = string.IsNullOrWhiteSpace(testMethodType) ? testMethodType : " " + testMethodType.Trim();
                     }
                     // aflaPopup is closed after every selection, so it must already have been
                     // created before this handler can run.
