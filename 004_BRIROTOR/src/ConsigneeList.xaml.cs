@@ -304,6 +304,8 @@ namespace BRIROTOR
 
                 // Create the Pringingdocument to do printing operation
                 PrintDocument pd = new PrintDocument();
+                pd.PrinterSettings.PrinterName = printDialog.PrintQueue.FullName;
+                pd.PrinterSettings.Copies = (short)(printDialog.PrintTicket.CopyCount ?? 1);
 
                 // Provide the handler for the print process
                 pd.PrintPage += new PrintPageEventHandler(doc_PrintPage);
