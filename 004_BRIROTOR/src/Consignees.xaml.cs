@@ -111,7 +111,20 @@ namespace BRIROTOR
                     {
                         // update single field in config
                         con.ResultsFaxNumber = resultsFax.Text;
-                        App.WCFClient.SaveConsigneeConfig(con, App.myGlobals.session.ActiveSessionId);
+                        try
+                        {
+                            App.WCFClient.SaveConsigneeConfig(con, App.myGlobals.session.ActiveSessionId);
+                        }
+                        catch
+                        {
+                            RadWindow.Alert(new DialogParameters
+                            {
+                                Content = "Internet connection lost - Could not save consignee.",
+                                Owner = App.myGlobals.BRIROTORMainWindow,
+                                DialogStartupLocation = WindowStartupLocation.CenterOwner
+                            });
+                            return;
+                        }
                         App.myGlobals.BRIROTORMainWindow.ContentFrame.Source = new Uri("/ContentPages/ConsigneeList.xaml", UriKind.Relative);
                     }
                     else
@@ -123,7 +136,20 @@ namespace BRIROTOR
                         conQoH.ResultsFaxNumber = resultsFax.Text;
                         // The id returned by the service is stored so a later save of this config
                         // updates it instead of adding another.
-                        conQoH.ConsigneeConfigId = App.WCFClient.SaveConsigneeConfig(conQoH, App.myGlobals.session.ActiveSessionId);
+                        try
+                        {
+                            conQoH.ConsigneeConfigId = App.WCFClient.SaveConsigneeConfig(conQoH, App.myGlobals.session.ActiveSessionId);
+                        }
+                        catch
+                        {
+                            RadWindow.Alert(new DialogParameters
+                            {
+                                Content = "Internet connection lost - Could not save consignee.",
+                                Owner = App.myGlobals.BRIROTORMainWindow,
+                                DialogStartupLocation = WindowStartupLocation.CenterOwner
+                            });
+                            return;
+                        }
                         App.myGlobals.consigneeConfigList.Add(conQoH);
                         // The global consignee joins the local list, so it no longer appears in
                         // the global picker.
@@ -424,6 +450,10 @@ namespace BRIROTOR
                 // The grid shows the rows sorted by name. displayList keeps its original order.
                 GlobalConsigneeGrid.ItemsSource = displayList.OrderBy(x => x.Name);
 
+                if (ConsigneePopup != null)
+                {
+                    ConsigneePopup.Content = null;
+                }
                 ConsigneePopup = new RadWindow();
                 ConsigneePopup.VerticalAlignment = VerticalAlignment.Center;
                 ConsigneePopup.HorizontalAlignment = HorizontalAlignment.Center;
