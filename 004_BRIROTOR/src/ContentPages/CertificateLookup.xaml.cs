@@ -134,6 +134,9 @@ namespace BRIROTOR.ContentPages
                         if (selectedModel.CustomerConfigLocation == null)
                             selectedModel.CustomerConfigLocation = selectedModel.CustomerConfigLocation;
 
+                        // A missing certificate type is looked up from the cached list by its id.
+                        if (selectedModel.CertificateTypeServiceType == null)
+                            selectedModel.CertificateTypeServiceType = App.myGlobals.certificateTypeList.Where(x => x.CertificateTypeServiceTypeId == selectedModel.CertificateTypeServiceTypeId).FirstOrDefault();
                         // These five certificate names open the weight certificate page. Any other
                         // name opens the general certificate page, so the text must match exactly.
                         if (selectedModel.CertificateTypeServiceType.SelectedCertificate == "Stowage Exam (Official)" || selectedModel.CertificateTypeServiceType.SelectedCertificate == "Classified Weights 1 and 2 (Unofficial)" || selectedModel.CertificateTypeServiceType.SelectedCertificate == "Class X Weights (Official)" || selectedModel.CertificateTypeServiceType.SelectedCertificate == "Class Y Weights (Official)" || selectedModel.CertificateTypeServiceType.SelectedCertificate == "Commodity Weights (AMA Official)")
