@@ -97,11 +97,13 @@ namespace BRIROTOR.ContentPages {
                     ));
             }
             else {
+                int fetchedBefore;
                 do {
+                    fetchedBefore = inspectionList.Count();
                     // When fewer than 100 remain, only the remainder is requested. Example: 250
                     // total gives fetches of 100, 100, then 50 starting at offset 200. The loop
-                    // stops once the list count reaches totalCount, so it relies on the service
-                    // returning the full count asked for.
+                    // stops once the list count reaches totalCount, or when a fetch returns no
+                    // rows.
                     if ((totalCount - inspectionList.Count()) < maxCount) {
                         inspectionList.AddRange(App.WCFClient.SearchInspections(
                             inspectionCompanyId,
@@ -138,7 +140,7 @@ namespace BRIROTOR.ContentPages {
                             App.myGlobals.session.ActiveSessionId
                             ));
                     }
-                } while (inspectionList.Count() < totalCount);
+                } while (inspectionList.Count() < totalCount && inspectionList.Count() > fetchedBefore);
             }
             // Results carry only ids, so the related objects are looked up in the cached global
             // lists. Any of them stays null when no match is found.
@@ -184,6 +186,8 @@ namespace BRIROTOR.ContentPages {
                 var row = ur.ParentOfType<GridViewRow>();
                 if (row != null && row.Item != null) {
                     App.myGlobals.currentInspection = (Inspection)row.Item;
+                    // The change panel is shown again only for a proofed and printed certificate.
+                    changePanel.Visibility = Visibility.Hidden;
                     // The .Value reads assume BoolProofed and BoolPrinted are set on every result.
                     // Only certificates that are both proofed and printed reach the commission
                     // company change panel.
@@ -202,9 +206,9 @@ namespace BRIROTOR.ContentPages {
                     else if (App.myGlobals.currentInspection.BoolProofed.Value) {
                         RadWindow.Alert(new DialogParameters() { Content = "This ticket has not been printed yet.", Owner = App.myGlobals.BRIROTORMainWindow, DialogStartupLocation = WindowStartupLocation.CenterOwner });
                         // The certificate page gets the matching inspection from the global
-                        // inspection list, not the search result. A missing match leaves i null,
-                        // and the next lines read from it.
-                        Inspection i = App.myGlobals.inspectionList.Where(x => x.InspectionId == App.myGlobals.currentInspection.InspectionId).FirstOrDefault();
+                        // inspection list, not the search result. A missing match falls back to
+                        // the search result.
+                        Inspection i = App.myGlobals.inspectionList.Where(x => x.InspectionId == App.myGlobals.currentInspection.InspectionId).FirstOrDefault() ?? App.myGlobals.currentInspection;
                         // fixes bug for "the other" weight UD
                         if (App.myGlobals.currentInspection.CustomerConfigLocation == null) {
                             // Copies the location from the global entry only when the search
@@ -217,7 +221,7 @@ namespace BRIROTOR.ContentPages {
                     }
                     else {
                         RadWindow.Alert(new DialogParameters() { Content = "This ticket has not been printed yet.", Owner = App.myGlobals.BRIROTORMainWindow, DialogStartupLocation = WindowStartupLocation.CenterOwner });
-                        Inspection i = App.myGlobals.inspectionList.Where(x => x.InspectionId == App.myGlobals.currentInspection.InspectionId).FirstOrDefault();
+                        Inspection i = App.myGlobals.inspectionList.Where(x => x.InspectionId == App.myGlobals.currentInspection.InspectionId).FirstOrDefault() ?? App.myGlobals.currentInspection;
                         // fixes bug for "the other" weight UD
                         if (App.myGlobals.currentInspection.CustomerConfigLocation == null) {
                             App.myGlobals.currentInspection.CustomerConfigLocation = i.CustomerConfigLocation;
@@ -241,10 +245,6 @@ namespace BRIROTOR.ContentPages {
 
                 }
             }
-            // Runs on every double-click, including on a header or empty area and after navigating
-            // away. A change panel left visible will act on whichever inspection is currently
-            // selected.
-            changePanel.Visibility = Visibility.Visible;
         }
 
         private void ChangeBtn_Click(object sender, RoutedEventArgs e) {           
