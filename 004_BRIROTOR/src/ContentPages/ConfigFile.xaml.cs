@@ -68,6 +68,12 @@ namespace BRIROTOR.ContentPages
         {
             IConfig config = App.myGlobals.configSource.Configs["CertificatePrinting"];
             // Requires a printer to be selected in the combo box.
+            if (PrinterComboBox.SelectedItem == null)
+            {
+                ErrorLbl.Content = "\r\nPlease Select A Printer. \r\nThen Save. ";
+                ErrorLbl.Visibility = Visibility.Visible;
+                return;
+            }
             config.Set("Printer", ((RadComboBoxItem)PrinterComboBox.SelectedItem).Content);
             Boolean hasErrors = false;
             try
