@@ -344,10 +344,10 @@ namespace BRIROTOR.ContentPages
                     catch (Exception ex)
                     {
                         App.myGlobals.logger.LogError("Error DeleteInvoiceLineItem (edit transactions) \r\n" + ex.ToString());
+                        return;
                     }
                     // Deleting a line that carried a user fee clears the flag on its inspection.
-                    // This runs even if the delete call failed, because that failure is only
-                    // logged.
+                    // This runs only after the delete call succeeded.
                     if(inv.Invoice.InspectionId != null && inv.BoolUserFee )
                     {
                         try
