@@ -124,9 +124,8 @@ namespace BRIROTOR.ContentPages
                 // own fields go to savePayment.
                 payment.Customer = null;
 
-                // DisplayDate is what is saved, not SelectedDate, so the stored date can differ
-                // from the date the user picked.
-                payment.Date = CheckDatePicker.DisplayDate;
+                // The picked date is saved. DisplayDate is used only when no date was picked.
+                payment.Date = CheckDatePicker.SelectedDate ?? CheckDatePicker.DisplayDate;
                 payment.BoolVoid = false;
 
                 App.WCFClient.savePayment(payment, App.myGlobals.session.ActiveSessionId);
@@ -154,9 +153,11 @@ namespace BRIROTOR.ContentPages
             }
             catch (Exception ex)
             {
-                // Any failure in saving or resetting the form is swallowed here, so the user sees
-                // no message and the form keeps what was entered.
+                // Any failure in saving or resetting the form is reported to the user, and the
+                // form keeps what was entered.
                 ex.ToString();
+                App.myGlobals.logger.LogWarning("EnterPayments.xaml.cs: PostPaymentBtn_Click(): " + ex);
+                RadWindow.Alert(new DialogParameters { Content = "The payment could not be posted. Please check the values and try again.", Owner = App.myGlobals.BRIROTORMainWindow, DialogStartupLocation = WindowStartupLocation.CenterOwner });
             }
         }
 
@@ -232,14 +233,13 @@ namespace BRIROTOR.ContentPages
                         pay.CustNumber = custConfig.Number ?? 0;
                         p.Customer = custConfig.Customer;
                         pay.Name = custConfig.Name;
-                        // Date.Value and Amount.Value throw if the service returns a payment
-                        // without them. Amount is read with ?? 0 on the line above, but balance
-                        // adds Value directly.
-                        pay.Date = p.Date.Value;
+                        // A payment without a date shows none, and one without an amount counts
+                        // as 0, as in the payment history.
+                        pay.Date = p.Date;
                         pay.Check = p.CheckNumber;
                         pay.Amount = p.Amount ?? 0;
                         pays.Add(pay);
-                        balance += p.Amount.Value;
+                        balance += p.Amount ?? 0;
                         break;
                     }
                 }
@@ -418,7 +418,7 @@ namespace BRIROTOR.ContentPages
                     decimal currentTotalPayments = 0;
                     foreach (var p in payments)
                     {
-                        currentTotalPayments += p.Amount.Value;
+                        currentTotalPayments += p.Amount ?? 0;
                     }
                     PaymentsBlock.Content = currentTotalPayments.ToString("C");
 
@@ -427,8 +427,11 @@ namespace BRIROTOR.ContentPages
                     // Both date arguments are the last statement date, so this asks for the single
                     // statement issued on that day. SingleOrDefault throws if the service returns
                     // more than one, and the catch below then reports it as a lost connection.
+                    if (App.myGlobals.currentCompanyConfig.InspectionCompany.DateOfLastStatement != null)
+                    {
                     var prevStatement = App.WCFClient.getAllStatementsbyCustomers(App.myGlobals.currentCompanyConfig.InspectionCompany.DateOfLastStatement.Value,
                         App.myGlobals.currentCompanyConfig.InspectionCompany.DateOfLastStatement.Value, custs, App.myGlobals.session.ActiveSessionId).SingleOrDefault();
+                    }
                     BegginingBalanceBlock.Content = (App.myGlobals.currentCustomerConfig.Customer.Balance ?? 0).ToString("C");
                     // Example: an opening balance of 100.00, charges of 250.00 and payments of
                     // 75.00 give a current balance of 275.00. Customer.Balance is taken as the
