@@ -284,9 +284,8 @@ namespace BRIROTOR.ContentPages
                 fd.InspectionCompanyId = App.myGlobals.currentCompanyConfig.InspectionCompany.InspectionCompanyId;
                 // A new RuleNumber is one above the highest in the whole cached list, retired fees
                 // included, so a retired fee's number is never handed out again. Example: rules
-                // 1..40 with 40 retired gives 41. On an empty feeList, Max throws
-                // InvalidOperationException, and nothing here catches it.
-                fd.RuleNumber = App.myGlobals.feeList.Max(x => x.RuleNumber) + 1;
+                // 1..40 with 40 retired gives 41. An empty feeList gives 1.
+                fd.RuleNumber = App.myGlobals.feeList.Select(x => x.RuleNumber).DefaultIfEmpty().Max() + 1;
                 fd.FeeName = FeeNameTxt.Text;
                 fd.Amount = Convert.ToDecimal(FeeAmountTxt.Text);
                 fd.Units = ((RadComboBoxItem)UnitsCombobox.SelectedItem).Content.ToString();
