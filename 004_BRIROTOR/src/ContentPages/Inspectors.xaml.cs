@@ -422,8 +422,12 @@ namespace BRIROTOR.ContentPages
                 try
                 {
                     Uri u = new Uri(imagePath);
-                    ImageSource imgs = new BitmapImage(u);
-                    var bitmapImage = imgs as BitmapImage;
+                    var bitmapImage = new BitmapImage();
+                    bitmapImage.BeginInit();
+                    bitmapImage.CacheOption = BitmapCacheOption.OnLoad;
+                    bitmapImage.CreateOptions = BitmapCreateOptions.IgnoreImageCache;
+                    bitmapImage.UriSource = u;
+                    bitmapImage.EndInit();
                     // The JPEG is re-encoded as BMP bytes by ConvertImageToByteArray, so the
                     // stored Signature is always BMP, whatever the source format.
                     App.myGlobals.currentInspector.Signature = ConvertImageToByteArray(bitmapImage);
