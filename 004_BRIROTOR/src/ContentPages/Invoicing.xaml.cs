@@ -176,7 +176,16 @@ namespace BRIROTOR.ContentPages
 
 
 
-                    pendingLine.InvoiceLineItemId = App.WCFClient.saveInvoiceLineItem(pendingLine, App.myGlobals.session.ActiveSessionId);
+                    try
+                    {
+                        pendingLine.InvoiceLineItemId = App.WCFClient.saveInvoiceLineItem(pendingLine, App.myGlobals.session.ActiveSessionId);
+                    }
+                    catch
+                    {
+                        RadWindow.Alert(new DialogParameters() { Content = "Network connection was lost -- Invoice Not Saved.", Owner = App.myGlobals.BRIROTORMainWindow, DialogStartupLocation = WindowStartupLocation.CenterOwner });
+
+                        return;
+                    }
                     subTotalAmount += pendingLine.TotalAmount;
                     decimal tax = pendingLine.SalesTax;
                     salesTaxTotal += pendingLine.SalesTax;
@@ -300,7 +309,7 @@ namespace BRIROTOR.ContentPages
 
                     if(taxRateCalculated>0)
                     {
-                        taxRateCalculated =1;
+                        taxRateCalculated = decimal.Round(taxRateCalculated, 2);
                     }
                     else{
                         taxRateCalculated =0;
@@ -800,29 +809,36 @@ namespace BRIROTOR.ContentPages
                 this.PriceTxt.Text = feeDef.Amount.ToString();
                 taxRate = new List<decimal>();
 
-                // Same lookup as in ItemComboBox_SelectionChanged, but with no catch here, so a
-                // service failure leaves this handler.
+                // Same lookup as in ItemComboBox_SelectionChanged, with the same handling of a
+                // service failure.
                 if ((feeDef.Units != "TE") && !(feeDef.Units == "MI" && App.myGlobals.currentCompanyConfig.InspectionCompanyId == 4))
                 {
-                    if (App.myGlobals.currentCompanyConfig.FullAddress.State == "IA" && (ServicePointComboBox.SelectedItem != null))
+                    try
                     {
-                        taxRate = App.WCFClient.GetTaxRate("IA", ((ServicePoint)this.ServicePointComboBox.SelectedItem).SalesTax,
-                                                                  App.myGlobals.session.ActiveSessionId);
-
-                    }
-                    else if (App.myGlobals.currentCompanyConfig.FullAddress.State == "SD" && CustomerComboBox.SelectedItem != null)
-                    {
-                        taxRate = App.WCFClient.GetTaxRate("SD", ((CustomerConfig)this.CustomerComboBox.SelectedItem).Customer.Password,
-                                                                  App.myGlobals.session.ActiveSessionId);
-
-                    }
-                    else if (App.myGlobals.currentCompanyConfig.InspectionCompanyId == 7 && CustomerComboBox.SelectedItem != null)
-                    {
-                        if (((CustomerConfig)this.CustomerComboBox.SelectedItem).FullAddress.State == "IA" && ServicePointComboBox.SelectedItem != null)
+                        if (App.myGlobals.currentCompanyConfig.FullAddress.State == "IA" && (ServicePointComboBox.SelectedItem != null))
                         {
                             taxRate = App.WCFClient.GetTaxRate("IA", ((ServicePoint)this.ServicePointComboBox.SelectedItem).SalesTax,
                                                                       App.myGlobals.session.ActiveSessionId);
+
                         }
+                        else if (App.myGlobals.currentCompanyConfig.FullAddress.State == "SD" && CustomerComboBox.SelectedItem != null)
+                        {
+                            taxRate = App.WCFClient.GetTaxRate("SD", ((CustomerConfig)this.CustomerComboBox.SelectedItem).Customer.Password,
+                                                                      App.myGlobals.session.ActiveSessionId);
+
+                        }
+                        else if (App.myGlobals.currentCompanyConfig.InspectionCompanyId == 7 && CustomerComboBox.SelectedItem != null)
+                        {
+                            if (((CustomerConfig)this.CustomerComboBox.SelectedItem).FullAddress.State == "IA" && ServicePointComboBox.SelectedItem != null)
+                            {
+                                taxRate = App.WCFClient.GetTaxRate("IA", ((ServicePoint)this.ServicePointComboBox.SelectedItem).SalesTax,
+                                                                          App.myGlobals.session.ActiveSessionId);
+                            }
+                        }
+                    }
+                    catch
+                    {
+                        RadWindow.Alert(new DialogParameters() { Content = "Network connection was lost -- Could not get sales tax rate.", Owner = App.myGlobals.BRIROTORMainWindow, DialogStartupLocation = WindowStartupLocation.CenterOwner });
                     }
                 }
                 ValueChanged(sender, e);
