@@ -147,7 +147,15 @@ namespace BRIROTOR.ContentPages
                     shortcutTemp.FunctionKey = Convert.ToInt64(x);
 
                     // The service returns the id of the saved row, which is kept on the object.
-                    shortcutTemp.ShortcutId = App.WCFClient.SaveShortcuts(shortcutTemp, App.myGlobals.session.ActiveSessionId);
+                    try
+                    {
+                        shortcutTemp.ShortcutId = App.WCFClient.SaveShortcuts(shortcutTemp, App.myGlobals.session.ActiveSessionId);
+                    }
+                    catch
+                    {
+                        RadWindow.Alert(new DialogParameters { Content = "Internet connection lost - shortcuts not saved.", Owner = App.myGlobals.BRIROTORMainWindow, DialogStartupLocation = WindowStartupLocation.CenterOwner });
+                        return;
+                    }
 
                     // get the current combobox
                     RadComboBox remarkTemp = (RadComboBox)ShortcutPanel.FindName("RemarkComboBox" + x);
