@@ -125,10 +125,9 @@ namespace BRIROTOR.ContentPages
                                 paymentHistData.CustNumber = (custconfig.Number.HasValue ? custconfig.Number.GetValueOrDefault() : 0);
                                 p.Customer = custconfig.Customer;
                                 paymentHistData.Name = custconfig.Name;
-                                paymentHistData.Date = p.Date.Value;
+                                paymentHistData.Date = p.Date;
                                 paymentHistData.Check = p.CheckNumber;
-                                // A null Amount is shown as 0, but the total on the next lines
-                                // reads Amount.Value directly.
+                                // A null Amount is shown as 0 and adds 0 to the total below.
                                 paymentHistData.Amount = (p.Amount.HasValue ? p.Amount.GetValueOrDefault() : 0);
 
                                 ps.Add(paymentHistData);
@@ -136,7 +135,7 @@ namespace BRIROTOR.ContentPages
                                 // totalAmount only counts payments that matched a customer, so the
                                 // printed total equals the sum of the listed rows, not of every
                                 // payment returned by the service.
-                                totalAmount += p.Amount.Value;
+                                totalAmount += p.Amount.GetValueOrDefault();
                                 break;
                             }
                         }
@@ -329,8 +328,8 @@ namespace BRIROTOR.ContentPages
             section.Blocks.Add(datePara);
 
             Span customerSpan = new Span();
-            // Both pickers are read with .Value, so printing expects both dates to be set.
-            customerSpan.Text= App.myGlobals.currentCompanyConfig.Name + System.Environment.NewLine + "Payment History for: " + (StartDateSelector.SelectedDate).Value.ToShortDateString() + " to " + (EndDateSelector.SelectedDate).Value.ToShortDateString();
+            // A cleared picker prints an empty date in the title.
+            customerSpan.Text= App.myGlobals.currentCompanyConfig.Name + System.Environment.NewLine + "Payment History for: " + (StartDateSelector.SelectedDate.HasValue ? StartDateSelector.SelectedDate.Value.ToShortDateString() : "") + " to " + (EndDateSelector.SelectedDate.HasValue ? EndDateSelector.SelectedDate.Value.ToShortDateString() : "");
 
             customerPara.Inlines.Add(customerSpan);
 
@@ -530,12 +529,8 @@ namespace BRIROTOR.ContentPages
             }
             else
             {
-                // AddDataRows already writes every item of the group, so this loop writes the
-                // group's rows ItemCount times.
-                for (int j = 0; j < group.ItemCount; j++)
-                {
-                    this.AddDataRows(table, group.Items, columns, grid);
-                }
+                // AddDataRows already writes every item of the group, so it is called once.
+                this.AddDataRows(table, group.Items, columns, grid);
             }
         }
 
