@@ -114,10 +114,10 @@ namespace BRIROTOR.ContentPages
                 rateText.FontWeight = FontWeights.Normal;
                 totalsText.FontWeight = FontWeights.Normal;
 
-                // Invoices cover the day after the same date one month earlier through the
-                // statement date. For example, a statement dated Jan 31 covers Dec 31 + 1 day =
+                // Invoices cover the first day of the statement's month through the statement
+                // date, matching the printed range. For example, a statement dated Jan 31 covers
                 // Jan 1 through Jan 31.
-                List<Invoice> invoices = App.WCFClient.getAllInvoicesbyCustomerandDateRange(myStatement.CustomerId, myStatement.Date.Value.AddMonths(-1).AddDays(1), myStatement.Date.Value, App.myGlobals.session.ActiveSessionId);
+                List<Invoice> invoices = App.WCFClient.getAllInvoicesbyCustomerandDateRange(myStatement.CustomerId, new DateTime(myStatement.Date.Value.Year, myStatement.Date.Value.Month, 1), myStatement.Date.Value, App.myGlobals.session.ActiveSessionId);
 
                 foreach (var il in invoices)
                 {
@@ -249,7 +249,7 @@ namespace BRIROTOR.ContentPages
                 if (totals != myStatement.Charges)
                 {
                     var warning = new TextBlock();
-                    warning.Text = warning.Text + "Statment Charges do not equal the totals" + Environment.NewLine + "Fee Totals: " + totals.ToString("C") + " Statement Totals: " + myStatement.Charges.Value.ToString("C");
+                    warning.Text = warning.Text + "Statment Charges do not equal the totals" + Environment.NewLine + "Fee Totals: " + totals.ToString("C") + " Statement Totals: " + String.Format("{0:C}", myStatement.Charges);
                     other.Children.Add(warning);
                 }
                 FrontPage.Children.Add(other);
@@ -523,8 +523,8 @@ namespace BRIROTOR.ContentPages
 
         public void DownloadBtn_Click(object sender, RoutedEventArgs e)
         {
-            // Both lists are cleared first, because the batching below starts its offsets from
-            // reportList.Count.
+            // Both lists are cleared first so that a new download replaces the previous
+            // results.
             reportList.Clear();
             dataList.Clear();
             List<CustomerConfig> CustomersToUpdate = new List<CustomerConfig>();
@@ -537,21 +537,24 @@ namespace BRIROTOR.ContentPages
                 customerslist.Add(customer.CustomerId);
             }
             // Statements are requested at most 500 customer ids per service call, starting at the
-            // position equal to the number already received. For example, 1200 customers take
+            // position after the ids already sent. For example, 1200 customers take
             // three calls, of 500, 500 and 200 ids.
+            int offset = 0;
             do
             {
-                if ((CustomersToUpdate.Count) - (reportList.Count) < 500)
+                if ((customerslist.Count) - offset < 500)
                 {
-                    reportList.InsertRange(reportList.Count, App.WCFClient.getAllStatementsbyCustomers((DateTime)StartDatePicker.SelectedValue, (DateTime)EndDatePicker.SelectedValue, customerslist.GetRange(reportList.Count, (customerslist.Count) - (reportList.Count)), App.myGlobals.session.ActiveSessionId));
+                    reportList.InsertRange(reportList.Count, App.WCFClient.getAllStatementsbyCustomers((DateTime)StartDatePicker.SelectedValue, (DateTime)EndDatePicker.SelectedValue, customerslist.GetRange(offset, (customerslist.Count) - offset), App.myGlobals.session.ActiveSessionId));
+                    offset = customerslist.Count;
                 }
                 else
                 {
-                    reportList.InsertRange(reportList.Count, App.WCFClient.getAllStatementsbyCustomers((DateTime)StartDatePicker.SelectedValue, (DateTime)EndDatePicker.SelectedValue, customerslist.GetRange(reportList.Count, 500), App.myGlobals.session.ActiveSessionId));
+                    reportList.InsertRange(reportList.Count, App.WCFClient.getAllStatementsbyCustomers((DateTime)StartDatePicker.SelectedValue, (DateTime)EndDatePicker.SelectedValue, customerslist.GetRange(offset, 500), App.myGlobals.session.ActiveSessionId));
+                    offset += 500;
                 }
 
 
-            } while (reportList.Count != CustomersToUpdate.Count);
+            } while (offset < customerslist.Count);
 
             foreach (var s in reportList)
             {
