@@ -196,6 +196,7 @@ namespace BRIROTOR.ContentPages
             // Both completion handlers close the progress window, and its Unloaded handler
             // re-enables the main window.
             progress.Close();
+            printStatementThreadData.isThreadAlive = false;
             if (state.ToString() != "Error")
             {
                 if (printStatementThreadData.emailBool)
