@@ -26,7 +26,7 @@ namespace BRIROTOR.ContentPages {
     public partial class SendEmailsandFaxes : System.Windows.Controls.Page, System.Windows.Markup.IComponentConnector, System.Windows.Markup.IStyleConnector {
         /// <summary>
         /// This holds the InspectionIds the user left out of the current send. It is null until
-        /// UpdateList runs and again after a send completes.
+        /// UpdateList runs.
         /// </summary>
         public List<int> deleteList;
         public DateTime overviewEventStart;
@@ -36,7 +36,7 @@ namespace BRIROTOR.ContentPages {
         public Thread SendEmailsAndFaxesThread_Thread;
         /// <summary>
         /// isEmail, isFax and isEmailAndFax record which channels the open overview offers.
-        /// DeleteBtn_Click reads them, and the send-complete handlers reset them.
+        /// DeleteBtn_Click reads them, and BackBtn_Click and the send-complete handlers reset them.
         /// </summary>
         public bool isEmail = false;
         public bool isFax = false;
@@ -456,6 +456,10 @@ namespace BRIROTOR.ContentPages {
         {
             UpdateList();
 
+            isEmail = false;
+            isFax = false;
+            isEmailAndFax = false;
+
             OverallCompanyPanel.Visibility = Visibility.Visible;
             OverallConsigneePanel.Visibility = Visibility.Visible;
             CustomerPanel.Visibility = Visibility.Collapsed;
@@ -493,6 +497,10 @@ namespace BRIROTOR.ContentPages {
         /// </summary>
         private void OverviewSendBtn_Click(object sender, RoutedEventArgs e)
         {
+            if (sendEmailFaxThreadData.isThreadAlive)
+            {
+                return;
+            }
             overviewEventStart = DateTime.Now;
             App.myGlobals.logger.LogStatus("SendEmailsandFaxes.xaml.cs: OverviewSendBtn_Click: start " + overviewEventStart);
             progress = new radProgress("Queueing Results...", "Waiting For Response");
@@ -501,9 +509,8 @@ namespace BRIROTOR.ContentPages {
             progress.Show();
             progress.Activate();
             App.myGlobals.BRIROTORMainWindow.Cursor = System.Windows.Input.Cursors.Wait;
-            // Rows are walked in visual order while a separate counter indexes Items. This assumes
-            // the realized rows and Items line up one to one.
-            var dataGridRows = EmailGridCustomerOverview.ChildrenOfType<GridViewRow>();
+            // Every item of the grid is walked, whether or not a row has been created for it.
+            var dataGridRows = EmailGridCustomerOverview.Items;
             List<int> emailList = new List<int>();
             List<int> faxList = new List<int>();
             int i = 0;
@@ -512,18 +519,17 @@ namespace BRIROTOR.ContentPages {
             {
                 try
                 {
-                    // The new-item row has no ResultsEmailInspection behind it. It is skipped
-                    // without advancing i, so the index into Items stays aligned.
+                    // The new-item row has no ResultsEmailInspection behind it, so it is skipped.
                     if (row is GridViewNewRow)
                     {//DO NOT DELETE!!!
                     }
                     else
                     {
-                        ResultsEmailInspection rowData = (ResultsEmailInspection)EmailGridCustomerOverview.Items[i];
+                        ResultsEmailInspection rowData = (ResultsEmailInspection)row;
 
                         // deleteList must be non-null here. It is created by UpdateList, which
-                        // runs from Page_Loaded and BackBtn_Click, and it is set to null by the
-                        // send-complete handlers.
+                        // runs from Page_Loaded and BackBtn_Click, and it is replaced with an empty
+                        // list by the send-complete handlers.
                         if (rowData.isEmail && !(deleteList.Contains(rowData.InspectionId)))
                         {
                             emailList.Add(rowData.InspectionId);
@@ -549,8 +555,8 @@ namespace BRIROTOR.ContentPages {
             sendEmailFaxThreadData.deleteList = deleteList;
             App.myGlobals.logger.LogDebug("Deleted Count: " + deleteList.Count);
             sendEmailFaxThreadData.emailText = "";
-            // Only one send thread runs at a time. While isThreadAlive is true, the lists above
-            // still overwrite the shared data, but no new thread starts.
+            // Only one send thread runs at a time. While isThreadAlive is true, a press returns
+            // before the shared data is touched.
             if (!sendEmailFaxThreadData.isThreadAlive)
             {
                 EmailAndFaxThreadObj = new SendEmailAndFaxesThread(sendEmailFaxThreadData, this);
@@ -575,9 +581,9 @@ namespace BRIROTOR.ContentPages {
             isFax = false;
             isEmailAndFax = false;
 
-            // Clearing deleteList means a new list must come from UpdateList before the next send
-            // or delete toggle.
-            deleteList = null;
+            // A fresh deleteList means the next send or delete toggle starts with no tickets left
+            // out.
+            deleteList = new List<int>();
 
             var overviewEventEnd = DateTime.Now;
             App.myGlobals.logger.LogStatus("SendEmailsandFaxes.xaml.cs: OverviewSendBtn_Click: finished - " + overviewEventEnd + " time to finish: " + App.myGlobals.BRIROTORMainWindow.ToPrettyFormat(overviewEventEnd - overviewEventStart));
@@ -841,11 +847,11 @@ namespace BRIROTOR.ContentPages {
                     r.PreferredResults = inspection.CustomerConfig.Customer.PreferredResults;
                     r.ServicePointName = inspection.ServicePoint.Name;
 
-                    if (r.PreferredResults.Contains("E"))
+                    if (r.PreferredResults != null && r.PreferredResults.Contains("E"))
                     {
                         r.isEmail = true;
                     }
-                    if (r.PreferredResults.Contains("F"))
+                    if (r.PreferredResults != null && r.PreferredResults.Contains("F"))
                     {
                         r.isFax = true;
                     }
@@ -912,6 +918,10 @@ namespace BRIROTOR.ContentPages {
         /// </summary>
         private void ConsigneeOverviewSendBtn_Click(object sender, RoutedEventArgs e)
         {
+            if (sendEmailFaxThreadData.isThreadAlive)
+            {
+                return;
+            }
             consigneeOverviewEventStart = DateTime.Now;
             App.myGlobals.logger.LogStatus("SendEmailsandFaxes.xaml.cs: ConsigneeOverviewSendBtn_Click: start " + consigneeOverviewEventStart);
             App.myGlobals.BRIROTORMainWindow.Cursor = System.Windows.Input.Cursors.Wait;
@@ -920,7 +930,7 @@ namespace BRIROTOR.ContentPages {
             progress.WindowStartupLocation = System.Windows.WindowStartupLocation.CenterOwner;
             progress.Show();
             progress.Activate();
-            var dataGridRows = EmailGridConsigneeOverview.ChildrenOfType<GridViewRow>();
+            var dataGridRows = EmailGridConsigneeOverview.Items;
             List<int> emailList = new List<int>();
             List<int> faxList = new List<int>();
             int i = 0;
@@ -934,7 +944,7 @@ namespace BRIROTOR.ContentPages {
                     }
                     else
                     {
-                        ResultsEmailInspection rowData = (ResultsEmailInspection)EmailGridConsigneeOverview.Items[i];
+                        ResultsEmailInspection rowData = (ResultsEmailInspection)row;
 
                         if (rowData.isEmail && !(deleteList.Contains(rowData.InspectionId)))
                         {
@@ -980,7 +990,7 @@ namespace BRIROTOR.ContentPages {
             isFax = false;
             isEmailAndFax = false;
 
-            deleteList = null;
+            deleteList = new List<int>();
 
             var overviewEventEnd = DateTime.Now;
             App.myGlobals.logger.LogStatus("SendEmailsandFaxes.xaml.cs: ConsigneeOverviewSendBtn_Click: finished - " + overviewEventEnd + " time to finish: " + App.myGlobals.BRIROTORMainWindow.ToPrettyFormat(overviewEventEnd - consigneeOverviewEventStart));
