@@ -237,8 +237,9 @@ namespace BRIROTOR.ContentPages
         }
 
         /// <summary>
-        /// Flips each email box rather than setting it to the header's state, so rows the user
-        /// ticked by hand end up reversed. Only realized rows are reached, and cast failures are
+        /// Sets each email box to the header's state (Checked and Unchecked both run this), so
+        /// checking the header ticks every row, also those ticked by hand. Only
+        /// realized rows are reached, and cast failures are
         /// ignored silently.
         /// </summary>
         private void CheckAllEmails()
@@ -255,7 +256,7 @@ namespace BRIROTOR.ContentPages
                         var emailCheckBox = (CheckBox)row.Cells[0].Content;
                         if (emailCheckBox != null)
                         {
-                            emailCheckBox.IsChecked = !emailCheckBox.IsChecked;
+                            emailCheckBox.IsChecked = emailSelectAll.IsChecked == true;
                         }
                     }
                 }
@@ -279,7 +280,7 @@ namespace BRIROTOR.ContentPages
                         var emailCheckBox = (CheckBox)row.Cells[1].Content;
                         if (emailCheckBox != null)
                         {
-                            emailCheckBox.IsChecked = !emailCheckBox.IsChecked;
+                            emailCheckBox.IsChecked = faxSelectAll.IsChecked == true;
                         }
                     }
                 }
