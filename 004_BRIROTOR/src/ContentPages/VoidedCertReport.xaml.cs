@@ -37,9 +37,9 @@ namespace BRIROTOR.ContentPages
 
         private void StartDateSelector_SelectionChanged(object sender, System.Windows.Controls.SelectionChangedEventArgs e)
         {
-            // SelectedDate.Value throws if the picker was cleared. A missing end date falls back
+            // A cleared start date falls back to now. A missing end date falls back
             // to now.
-            DateTime selectedDateStart = StartDateSelector.SelectedDate.Value;
+            DateTime selectedDateStart = StartDateSelector.SelectedDate ?? DateTime.Now;
 
             DateTime selectedDateEnd;
             if (EndDateSelector.SelectedDate == null)
@@ -55,7 +55,7 @@ namespace BRIROTOR.ContentPages
 
         private void EndDateSelector_SelectionChanged(object sender, System.Windows.Controls.SelectionChangedEventArgs e)
         {
-            DateTime selectedDateEnd = EndDateSelector.SelectedDate.Value;
+            DateTime selectedDateEnd = EndDateSelector.SelectedDate ?? DateTime.Now;
             DateTime selectedDateStart;
             // A missing start date falls back to now, so the range runs from now up to the chosen
             // end date.
@@ -237,8 +237,8 @@ namespace BRIROTOR.ContentPages
             section.Blocks.Add(headerParagraph2);
 
             Span headerSpan3 = new Span();
-            // SelectedDate.Value throws if either picker is empty when printing.
-            headerSpan3.Text = App.myGlobals.currentCompanyConfig.Name + Environment.NewLine + "Voided Certificates for: " + StartDateSelector.SelectedDate.Value.ToShortDateString() + " to " + EndDateSelector.SelectedDate.Value.ToShortDateString(); 
+            // An empty picker prints as a blank date.
+            headerSpan3.Text = App.myGlobals.currentCompanyConfig.Name + Environment.NewLine + "Voided Certificates for: " + string.Format("{0:d}", StartDateSelector.SelectedDate) + " to " + string.Format("{0:d}", EndDateSelector.SelectedDate); 
             headerParagraph.Inlines.Add(headerSpan3);
 
             Span span2 = new Span();
