@@ -159,10 +159,9 @@ namespace BRIROTOR.ContentPages
                 try
                 {
                     var res = factors.Where(x => x.FactorId == kvp.Value).Distinct().FirstOrDefault();
-                    // This always holds, because kvp came from factorsUsed. Every used factor
-                    // found among the active ones is preselected, with no DisplayOrder rule. A
-                    // used id that is not active adds null here.
-                    if (factorsUsed.Values.Contains(kvp.Value))
+                    // Every used factor found among the active ones is preselected, with no
+                    // DisplayOrder rule. A used id that is not active is skipped.
+                    if (res != null && factorsUsed.Values.Contains(kvp.Value))
                     {
                         selectedFactors.Add(res);
                     }
@@ -178,9 +177,10 @@ namespace BRIROTOR.ContentPages
 
         private void PopulateRadGridviewUnofficial()
         {
-            // Each repopulate call adds radGridView_KeyDown again, so after n refreshes a single
-            // Enter runs the toggle n+1 times. Toggles then cancel out in pairs.
+            // The handler is detached before it is attached, so repeated refreshes keep a single
+            // subscription and one Enter runs the toggle once.
             radGridViewUnofficial.KeyboardCommandProvider = new CustomKeyboardProvider(radGridViewUnofficial);
+            radGridViewUnofficial.KeyDown -= new KeyEventHandler(radGridView_KeyDown);
             radGridViewUnofficial.KeyDown += new KeyEventHandler(radGridView_KeyDown);
             // The sorted IEnumerable is lazy and reads the current factors list whenever the grid
             // enumerates it.
@@ -201,6 +201,7 @@ namespace BRIROTOR.ContentPages
         private void PopulateRadGridview()
         {
             radGridView.KeyboardCommandProvider = new CustomKeyboardProvider(radGridView);
+            radGridView.KeyDown -= new KeyEventHandler(radGridView_KeyDown);
             radGridView.KeyDown += new KeyEventHandler(radGridView_KeyDown);
             radGridView.ItemsSource = cafs.OrderBy(x => x.Factor.Name);
 
