@@ -103,9 +103,10 @@ namespace BRIROTOR
                 // An empty search box matches every customer, because Contains("") is always true.
                 // Name and location are upper-cased on both sides, so the match ignores case. The
                 // number is matched as its plain ToString text.
-                IOrderedEnumerable<CustomerConfig> orderedCustomerList = customerList.Where(c => c.Number.ToString().Contains(SearchCustomersTextBox.Text)
+                IOrderedEnumerable<CustomerConfig> orderedCustomerList = customerList.Where(c => (c.Number.ToString().Contains(SearchCustomersTextBox.Text)
                     || c.Name.ToUpper().Contains(SearchCustomersTextBox.Text.ToUpper())
-                    || (c.Location != null && c.Location.ToUpper().Contains(SearchCustomersTextBox.Text.ToUpper()) && c.BoolObsolete == false && c.Customer != null))
+                    || (c.Location != null && c.Location.ToUpper().Contains(SearchCustomersTextBox.Text.ToUpper())))
+                    && c.BoolObsolete == false && c.Customer != null)
                     .ToList().OrderBy(x => x.Name);
                 foreach (CustomerConfig customerConfig in orderedCustomerList)
                 {
