@@ -42,8 +42,8 @@ namespace BRIROTOR
                     App.myGlobals.currentCustomerConfig.Customer == null)  // need new customer object
                 {
                     // A new customer's suggested number is one above the highest in the loaded
-                    // list. If the highest is 120, the new customer gets 121. Max throws on an
-                    // empty list, which sends control to the catch block below.
+                    // list. If the highest is 120, the new customer gets 121. On an empty list Max
+                    // returns null, so the number box starts empty and must be filled in.
                     App.myGlobals.currentCustomerConfig.Number =
                         App.myGlobals.customerList.Max(n => n.Number) + 1;
                     App.myGlobals.currentCustomerConfig.Customer = new Customer();
@@ -457,9 +457,9 @@ namespace BRIROTOR
 
         /// <summary>
         /// The order matters. Preferences are mapped back to codes, navigation properties are
-        /// detached, and the customer is saved to obtain its id. That id is put on the config, the
-        /// old list entry is removed, and the config is stripped and saved. Finally the customer is
-        /// re-fetched and the fresh config is added back to the list.
+        /// detached, and the customer is saved to obtain its id. That id is put on the config, and
+        /// the config is stripped and saved. Finally the customer is re-fetched, the old list entry
+        /// is removed and the fresh config is added back to the list.
         /// </summary>
         private void Button_Save(object sender, RoutedEventArgs e)
         {
@@ -548,12 +548,8 @@ namespace BRIROTOR
                         cc = conf;
                     }
                 }
-                if (cc != null)
-                {
-                    App.myGlobals.customerList.Remove(cc);
-                }
-
                 //these lines are needed to take a graph and disassemble it so it can be updated to the DB
+                var savedCustomer = App.myGlobals.currentCustomerConfig.Customer;
                 App.myGlobals.currentCustomerConfig.Inspections = null;
                 App.myGlobals.currentCustomerConfig.LocationInspections = null;
                 // The customer was already saved above. It is cleared so the config goes alone,
@@ -586,6 +582,11 @@ namespace BRIROTOR
                     //make the new local object the same as the one on the DB 
                     App.myGlobals.currentCustomerConfig = cCResult;
 
+                    if (cc != null)
+                    {
+                        App.myGlobals.customerList.Remove(cc);
+                    }
+
                     //Add the new record for this Customer Config to the collection
                     App.myGlobals.customerList.Add(cCResult);
 
@@ -596,6 +597,8 @@ namespace BRIROTOR
                 }
                 catch
                 {
+                    savedCustomer.CustomerId = custID;
+                    App.myGlobals.currentCustomerConfig.Customer = savedCustomer;
                     RadWindow.Alert(new DialogParameters()
                     {
                         Content = "Network connection was lost -- Customer Not Saved.",
