@@ -78,7 +78,7 @@ namespace BRIROTOR
 
         /// <summary>
         /// Fills invList and totalMetricTons, then signals GetDAReportDataCompleted with
-        /// "Finished", or "NotFinished" if the count call fails.
+        /// "Finished", or "NotFinished" if a service call fails.
         /// </summary>
         public void getInvoices() 
         {
@@ -99,6 +99,9 @@ namespace BRIROTOR
 
             daData.invList = new List<Invoice>();
 
+            try
+            {
+
             // A single customer's invoices come back in one call with no paging or progress.
             if (daData.selectedCustomer != null)
             {
@@ -108,9 +111,12 @@ namespace BRIROTOR
             {
                 // Company-wide invoices are fetched in pages of numToGet, each starting at the
                 // current list count. With 250 invoices, pages of 100, 100 and 50 are fetched. If
-                // the server returns fewer than asked, the loop keeps requesting.
+                // the server returns fewer than asked, the loop keeps requesting until a page
+                // comes back empty.
+                int before;
                 do
                 {
+                    before = daData.invList.Count;
                     if ((maxInvoices - daData.invList.Count) < numToGet)
                     {
                         daData.invList.InsertRange(daData.invList.Count, App.WCFClient.getAllInvoicesbyCompanyandDateRange(App.myGlobals.currentCompanyConfig.InspectionCompanyId, daData.startDate, daData.endDate, daData.invList.Count, (maxInvoices - daData.invList.Count), App.myGlobals.session.ActiveSessionId).ToList());
@@ -129,7 +135,7 @@ namespace BRIROTOR
                     }
                 }
 
-                while (daData.invList.Count < maxInvoices);
+                while (daData.invList.Count < maxInvoices && daData.invList.Count > before);
             }
 
            // Imported inspections are dropped; invoices with no inspection are kept.
@@ -152,6 +158,15 @@ namespace BRIROTOR
 
                daData.totalMetricTons = App.WCFClient.GetMetricTons(App.myGlobals.currentCompanyConfig.InspectionCompanyId, null, daData.startDate, daData.endDate, App.myGlobals.session.ActiveSessionId);
            }
+            }
+            catch
+            {
+               da.Dispatcher.BeginInvoke(new Action(() =>
+                                {
+                                    da.GetDAReportDataCompleted("NotFinished");
+                                }));
+               return;
+            }
            da.Dispatcher.BeginInvoke(new Action(() =>
             {
                 da.UpdateProgress("Finished");
