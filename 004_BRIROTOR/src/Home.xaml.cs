@@ -45,7 +45,7 @@ namespace BRIROTOR
                 // made on the setup page are picked up.
                 App.myGlobals.configSource = new Nini.Config.IniConfigSource(App.myGlobals.configFile);
                 Nini.Config.IConfig CertificateSection = App.myGlobals.configSource.Configs["CertificatePrinting"];
-                if (string.IsNullOrWhiteSpace(CertificateSection.Get("Printer")))
+                if (CertificateSection == null || string.IsNullOrWhiteSpace(CertificateSection.Get("Printer")))
                 {
                     App.myGlobals.BRIROTORMainWindow.ContentFrame.Source = new Uri("/ContentPages/ConfigFile.xaml", UriKind.Relative);
                 }
@@ -118,6 +118,8 @@ namespace BRIROTOR
 
             // Fires on every selection change. SelectedItems[0] assumes at least one item is
             // selected.
+            if (((ListBox)sender).SelectedItems.Count == 0)
+                return;
             object selecteditem = ((ListBox)sender).SelectedItems[0];
 
             News selectedNews = (News)selecteditem;
