@@ -224,6 +224,7 @@ namespace BRIROTOR
             catch (Exception ex)
             {
                 App.myGlobals.logger.LogError($"Inspector List file write error - {ex}");
+                result = false;
                 RadWindow.Alert(new DialogParameters
                 {
                     Content = "Error writing to file. ",
