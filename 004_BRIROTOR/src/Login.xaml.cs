@@ -187,6 +187,7 @@ namespace BRIROTOR
             LoginButton.IsEnabled = false;
 
             localUsername = Username.Text;
+            string localPassword = Password.Password;
             StartLogin();
 
             App.myGlobals.logger.LogDebug("Login.xaml.cs: LoginButton_Click(): Setting up ValidateUser call");
@@ -195,10 +196,10 @@ namespace BRIROTOR
                     try
                     {
 
-                        // Runs on a thread-pool thread, yet reads Password.Password from a WPF
-                        // control; the username is copied into localUsername first on the UI
-                        // thread so the check does not depend on the text box.
-                        isValid = Membership.ValidateUser(localUsername, Password.Password);
+                        // Runs on a thread-pool thread; the username and password are copied
+                        // into locals first on the UI thread so the check does not depend on the
+                        // controls.
+                        isValid = Membership.ValidateUser(localUsername, localPassword);
                     }
                     catch (Exception error)
                     {
