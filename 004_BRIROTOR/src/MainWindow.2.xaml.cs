@@ -250,8 +250,10 @@ namespace BRIROTOR
                 this.Dispatcher.Invoke(DispatcherPriority.Normal,
                     new WaitCallback(UpdateLoadingMessage), "Customers");
                 App.myGlobals.customerList = new List<CustomerConfig>();
+                int previousCustomerCount;
                 do
                 {
+                    previousCustomerCount = App.myGlobals.customerList.Count;
                     if (customerCount - App.myGlobals.customerList.Count < 500)
                     {
                         App.myGlobals.customerList.AddRange(App.WCFClient.getAllCustomerConfigsbyCompany
@@ -269,7 +271,7 @@ namespace BRIROTOR
                     this.Dispatcher.Invoke(DispatcherPriority.Normal,
                         new WaitCallback(UpdateProgressBar), (int)((currentCount / totalCount) * 100));
                 }
-                while (App.myGlobals.customerList.Count < customerCount);
+                while (App.myGlobals.customerList.Count < customerCount && App.myGlobals.customerList.Count > previousCustomerCount);
                 App.myGlobals.customerList.OrderBy(x => x.Location);
                 foreach (CustomerConfig config in App.myGlobals.customerList)
                 {
