@@ -322,13 +322,14 @@ namespace BRIROTOR
 						{
 							this.WeightEntryCert.Button_Close(sender, e);
 						}
+						this.currentTree = this.proofedRadTree as RadTreeView;
 						ProoforPrint_GotFocus(sender, e); ;
 					}
 					else
 					{
 						ContentFrame.Source = new Uri("/ContentPages/Home.xaml", UriKind.Relative);
 						// currentTree tells ProoforPrint_GotFocus which tree to fill. It is set
-						// only in this branch, so the earlier branch keeps the previous tree.
+						// in both branches before the list is filled.
 						this.currentTree = this.proofedRadTree as RadTreeView;
 						ProoforPrint_GotFocus(sender, e);
 					}
@@ -346,6 +347,7 @@ namespace BRIROTOR
 						{
 							this.WeightEntryCert.Button_Close(sender, e);
 						}
+						this.currentTree = this.printedRadTree as RadTreeView;
 						ProoforPrint_GotFocus(sender, e);
 					}
 					else
