@@ -32,7 +32,8 @@ namespace BRIROTOR
         {
 			Process proc = Process.GetCurrentProcess();
 			App.myGlobals.logger.LogStatus("UpdateRadTreeView - Current Memory: " + (proc.PrivateMemorySize64 / 1024 / 1024));
-
+			try
+			{
             string LastSelectedPath = "";
 
 			List<Inspection> inspectionList = new List<Inspection>();
@@ -159,9 +160,9 @@ namespace BRIROTOR
 							}
 						}
 
-						// Every tab name except "proofingBar" adds the node to the finished tree,
-						// including the "Proofing" case that clears the pending tree.
-						if (currentTab == "proofingBar")
+						// The pending tab names add the node to the pending tree; every other tab
+						// name adds it to the finished tree.
+						if (currentTab == "proofingBar" || currentTab == "Proofing")
 						{
 							proofedRadTree.Items.Add(newItem);
 						}
@@ -548,9 +549,12 @@ namespace BRIROTOR
 			// Release the refresh mutex
 			proc = Process.GetCurrentProcess();
 			App.myGlobals.logger.LogStatus("UpdateRadTreeView - Current Memory: " + (proc.PrivateMemorySize64 / 1024 / 1024));
-			// Setting this flag last lets the next refresh run; if anything above throws, it stays
-			// false.
-			refreshMutex = true;
+			}
+			finally
+			{
+				// Setting this flag lets the next refresh run, even if anything above throws.
+				refreshMutex = true;
+			}
 		}
 
 		/// <summary>
