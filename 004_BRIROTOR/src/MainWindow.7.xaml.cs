@@ -260,10 +260,10 @@ namespace BRIROTOR
                     //--------add information to dictionary for email
                     if (i.ConsigneeId != null)
                     {
-                        // A consignee without a certificate email is printed on paper, and only
-                        // when the physical print box is checked; otherwise it is neither emailed
-                        // nor printed.
-                        if (string.IsNullOrWhiteSpace(i.Consignee.CertEmail)) {
+                        // A consignee without a certificate email, or one that could not be loaded,
+                        // is printed on paper, and only when the physical print box is checked;
+                        // otherwise it is neither emailed nor printed.
+                        if (i.Consignee == null || string.IsNullOrWhiteSpace(i.Consignee.CertEmail)) {
                             //consignee print
                             if(this.PhysicallyPrintCheckBox.IsChecked.Value) {
                                 printData.printQueue.Enqueue(i);
@@ -289,8 +289,8 @@ namespace BRIROTOR
                     else
                     {
                         // Items with no consignee are routed by the customer's certificate email;
-                        // this throws if the customer config or customer could not be loaded.
-                        if (!string.IsNullOrWhiteSpace(i.CustomerConfig.Customer.CertificateEmail))
+                        // if the customer config or customer could not be loaded, the item takes the print path.
+                        if (i.CustomerConfig != null && i.CustomerConfig.Customer != null && !string.IsNullOrWhiteSpace(i.CustomerConfig.Customer.CertificateEmail))
                         {
                             //email customer
                             if (i.CustomerConfig.CustomerId != lastcustomerId)
