@@ -384,10 +384,9 @@ namespace BRIROTOR
 
             try
             {
-                // The wait on printQueue is entered only when saveQueue is not empty, although the
-                // upload thread has already been aborted at this point. With an empty saveQueue,
-                // printing is stopped without waiting.
-                if (uploadData.saveQueue.Count > 0)
+                // The wait on printQueue is entered only when printQueue is not empty. With an
+                // empty printQueue, printing is stopped without waiting.
+                if (printData.printQueue.Count > 0)
                 {
                     // Unlike the save wait, this loop has no error check. It ends only when
                     // printQueue reaches zero.
@@ -486,11 +485,11 @@ namespace BRIROTOR
                     };
                     RadWindow.Alert(dp);
 
-                    // This loop has no isError check, so it ends only when saving finishes and
-                    // saveQueue is empty.
+                    // As in the Exit handler, an error reported by the upload side ends the wait,
+                    // even with items still queued.
                     do
                     {
-                    } while (uploadData.tryingToSave || uploadData.saveQueue.Count > 0);
+                    } while (!uploadData.isError && (uploadData.tryingToSave || uploadData.saveQueue.Count > 0));
                 }
 
                 // The upload thread is stopped only after the save wait. If anything above throws,
