@@ -98,11 +98,12 @@ namespace BRIROTOR
                 Login loginWindow = new Login();
                 loginWindow.ShowDialog();
                 // ShowDialog blocks until the login window closes. Shutdown only queues the exit,
-                // so the rest of the constructor still runs.
+                // so the constructor returns right after calling it.
                 if (!App.myGlobals.IsUserLoggedIn)
                 {
                     App.myGlobals.logger.LogWarning("MainWindow.xaml.cs: MainWindow(): User not logged in after login window closed -- shutting down");
                     App.myGlobals.MainApp.Shutdown();
+                    return;
                 }
             }
 
@@ -248,9 +249,11 @@ namespace BRIROTOR
                 // The loop runs until the list size equals countCC exactly. It always calls the
                 // service at least once, even when countCC is zero, and it relies on each call
                 // returning exactly the number of rows asked for. If the server returns fewer rows
-                // than that, the loop keeps asking from the new offset.
+                // than that, the loop keeps asking from the new offset, and stops once a call
+                // returns no rows.
                 do
                 {
+                    int countBefore = App.myGlobals.custconfigListALL.Count;
                     // Fetches at most 250 records per call; when fewer than 250 remain, only the
                     // remainder is requested, so the final page never asks past countCC. Example:
                     // countCC 610 gives calls for 250, 250, then 110.
@@ -262,6 +265,10 @@ namespace BRIROTOR
                     {
                         App.myGlobals.custconfigListALL.AddRange(App.WCFClient.getAllCustomerConfigsbyCompanyALL(App.myGlobals.currentCompanyConfig.InspectionCompany.InspectionCompanyId, App.myGlobals.custconfigListALL.Count, 250, App.myGlobals.session.ActiveSessionId));
 
+                    }
+                    if (App.myGlobals.custconfigListALL.Count == countBefore)
+                    {
+                        break;
                     }
                 } while (App.myGlobals.custconfigListALL.Count != countCC);
 
