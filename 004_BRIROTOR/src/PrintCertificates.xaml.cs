@@ -99,20 +99,20 @@ namespace BRIROTOR
                 foreach (Invoice x in invoices)
                 {
                     // Invoices returned without line items are filled by fetching the full
-                    // invoice; only items lacking a FeeDefinition are attached, with the fee
-                    // looked up in the cache.
+                    // invoice; all items are attached, and those lacking a FeeDefinition get the
+                    // fee looked up in the cache.
                     if (x.InvoiceLineItems.Count <= 0)
                     {
                         Invoice iInvoice = App.WCFClient.GetInvoice(x.InvoiceId, App.myGlobals.session.ActiveSessionId);
                         if (iInvoice != null)
                         {
-                            foreach (var lineItem in iInvoice.InvoiceLineItems)
+                            foreach (var lineItem in iInvoice.InvoiceLineItems.ToList())
                             {
                                 if (lineItem.FeeDefinition == null)
                                 {
                                     lineItem.FeeDefinition = App.myGlobals.feeList.Where(y => y.FeeDefinitionId == lineItem.FeeDefinitionId).FirstOrDefault();
-                                    x.InvoiceLineItems.Add(lineItem);
                                 }
+                                x.InvoiceLineItems.Add(lineItem);
                             }
                         }
                     }
@@ -207,7 +207,7 @@ namespace BRIROTOR
             }
             catch (Exception ex)
             {
-                ex.ToString();
+                MessageBox.Show(ex.Message);
             }
         }
 
