@@ -123,7 +123,7 @@ namespace BRIROTOR
                 int totalCount = 0;
                 foreach (PrintStatementData data in dataList)
                 {
-                    // A failure for one customer is swallowed here, so the batch moves on to the
+                    // A failure for one customer is logged here, so the batch moves on to the
                     // next customer without counting this one.
                     try 
                     {
@@ -695,6 +695,17 @@ namespace BRIROTOR
                                 }else{
                                     if(detailPageHeight <= 1170){
                                         detailPage2.Children.Add(grainHeader);
+                                    }else{
+                                        detailPageStatementList.Add(detailPageStatementListCounter, new Dictionary<int, StackPanel>());
+                                        detailPageStatementList[detailPageStatementListCounter].Add(1, (StackPanel) CloneUsingXaml(detailPage1));
+                                        detailPageStatementList[detailPageStatementListCounter].Add(2, (StackPanel) CloneUsingXaml(detailPage2));
+                                        detailPageStatementListCounter++;
+
+                                        detailPage1.Children.Clear();
+                                        detailPage2.Children.Clear();
+                                        detailPage1.Children.Add(detailHeaderSP);
+                                        detailPage1.Children.Add(grainHeader);
+                                        detailPageHeight = 0.00;
                                     }
                                 }
 
@@ -950,7 +961,7 @@ namespace BRIROTOR
                         }
                     }
                     catch (Exception ex) { 
-                        ex.ToString(); }
+                        ex.ToString(); throw; }
 
                     try {
                         System.IO.File.Delete(Environment.GetFolderPath(System.Environment.SpecialFolder.Personal) + "\\StatementImage.png");
@@ -970,7 +981,7 @@ namespace BRIROTOR
                     }
                     }
                     catch(Exception ex) {
-                        ex.ToString(); 
+                        App.myGlobals.logger.LogError("Error in Print Statements Thread: PrintData(): customer statement:\r\n" + ex.ToString());
                     }
                 }
                 try
@@ -1012,11 +1023,16 @@ namespace BRIROTOR
                     pagestoPrintMerge.DeleteTempFiles();
                     emailsAndPagestoPrintMerge.DeleteTempFiles();
 
-                    // isThreadAlive is cleared only on this success path. A failure in this block
-                    // is swallowed and leaves it set.
+                    // isThreadAlive is cleared here on success. A failure in this block is logged
+                    // and clears it in the catch below.
                     statementThreadData.isThreadAlive = false;
                 }
-                catch (Exception ex) { ex.ToString(); }
+                catch (Exception ex)
+                {
+                    App.myGlobals.logger.LogError("Error in Print Statements Thread: PrintData():\r\n" + ex.ToString());
+                    statementThreadData.isThreadAlive = false;
+                    printStatements.Dispatcher.BeginInvoke(new Action(() => printStatements.PrintDataDone("Error")));
+                }
             }
             catch (Exception e)
             {
