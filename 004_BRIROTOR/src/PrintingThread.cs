@@ -78,8 +78,19 @@ namespace BRIROTOR
             Inspection inspection = printData.printQueue.Dequeue();
             log.LogInfo("InspectionID:" + inspection.InspectionId);
 
+            if (inspection.CustomerConfig == null)
+            {
+                inspection.CustomerConfig = App.WCFClient.getCustomerConfig(inspection.CustomerConfigId, App.myGlobals.session.ActiveSessionId);
+            }
+            if (inspection.CustomerConfig.Customer == null)
+            {
+                inspection.CustomerConfig.Customer = App.WCFClient.getCustomer(inspection.CustomerConfig.CustomerId, App.myGlobals.session.ActiveSessionId);
+            }
             InspectionCompanyConfig c = App.WCFClient.getInspectionCompanyConfig(inspection.CustomerConfig.Customer.InspectionCompanyId, App.myGlobals.session.ActiveSessionId);
-            inspection.InspectionCompanyConfig.InspectionCompany = c.InspectionCompany;
+            if (inspection.InspectionCompanyConfig != null)
+            {
+                inspection.InspectionCompanyConfig.InspectionCompany = c.InspectionCompany;
+            }
 
             if (!String.IsNullOrWhiteSpace(App.myGlobals.currentUser.OfficeLocation))
             {
@@ -215,11 +226,11 @@ namespace BRIROTOR
             }
             catch (Exception e)
             {
-                // A failed lookup still falls through to PDF creation, so the same inspection can
-                // be queued for retry twice if creation fails as well.
+                // A failed lookup queues the inspection for retry and skips PDF creation here.
                 log.LogError("Error while printing inspection with certificate number, error retrieving data: " + inspection.CertificateNumber + "\r\n" + e.ToString());
 
                 printData.errorQueue.Enqueue(inspection);
+                return;
             }
 
             try
@@ -355,10 +366,15 @@ namespace BRIROTOR
 
                 pSetting.PrinterName = App.myGlobals.configSource.Configs["CertificatePrinting"].Get("Printer");
                 log.LogInfo("Print PDF");
-                // If printing throws, pdf is not disposed here.
-                pdf.Print(ps);
-
-                pdf.Dispose();
+                // The pdf is disposed whether or not printing throws.
+                try
+                {
+                    pdf.Print(ps);
+                }
+                finally
+                {
+                    pdf.Dispose();
+                }
             }
             catch (Exception e)
             {
