@@ -39,8 +39,7 @@ namespace BRIROTOR
             App.myGlobals.logger.LogStatus("SearchThread.cs: SearchBtn_Click: send items to wcf - SearchInspectionsCount");
             try
             {
-                // Only a failure of the count call is reported as "Error". Exceptions from the
-                // later fetches or lookups are not caught here.
+                // A failure of the count call, the later fetches or the lookups is reported as "Error".
                 searchThreadData.numInsp = App.WCFClient.SearchInspectionsCount(inspectionCompanyId, identification, panTicketNumber, certNumber, servicePoint, customerConfig, certType, isProofed, isPrinted, startDate, endDate, App.myGlobals.session.ActiveSessionId);
             }
             catch (Exception)
@@ -48,6 +47,8 @@ namespace BRIROTOR
                 mainWindowSearchPage.Dispatcher.BeginInvoke(new Action(() => { mainWindowSearchPage.SearchBtnComplete("Error"); }));
                 return;
             }
+            try
+            {
             List<Inspection> FinalResultList = new List<Inspection>();
             int searchLimit = 100;
             // Up to 100 matches are fetched in one call that passes -1 as the take count. Larger
@@ -62,6 +63,7 @@ namespace BRIROTOR
             {
                 do
                 {
+                    int countBefore = FinalResultList.Count();
                     // The last page requests only the remainder. For example, 250 matches are
                     // fetched as 100, 100, then 50.
                     if (((searchThreadData.numInsp - FinalResultList.Count()) < searchLimit))
@@ -74,6 +76,8 @@ namespace BRIROTOR
                         FinalResultList.AddRange(App.WCFClient.SearchInspections(inspectionCompanyId, identification, panTicketNumber, certNumber, servicePoint, customerConfig, certType, isProofed, isPrinted, startDate, endDate, FinalResultList.Count(), searchLimit, App.myGlobals.session.ActiveSessionId));
                         searchThreadData.results = FinalResultList;
                     }
+                    if (FinalResultList.Count() == countBefore)
+                        break;
                 } while (FinalResultList.Count() < searchThreadData.numInsp);
             }
 
@@ -110,6 +114,12 @@ namespace BRIROTOR
                 {
                     data.Factor = App.myGlobals.factorList.Where(x => x.FactorId == data.FactorId).FirstOrDefault();
                 }
+            }
+            }
+            catch (Exception)
+            {
+                mainWindowSearchPage.Dispatcher.BeginInvoke(new Action(() => { mainWindowSearchPage.SearchBtnComplete("Error"); }));
+                return;
             }
             mainWindowSearchPage.Dispatcher.BeginInvoke(new Action(() => { mainWindowSearchPage.SearchBtnComplete("Finished"); }));
         }
