@@ -82,13 +82,13 @@ namespace BRIROTOR
 
             // A point matches when the text appears in Number, or in Name or Address ignoring
             // case, and it is not obsolete. Results are sorted by Name. An empty search box
-            // matches every non-obsolete point. A null FullAddress throws here and shows the
-            // search alert.
+            // matches every non-obsolete point. A null FullAddress does not match on
+            // address.
             custRadGridView.ItemsSource = App.myGlobals.servicePointList.
                         Where(c =>
                             ((c.Number != null ? c.Number.ToString().Contains(SearchServicePointTextBox.Text) : false) ||
                             (c.Name != null ? c.Name.ToUpper().Contains(SearchServicePointTextBox.Text.ToUpper()) : false) ||
-                                (c.FullAddress.Address != null ? c.FullAddress.Address.ToUpper().Contains(SearchServicePointTextBox.Text.ToUpper()) : false)) &&
+                                (c.FullAddress != null && c.FullAddress.Address != null ? c.FullAddress.Address.ToUpper().Contains(SearchServicePointTextBox.Text.ToUpper()) : false)) &&
                             c.BoolObsolete==false).ToList().OrderBy(x => x.Name);
                 }
                 catch (Exception ex)
