@@ -57,10 +57,18 @@ namespace BRIROTOR
                     {
                         Dictionary<string,Dictionary<int, List<int>>> newDow;
                         newDow = uploadData.notificationQueue.Dequeue();
-                        // There is no try/catch here; an exception from
-                        // CreateCertificateNotification leaves this method and stops the worker.
-                        // The dictionary is already dequeued, so that notification is not retried.
-                        App.WCFClient.CreateCertificateNotification(newDow, App.myGlobals.session.ActiveSessionId);
+                        // A failed CreateCertificateNotification is logged and the dictionary is
+                        // queued again for a later pass.
+                        try
+                        {
+                            App.WCFClient.CreateCertificateNotification(newDow, App.myGlobals.session.ActiveSessionId);
+                        }
+                        catch (Exception e)
+                        {
+                            App.myGlobals.logger.LogError("Error while sending certificate notification: \r\n" + e.ToString());
+                            uploadData.notificationQueue.Enqueue(newDow);//If error - save the data for later
+                            break;
+                        }
                     } while (uploadData.notificationQueue.Count > 0);
                 }
 
@@ -302,13 +310,14 @@ namespace BRIROTOR
                                 //save each invoice
                                 try
                                 {
-                                    // If saveInvoice fails, mvInvoice keeps its old InvoiceId, and
-                                    // the line items below are saved against that id.
+                                    // If saveInvoice fails, the line items of that invoice are
+                                    // skipped.
                                     mvInvoice.InvoiceId = App.WCFClient.saveInvoice(tempInvoice, App.myGlobals.session.ActiveSessionId);
                                 }
                                 catch (Exception e)
                                 {
                                     App.myGlobals.logger.LogCritical("UT - Error saving invoice: " + e.ToString());
+                                    continue;
                                 }
                                 foreach (InvoiceLineItem tempLineItem in lineItemList)
                                 {
@@ -647,15 +656,28 @@ namespace BRIROTOR
                 if (!uploadData.isError)
                 {
                     #region Factor Data Saving
-                    // Unlike SaveData, the service calls in this retry path have no try/catch, so
-                    // any failure ends the worker thread.
+                    // Unlike SaveData, only the factor data call in this retry path has a
+                    // try/catch; a failure in the other service calls ends the worker thread.
                     List<InspectionFactorData> factorDatas = inspection.InspectionFactorDatas.ToList(); //Make a copy of InspectionFactorDatas so the the collection isn't modified while foreach is looping
                     foreach (InspectionFactorData factorData in factorDatas)
                     {
                         factorData.Inspection = null;
                         factorData.Factor = null;
                         factorData.InspectionId = inspection.InspectionId;
-                        factorData.InsepectionFactorDataId = App.WCFClient.saveInspectionFactorData(factorData, App.myGlobals.session.ActiveSessionId);
+                        try
+                        {
+                            factorData.InsepectionFactorDataId = App.WCFClient.saveInspectionFactorData(factorData, App.myGlobals.session.ActiveSessionId);
+                        }
+                        catch (Exception e)
+                        {
+                            App.myGlobals.logger.LogError("Error while saving factor data for pan ticket number: " + inspection.PanTicketNumber + "\r\n" + e.ToString());
+                            factorData.Inspection = inspection;
+                            factorData.Factor = App.myGlobals.factorList.Where(x => x.FactorId == factorData.FactorId).SingleOrDefault();
+                            uploadData.errorQueue.Enqueue(inspection);
+                            uploadData.isError = true;
+                            uploadData.tryingToSave = false;
+                            return;
+                        }
                         factorData.Inspection = inspection;
                         factorData.Factor = App.myGlobals.factorList.Where(x => x.FactorId == factorData.FactorId).SingleOrDefault();
                     }
