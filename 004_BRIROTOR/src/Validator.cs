@@ -60,6 +60,7 @@ namespace BRIROTOR
                 if (BindingOperations.IsDataBound(parent, entry.Property))
                 {
                     bExpression = BindingOperations.GetBindingExpression(parent, entry.Property);
+                    if (bExpression == null) continue;
                     bExpression.UpdateSource();
                     if (bExpression.HasError)
                     {
