@@ -57,7 +57,10 @@ namespace BRIROTOR
                     }
 
                 }
-                grainCode.Text = App.myGlobals.currentWeightInspection.ACCAbbreviation.Abbreviation;
+                if (App.myGlobals.currentWeightInspection.ACCAbbreviation != null)
+                {
+                    grainCode.Text = App.myGlobals.currentWeightInspection.ACCAbbreviation.Abbreviation;
+                }
                 WeighMasterTxt.Text = App.myGlobals.currentWeightInspection.WeighMaster;
 
             }
