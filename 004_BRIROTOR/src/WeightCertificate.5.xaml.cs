@@ -392,7 +392,7 @@ namespace BRIROTOR
         /// <param name="e"></param>
         private void ConsigneeListKeyUp(object sender, RoutedEventArgs e)
         {
-            TextBox textbox = (TextBox)e.OriginalSource;
+            TextBox textbox = e.OriginalSource as TextBox;
 
             if (textbox is TextBox)
             {
@@ -707,7 +707,7 @@ namespace BRIROTOR
         /// <param name="e"></param>
         private void InspectorListKeyUp(object sender, RoutedEventArgs e)
         {
-            TextBox textbox = (TextBox)e.OriginalSource;
+            TextBox textbox = e.OriginalSource as TextBox;
             // The inspector flag skips exactly one key-up; it is cleared at the end whatever path
             // was taken.
             if (inspectorBool == false)
