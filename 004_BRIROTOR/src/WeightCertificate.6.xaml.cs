@@ -132,7 +132,7 @@ namespace BRIROTOR
 					return;
 					}
 				}
-				else
+				else if (mostRecent != null)
 				{
                     //Tell the user if the Pan Ticket Number was marked as imported (Grade only)
                     if (mostRecent.IsImported == true && mostRecent.IsReProcessed == false)
@@ -192,7 +192,7 @@ namespace BRIROTOR
 						}
 					else
 						{
-						PanTicketNumLabel.Content = "A certificate was entered with that same Pan Ticket Number on " + mostRecent.DateOfEntry.Value.ToString("d");
+						PanTicketNumLabel.Content = "A certificate was entered with that same Pan Ticket Number on " + string.Format("{0:d}", mostRecent.DateOfEntry);
 						PanTicketNumLabel.Visibility = Visibility.Visible;
 						}
 					}
@@ -350,7 +350,7 @@ namespace BRIROTOR
 
 		private void servicePointList_KeyUp(object sender, KeyEventArgs e)
 			{
-			TextBox stTxtbox = (TextBox)e.OriginalSource;
+			TextBox stTxtbox = e.OriginalSource as TextBox;
 			if (stTxtbox != null)
 				{
 				string searchText = servicePointList.Text;
