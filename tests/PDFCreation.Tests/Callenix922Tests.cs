@@ -1,3 +1,4 @@
+using System;
 using System.IO;
 using System.Linq;
 using POCO_Entities.CALLENIX922Report;
@@ -51,14 +52,15 @@ public class Callenix922Tests : PdfTest
     }
 
     [Fact]
-    public void FirstFailureLeavesTheLaterFieldsUnsetButTheReportIsStillWritten()
+    public void FailureGoesToTheCallerAndNothingIsMerged()
     {
         // no agency name: re-casing it fails, after the first three fields
         var report = new CALLENIX922Report { MonthYear = "03/2024", ServicePointCode = "SP12", FieldOfficeName = "Minot", ServicePointName = "Minot Elevator" };
+        var pdf = new CALLENIX922_PDF(Templates);
 
-        var fields = Fields(Create(report));
+        Assert.Throws<NullReferenceException>(() => pdf.Create922Report(report));
+        DeleteAfter(pdf.filename);
 
-        Assert.Equal(new[] { "03/2024", "SP12", "Minot" }, new[] { "MOYR", "SSPCode", "Field Office" }.Select(f => fields[f]));
-        Assert.All(new[] { "Official_Agency", "SSP_Name", "TINSP", "SAC-YOTHO" }, f => Assert.Equal("", fields[f]));
+        Assert.Equal(0, new FileInfo(pdf.filename).Length);
     }
 }

@@ -70,8 +70,8 @@ namespace PDFCreation
 
             // Every field is set inside this block. If any step throws, the remaining fields are
             // left unset, for example on a null report section or a null agency name in
-            // ConvertCase. The merge below still runs with whatever was set before the failure.
-            // Field order therefore decides which fields get filled on a failure.
+            // ConvertCase. The document is then closed and the error goes to the caller; no merge
+            // is done.
             try
             {
 
@@ -729,12 +729,13 @@ namespace PDFCreation
             }
             catch (Exception)
             {
-
+                fdfdoc.FDFClose();
+                throw;
             }
 
 
             // This writes the filled template into the temporary file, replacing the empty file
-            // created above. It runs even when the field block stopped early.
+            // created above. It runs only when every field was set.
             fdfdoc.PDFMergeFDF2File(filename, Path.Combine(templateFolder, "CALLENIX922.pdf"), false, "");
 
 
