@@ -167,4 +167,13 @@ public class CertificateTests : PdfTest
         Assert.Equal("Acme Grain \r\n1 Main St, Fargo, ND 58102\r\nPHONE: 7015551234 FAX: 7015559876", fields["CompanyInfo"]);
         Assert.Equal(new[] { 40 }, StampedImages(creator.filename).Select(i => i.Item1));
     }
+
+    [Fact]
+    public void AFieldThatCannotBeFilledGoesToTheCallerInsteadOfAHalfFilledCertificate()
+    {
+        var inspection = NewInspection("Official");
+        inspection.DateOfService = null;
+
+        Assert.Throws<InvalidOperationException>(() => Creator().Create(inspection));
+    }
 }

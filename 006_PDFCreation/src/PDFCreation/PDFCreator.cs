@@ -831,6 +831,7 @@ namespace PDFCreation
                 {
                     logger.LogCritical("Exception in PDFCreator! " + ex.Message + ex.StackTrace + (ex.InnerException != null ? ex.InnerException.Message + ex.InnerException.StackTrace : ""));
                 }
+                throw;
             }
 
             outputFDF.PDFMergeFDF2File(filename, filename);
@@ -1303,6 +1304,7 @@ namespace PDFCreation
             catch (Exception ex)
             {
                 ex.ToString();
+                throw;
             }
 
             outputFDF.PDFMergeFDF2File(filename, filename);
@@ -1357,6 +1359,7 @@ namespace PDFCreation
             catch (Exception ex)
             {
                 ex.ToString();
+                throw;
             }
 
             outputFDF.PDFMergeFDF2File(filename, filename);
@@ -1436,6 +1439,7 @@ namespace PDFCreation
             catch (Exception ex)
             {
                 ex.ToString();
+                throw;
             }
 
             outputFDF.PDFMergeFDF2File(filename, filename);
@@ -1503,6 +1507,7 @@ namespace PDFCreation
             catch (Exception ex)
             {
                 ex.ToString();
+                throw;
             }
 
             outputFDF.PDFMergeFDF2File(filename, filename);
@@ -1527,6 +1532,7 @@ namespace PDFCreation
             catch (Exception ex)
             {
                 ex.ToString();
+                throw;
             }
 
             outputFDF.PDFMergeFDF2File(filename, filename);
@@ -1551,6 +1557,7 @@ namespace PDFCreation
             catch (Exception ex)
             {
                 ex.ToString();
+                throw;
             }
 
             outputFDF.PDFMergeFDF2File(filename, filename);
