@@ -2579,9 +2579,14 @@ namespace POCO_Entities
             retVal.InspectionTypeId = this.InspectionTypeId;
             retVal.Inspector = this.Inspector;
             retVal.InspectorId = this.InspectorId;
-            // The same collection instance is assigned. The copy's handler is attached to it,
-            // while the source's handler stays subscribed too.
-            retVal.Invoices = this.Invoices;
+            // A separate collection holding the same invoices is assigned. It is filled before the
+            // copy's handler is attached, so the invoices keep their Inspection.
+            var invoices = new FixupCollection<Invoice>();
+            foreach (Invoice invoice in this.Invoices)
+            {
+                invoices.Add(invoice);
+            }
+            retVal.Invoices = invoices;
             retVal.LastModified = this.LastModified;
             retVal.Movement = this.Movement;
             retVal.NetWeight = this.NetWeight;

@@ -70,6 +70,8 @@ public class EntityFixupTests
         var src = new Inspection { InspectionId = 5, PanTicketNumber = "T1", GrainGrade = "2", Quantity = 2, BoolComposite = true, ACCAbbreviation = acc };
         src.InspectionFactorDatas.Add(new InspectionFactorData { Factor = factor, Value = 14.2, DisplayValue = "14.2" });
         src.InspectionRemarksSpecialGrades.Add(new InspectionRemarksSpecialGrades { Remarks = "Tough" });
+        var invoice = new Invoice { InvoiceId = 8 };
+        src.Invoices.Add(invoice);
 
         var copy = src.Clone();
 
@@ -77,7 +79,9 @@ public class EntityFixupTests
             copy.Quantity, copy.BoolComposite, copy.ACCAbbreviationId });
         Assert.Same(acc, copy.ACCAbbreviation);
         Assert.Equal(new[] { src, copy }, acc.Inspections);
-        Assert.Same(src.Invoices, copy.Invoices);
+        Assert.NotSame(src.Invoices, copy.Invoices);
+        Assert.Equal(new[] { invoice }, copy.Invoices);
+        Assert.Same(src, invoice.Inspection);
 
         var ifd = Assert.Single(copy.InspectionFactorDatas);
         Assert.NotSame(src.InspectionFactorDatas[0], ifd);
