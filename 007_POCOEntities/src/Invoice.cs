@@ -311,9 +311,11 @@ namespace POCO_Entities
             newEntity.DateOfPost = this.DateOfPost;
             newEntity.InspectionId = this.InspectionId;
             newEntity.InvoiceId = this.InvoiceId ;
-            // This shares the same collection object and hooks this clone's handler onto it. From
-            // then on, changes to that collection set the items' Invoice to the clone.
-            newEntity.InvoiceLineItems = this.InvoiceLineItems;
+            // The clone gets its own collection holding the same items. It is filled before the
+            // clone's handler is hooked on, so the items keep pointing at this invoice.
+            var lineItems = new FixupCollection<InvoiceLineItem>();
+            foreach (var item in this.InvoiceLineItems) lineItems.Add(item);
+            newEntity.InvoiceLineItems = lineItems;
             newEntity.InvoiceTotal = this.InvoiceTotal;
             newEntity.ServicePoint = this.ServicePoint;
             newEntity.ServicePointId = this.ServicePointId;

@@ -1,3 +1,4 @@
+using System.Linq;
 using POCO_Entities;
 using Xunit;
 
@@ -109,6 +110,10 @@ public class EntityFixupTests
         Assert.Equal(new object[] { 8L, 5, 9, 50m }, new object[] { copy.InvoiceId, copy.InspectionId, copy.CustomerId, copy.InvoiceTotal });
         Assert.Null(copy.Inspection);
         Assert.Equal(0m, copy.SalesTaxTotal);
-        Assert.Same(invoice.InvoiceLineItems, copy.InvoiceLineItems);
+        var added = new InvoiceLineItem { Name = "B" };
+        invoice.InvoiceLineItems.Add(added);
+        Assert.Equal(new[] { "A", "B" }, invoice.InvoiceLineItems.Select(i => i.Name));
+        Assert.Same(invoice, added.Invoice);
+        Assert.Equal(new[] { "A" }, copy.InvoiceLineItems.Select(i => i.Name));
     }
 }
