@@ -155,16 +155,14 @@ namespace BRIROTOR
 
                             if (fullInvoice != null)
                             {
-                                foreach (InvoiceLineItem il in fullInvoice.InvoiceLineItems)
+                                foreach (InvoiceLineItem il in fullInvoice.InvoiceLineItems.ToList())
                                 {
                                     //set the fee setup
                                     if (il.FeeDefinition == null)
                                     {
                                         il.FeeDefinition = App.myGlobals.feeList.Where(x => x.FeeDefinitionId == il.FeeDefinitionId).FirstOrDefault();
-                                        // Only lines without a fee definition are copied across; a
-                                        // line that arrived with one is left out of the header.
-                                        invoiceHdr.InvoiceLineItems.Add(il);
                                     }
+                                    invoiceHdr.InvoiceLineItems.Add(il);
                                 }
                             }
                         }

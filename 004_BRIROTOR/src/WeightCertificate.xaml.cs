@@ -141,18 +141,16 @@ namespace BRIROTOR
                             Invoice inv = App.WCFClient.GetInvoice(invoice.InvoiceId, App.myGlobals.session.ActiveSessionId);
                             if (inv != null)
                             {
-                                foreach (InvoiceLineItem il in inv.InvoiceLineItems)
+                                foreach (InvoiceLineItem il in inv.InvoiceLineItems.ToList())
                                 {
                                     if (il.FeeDefinition == null)
                                     {
-                                        il.FeeDefinition = App.myGlobals.feeList.Where(x => x.FeeDefinitionId == il.FeeDefinitionId).FirstOrDefault();
-                                        // Only line items that arrive without a FeeDefinition get
-                                        // one from the cached fee list and are copied onto the
-                                        // listed invoice; items that already carry a FeeDefinition
-                                        // are not copied. If the fee id is not cached,
+                                        // A line item that arrives without a FeeDefinition gets one
+                                        // from the cached fee list. If the fee id is not cached,
                                         // FeeDefinition stays null.
-                                        invoice.InvoiceLineItems.Add(il);
+                                        il.FeeDefinition = App.myGlobals.feeList.Where(x => x.FeeDefinitionId == il.FeeDefinitionId).FirstOrDefault();
                                     }
+                                    invoice.InvoiceLineItems.Add(il);
                                 } 
                             }
                             
