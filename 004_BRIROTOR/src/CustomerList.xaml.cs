@@ -595,6 +595,8 @@ namespace BRIROTOR
                 fileToPrint = new StreamReader(@filename);
                 printFont = new System.Drawing.Font("Arial", 10);
                 System.Drawing.Printing.PrintDocument pd = new System.Drawing.Printing.PrintDocument();
+                pd.PrinterSettings.PrinterName = printDialog.PrintQueue.FullName;
+                pd.PrinterSettings.Copies = (short)(printDialog.PrintTicket.CopyCount ?? 1);
                 pd.PrintPage += new System.Drawing.Printing.PrintPageEventHandler(this.doc_PrintPage);               
                 pd.Print();
                 fileToPrint.Close();

@@ -239,6 +239,8 @@ namespace BRIROTOR
                 fileToPrint = new StreamReader(filename);
                 printFont = new System.Drawing.Font("Arial", 10);
                 System.Drawing.Printing.PrintDocument pd = new System.Drawing.Printing.PrintDocument();
+                pd.PrinterSettings.PrinterName = printDlg.PrintQueue.FullName;
+                pd.PrinterSettings.Copies = (short)(printDlg.PrintTicket.CopyCount ?? 1);
                 pd.PrintPage += new System.Drawing.Printing.PrintPageEventHandler
                     (this.doc_PrintPage);
 
