@@ -197,9 +197,10 @@ namespace BRIROTOR
             try
             {
                 List<CustomerConfig> customerList2 = App.myGlobals.customerList;
-                IOrderedEnumerable<CustomerConfig> orderedCustomerList = customerList2.Where(c => c.Number.ToString().Contains(SearchCustomersTextBox.Text)
+                IOrderedEnumerable<CustomerConfig> orderedCustomerList = customerList2.Where(c => (c.Number.ToString().Contains(SearchCustomersTextBox.Text)
                     || c.Name.ToUpper().Contains(SearchCustomersTextBox.Text.ToUpper())
-                    || (c.Location != null && c.Location.ToUpper().Contains(SearchCustomersTextBox.Text.ToUpper()) && c.BoolObsolete == false && c.Customer != null))
+                    || (c.Location != null && c.Location.ToUpper().Contains(SearchCustomersTextBox.Text.ToUpper())))
+                    && c.BoolObsolete == false)
                     .ToList().OrderBy(x => x.Name);
                 string text = "Number,Customer,Address Line 1,Address Line 2,City,State,Zip Code,Fax Number,Telephone" + Environment.NewLine;
                 foreach (CustomerConfig customerConfig in orderedCustomerList)
