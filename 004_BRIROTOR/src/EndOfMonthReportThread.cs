@@ -29,10 +29,12 @@ namespace BRIROTOR
             {
                 eomThreadData.eomReport = new List<endMonthReport>();
 
-                // Paging assumes the server returns one row per customer in customerList. Fewer
-                // rows keep the loop requesting.
+                // Paging asks for one row per customer in customerList, and stops early when a
+                // request returns no rows.
+                int before;
                 do
                 {
+                    before = eomThreadData.eomReport.Count;
                     if (App.myGlobals.customerList.Count - eomThreadData.eomReport.Count < numToGet)
                     {
                         eomThreadData.eomReport.InsertRange(eomThreadData.eomReport.Count, App.WCFClient.getEndOfMonthReport(App.myGlobals.currentCompanyConfig.InspectionCompanyId, eomThreadData.currentMonth, eomThreadData.nextMonth, eomThreadData.eomReport.Count, (App.myGlobals.customerList.Count - eomThreadData.eomReport.Count), App.myGlobals.session.ActiveSessionId));
@@ -50,7 +52,7 @@ namespace BRIROTOR
                              }));
                     }
                 }
-                while (eomThreadData.eomReport.Count < App.myGlobals.customerList.Count);
+                while (eomThreadData.eomReport.Count < App.myGlobals.customerList.Count && eomThreadData.eomReport.Count > before);
 
 
                 // Sales tax is calculated only for these inspection company IDs. For any other
@@ -179,8 +181,10 @@ namespace BRIROTOR
                 eomThreadData.statementEOMReport = new List<endMonthReport>();
                 eomThreadData.statementReport = new List<Statement>();
 
+                int before;
                 do
                 {
+                    before = eomThreadData.statementEOMReport.Count;
                     if (App.myGlobals.customerList.Count - eomThreadData.statementEOMReport.Count < numToGet)
                     {
                         eomThreadData.statementEOMReport.InsertRange(eomThreadData.statementEOMReport.Count, App.WCFClient.getEndOfMonthReport(
@@ -212,7 +216,7 @@ namespace BRIROTOR
                             }));
                     }
                 }
-                while (eomThreadData.statementEOMReport.Count != App.myGlobals.customerList.Count);
+                while (eomThreadData.statementEOMReport.Count != App.myGlobals.customerList.Count && eomThreadData.statementEOMReport.Count > before);
 
 
                 // Customers with no start balance, charges or payments are skipped, so their

@@ -303,13 +303,15 @@ namespace BRIROTOR
                         {
                                 // Large updates are fetched in batches of 50. For 130 ids the
                                 // batches are 50, 50 and 30. Each batch skips by the number of
-                                // inspections already received, so this relies on the server
-                                // returning exactly one inspection per id requested.
+                                // inspections already received, and stops when a batch returns
+                                // no inspections.
                                 if (inspectionsToUpdate.Count > 50)
                                 {
                                     int maxindx = 50;
+                                    int before;
                                     do
                                     {
+                                        before = refreshList.Count;
                                         if (inspectionsToUpdate.Count - refreshList.Count < 50)
                                         {
                                             maxindx = inspectionsToUpdate.Count - refreshList.Count;
@@ -326,7 +328,7 @@ namespace BRIROTOR
                                         {
                                             refreshList.AddRange(App.WCFClient.getRefreshInspections(inspectionsToUpdate.Skip(refreshList.Count).Take(maxindx).ToList(), App.myGlobals.session.ActiveSessionId));
                                         }
-                                    } while (refreshList.Count < inspectionsToUpdate.Count);
+                                    } while (refreshList.Count < inspectionsToUpdate.Count && refreshList.Count > before);
                                 }
                                 else
                                 {
