@@ -277,9 +277,8 @@ namespace BRIROTOR
             }
 
 
-            // Unlike the customer search, this cast is not guarded, so a key-up from a source that
-            // is not a text box throws here.
-            TextBox textbox = (TextBox)e.OriginalSource;
+            // A key-up from a source that is not a text box is ignored.
+            TextBox textbox = e.OriginalSource as TextBox;
 
             if (textbox is TextBox)
             {

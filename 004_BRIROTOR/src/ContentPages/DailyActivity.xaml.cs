@@ -1162,7 +1162,7 @@ namespace BRIROTOR.ContentPages
         /// </summary>
         private void CustomerListKeyUp(object sender, RoutedEventArgs e)
         {
-            TextBox textEdit = (TextBox)e.OriginalSource;
+            TextBox textEdit = e.OriginalSource as TextBox;
 
             if (textEdit != null)
             {
