@@ -413,7 +413,7 @@ namespace BRIROTOR
                     }
                     else
                     {
-                        PanTicketNumLabel.Content = "A certificate was entered with that same Pan Ticket Number on " + possibleInspection.DateOfEntry.Value.ToString("d");
+                        PanTicketNumLabel.Content = "A certificate was entered with that same Pan Ticket Number on " + string.Format("{0:d}", possibleInspection.DateOfEntry);
                         PanTicketNumLabel.Visibility = Visibility.Visible;
                     }
                 }
