@@ -50,6 +50,9 @@ namespace BRIROTOR.ContentPages
             {
                 App.myGlobals.configSource = new IniConfigSource(App.myGlobals.configFile);
                 IConfig config = App.myGlobals.configSource.Configs["CertificatePrinting"];
+                // A file without the section gets it added, as a new file does.
+                if (config == null)
+                    config = App.myGlobals.configSource.AddConfig("CertificatePrinting");
                 // A printer is preselected only when the saved name exactly matches an installed
                 // printer. Otherwise nothing is selected.
                 foreach (RadComboBoxItem item in PrinterComboBox.Items)
