@@ -109,13 +109,16 @@ namespace BRIROTOR
                     customerIds.Add(cc.CustomerId);
                 }
 
+                // offset marks the next customer ID not yet sent.
+                int offset = 0;
                 do
                 {
-                    if (App.myGlobals.customerList.Count - eomThreadData.statementReport.Count < numToGet)
+                    if (customerIds.Count - offset < numToGet)
                     {
                         // The last page takes all remaining IDs. Tax rows are paged alongside
                         // statements, using their own count as the offset.
-                        eomThreadData.statementReport.InsertRange(eomThreadData.statementReport.Count, App.WCFClient.getAllStatementsbyCustomers(eomThreadData.start, eomThreadData.end, customerIds.GetRange(eomThreadData.statementReport.Count, customerIds.Count - eomThreadData.statementReport.Count), App.myGlobals.session.ActiveSessionId));
+                        eomThreadData.statementReport.InsertRange(eomThreadData.statementReport.Count, App.WCFClient.getAllStatementsbyCustomers(eomThreadData.start, eomThreadData.end, customerIds.GetRange(offset, customerIds.Count - offset), App.myGlobals.session.ActiveSessionId));
+                        offset = customerIds.Count;
                         TaxDataTable.InsertRange(
                                             TaxDataTable.Count,
                                             App.WCFClient.getEOMTaxTable(
@@ -135,7 +138,8 @@ namespace BRIROTOR
                     {
                         // GetRange throws if fewer than numToGet IDs remain, so this branch runs
                         // only while at least that many are left.
-                        eomThreadData.statementReport.InsertRange(eomThreadData.statementReport.Count, App.WCFClient.getAllStatementsbyCustomers(eomThreadData.start, eomThreadData.end, customerIds.GetRange(eomThreadData.statementReport.Count, numToGet), App.myGlobals.session.ActiveSessionId));
+                        eomThreadData.statementReport.InsertRange(eomThreadData.statementReport.Count, App.WCFClient.getAllStatementsbyCustomers(eomThreadData.start, eomThreadData.end, customerIds.GetRange(offset, numToGet), App.myGlobals.session.ActiveSessionId));
+                        offset += numToGet;
                         TaxDataTable.InsertRange(
                                            TaxDataTable.Count,
                                             App.WCFClient.getEOMTaxTable(
@@ -152,7 +156,7 @@ namespace BRIROTOR
                         }));
                     }
                 }
-                while (eomThreadData.statementReport.Count != App.myGlobals.customerList.Count);
+                while (offset < customerIds.Count);
 
                 eomThreadData.emTaxTable = TaxDataTable;
 

@@ -46,34 +46,36 @@ namespace BRIROTOR
                 foreach(CustomerConfig x in statementThreadData.selectedCustomers)
                     customerIdList.Add(x.CustomerId);
 
-                // Customer IDs go to the service in batches of five. The loop relies on each call
-                // returning one statement per customer sent, so reportList.Count always marks the
-                // next unsent position. For example, 12 customers are fetched as 5, then 5, then
-                // the remaining 2.
+                // Customer IDs go to the service in batches of five, and offset marks the next
+                // unsent position. For example, 12 customers are fetched as 5, then 5, then the
+                // remaining 2.
+                int offset = 0;
                 do
                 {
                     // When fewer than five customers remain, the rest of the list is sent in one
                     // final call.
-                    if (statementThreadData.selectedCustomers.Count - statementThreadData.reportList.Count < 5) 
+                    if (customerIdList.Count - offset < 5) 
                     {
                         statementThreadData.reportList.InsertRange(statementThreadData.reportList.Count, App.WCFClient.getAllStatementsbyCustomers(statementThreadData.startDateTime,
                             statementThreadData.endDateTime,
-                            customerIdList.GetRange(statementThreadData.reportList.Count, customerIdList.Count - statementThreadData.reportList.Count),
+                            customerIdList.GetRange(offset, customerIdList.Count - offset),
                             App.myGlobals.session.ActiveSessionId));
+                        offset = customerIdList.Count;
                     }
                     else 
                     {
                         statementThreadData.reportList.InsertRange(statementThreadData.reportList.Count, App.WCFClient.getAllStatementsbyCustomers(statementThreadData.startDateTime,
                             statementThreadData.endDateTime,
-                            customerIdList.GetRange(statementThreadData.reportList.Count, 5),
+                            customerIdList.GetRange(offset, 5),
                             App.myGlobals.session.ActiveSessionId));
+                        offset += 5;
 
                         // Progress is posted only after full batches of five. The final short
                         // batch is reported through DataDownloadDone instead.
                         printStatements.Dispatcher.BeginInvoke(new Action(() => printStatements.UpdateProgress("Gathered "+statementThreadData.reportList.Count+" customer's data out of "+statementThreadData.selectedCustomers.Count)));
                     }
                 }
-                while (statementThreadData.reportList.Count != statementThreadData.selectedCustomers.Count);
+                while (offset < customerIdList.Count);
 
                 foreach(Statement s in statementThreadData.reportList)
                 {
