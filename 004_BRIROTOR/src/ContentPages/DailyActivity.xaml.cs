@@ -999,10 +999,8 @@ namespace BRIROTOR.ContentPages
             }
             else
             {
-                // AddDataRows already writes every item in the group, so this loop repeats the
-                // group's rows ItemCount times.
-                for (int i = 0; i < group.ItemCount; i++)
-                    AddDataRows(table, group.Items, columns, grid);
+                // AddDataRows already writes every item in the group, so it is called once.
+                AddDataRows(table, group.Items, columns, grid);
             }
         }
 
