@@ -103,9 +103,10 @@ namespace BRIROTOR
                 // An empty search box matches every customer, because Contains("") is always true.
                 // Name and location are upper-cased on both sides, so the match ignores case. The
                 // number is matched as its plain ToString text.
-                IOrderedEnumerable<CustomerConfig> orderedCustomerList = customerList.Where(c => c.Number.ToString().Contains(SearchCustomersTextBox.Text)
+                IOrderedEnumerable<CustomerConfig> orderedCustomerList = customerList.Where(c => (c.Number.ToString().Contains(SearchCustomersTextBox.Text)
                     || c.Name.ToUpper().Contains(SearchCustomersTextBox.Text.ToUpper())
-                    || (c.Location != null && c.Location.ToUpper().Contains(SearchCustomersTextBox.Text.ToUpper()) && c.BoolObsolete == false && c.Customer != null))
+                    || (c.Location != null && c.Location.ToUpper().Contains(SearchCustomersTextBox.Text.ToUpper())))
+                    && c.BoolObsolete == false && c.Customer != null)
                     .ToList().OrderBy(x => x.Name);
                 foreach (CustomerConfig customerConfig in orderedCustomerList)
                 {
@@ -196,9 +197,10 @@ namespace BRIROTOR
             try
             {
                 List<CustomerConfig> customerList2 = App.myGlobals.customerList;
-                IOrderedEnumerable<CustomerConfig> orderedCustomerList = customerList2.Where(c => c.Number.ToString().Contains(SearchCustomersTextBox.Text)
+                IOrderedEnumerable<CustomerConfig> orderedCustomerList = customerList2.Where(c => (c.Number.ToString().Contains(SearchCustomersTextBox.Text)
                     || c.Name.ToUpper().Contains(SearchCustomersTextBox.Text.ToUpper())
-                    || (c.Location != null && c.Location.ToUpper().Contains(SearchCustomersTextBox.Text.ToUpper()) && c.BoolObsolete == false && c.Customer != null))
+                    || (c.Location != null && c.Location.ToUpper().Contains(SearchCustomersTextBox.Text.ToUpper())))
+                    && c.BoolObsolete == false)
                     .ToList().OrderBy(x => x.Name);
                 string text = "Number,Customer,Address Line 1,Address Line 2,City,State,Zip Code,Fax Number,Telephone" + Environment.NewLine;
                 foreach (CustomerConfig customerConfig in orderedCustomerList)
@@ -594,6 +596,8 @@ namespace BRIROTOR
                 fileToPrint = new StreamReader(@filename);
                 printFont = new System.Drawing.Font("Arial", 10);
                 System.Drawing.Printing.PrintDocument pd = new System.Drawing.Printing.PrintDocument();
+                pd.PrinterSettings.PrinterName = printDialog.PrintQueue.FullName;
+                pd.PrinterSettings.Copies = (short)(printDialog.PrintTicket.CopyCount ?? 1);
                 pd.PrintPage += new System.Drawing.Printing.PrintPageEventHandler(this.doc_PrintPage);               
                 pd.Print();
                 fileToPrint.Close();

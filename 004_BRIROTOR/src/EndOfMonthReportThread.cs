@@ -29,10 +29,12 @@ namespace BRIROTOR
             {
                 eomThreadData.eomReport = new List<endMonthReport>();
 
-                // Paging assumes the server returns one row per customer in customerList. Fewer
-                // rows keep the loop requesting.
+                // Paging asks for one row per customer in customerList, and stops early when a
+                // request returns no rows.
+                int before;
                 do
                 {
+                    before = eomThreadData.eomReport.Count;
                     if (App.myGlobals.customerList.Count - eomThreadData.eomReport.Count < numToGet)
                     {
                         eomThreadData.eomReport.InsertRange(eomThreadData.eomReport.Count, App.WCFClient.getEndOfMonthReport(App.myGlobals.currentCompanyConfig.InspectionCompanyId, eomThreadData.currentMonth, eomThreadData.nextMonth, eomThreadData.eomReport.Count, (App.myGlobals.customerList.Count - eomThreadData.eomReport.Count), App.myGlobals.session.ActiveSessionId));
@@ -50,7 +52,7 @@ namespace BRIROTOR
                              }));
                     }
                 }
-                while (eomThreadData.eomReport.Count < App.myGlobals.customerList.Count);
+                while (eomThreadData.eomReport.Count < App.myGlobals.customerList.Count && eomThreadData.eomReport.Count > before);
 
 
                 // Sales tax is calculated only for these inspection company IDs. For any other
@@ -107,13 +109,16 @@ namespace BRIROTOR
                     customerIds.Add(cc.CustomerId);
                 }
 
+                // offset marks the next customer ID not yet sent.
+                int offset = 0;
                 do
                 {
-                    if (App.myGlobals.customerList.Count - eomThreadData.statementReport.Count < numToGet)
+                    if (customerIds.Count - offset < numToGet)
                     {
                         // The last page takes all remaining IDs. Tax rows are paged alongside
                         // statements, using their own count as the offset.
-                        eomThreadData.statementReport.InsertRange(eomThreadData.statementReport.Count, App.WCFClient.getAllStatementsbyCustomers(eomThreadData.start, eomThreadData.end, customerIds.GetRange(eomThreadData.statementReport.Count, customerIds.Count - eomThreadData.statementReport.Count), App.myGlobals.session.ActiveSessionId));
+                        eomThreadData.statementReport.InsertRange(eomThreadData.statementReport.Count, App.WCFClient.getAllStatementsbyCustomers(eomThreadData.start, eomThreadData.end, customerIds.GetRange(offset, customerIds.Count - offset), App.myGlobals.session.ActiveSessionId));
+                        offset = customerIds.Count;
                         TaxDataTable.InsertRange(
                                             TaxDataTable.Count,
                                             App.WCFClient.getEOMTaxTable(
@@ -133,7 +138,8 @@ namespace BRIROTOR
                     {
                         // GetRange throws if fewer than numToGet IDs remain, so this branch runs
                         // only while at least that many are left.
-                        eomThreadData.statementReport.InsertRange(eomThreadData.statementReport.Count, App.WCFClient.getAllStatementsbyCustomers(eomThreadData.start, eomThreadData.end, customerIds.GetRange(eomThreadData.statementReport.Count, numToGet), App.myGlobals.session.ActiveSessionId));
+                        eomThreadData.statementReport.InsertRange(eomThreadData.statementReport.Count, App.WCFClient.getAllStatementsbyCustomers(eomThreadData.start, eomThreadData.end, customerIds.GetRange(offset, numToGet), App.myGlobals.session.ActiveSessionId));
+                        offset += numToGet;
                         TaxDataTable.InsertRange(
                                            TaxDataTable.Count,
                                             App.WCFClient.getEOMTaxTable(
@@ -150,7 +156,7 @@ namespace BRIROTOR
                         }));
                     }
                 }
-                while (eomThreadData.statementReport.Count != App.myGlobals.customerList.Count);
+                while (offset < customerIds.Count);
 
                 eomThreadData.emTaxTable = TaxDataTable;
 
@@ -179,8 +185,10 @@ namespace BRIROTOR
                 eomThreadData.statementEOMReport = new List<endMonthReport>();
                 eomThreadData.statementReport = new List<Statement>();
 
+                int before;
                 do
                 {
+                    before = eomThreadData.statementEOMReport.Count;
                     if (App.myGlobals.customerList.Count - eomThreadData.statementEOMReport.Count < numToGet)
                     {
                         eomThreadData.statementEOMReport.InsertRange(eomThreadData.statementEOMReport.Count, App.WCFClient.getEndOfMonthReport(
@@ -212,7 +220,7 @@ namespace BRIROTOR
                             }));
                     }
                 }
-                while (eomThreadData.statementEOMReport.Count != App.myGlobals.customerList.Count);
+                while (eomThreadData.statementEOMReport.Count != App.myGlobals.customerList.Count && eomThreadData.statementEOMReport.Count > before);
 
 
                 // Customers with no start balance, charges or payments are skipped, so their

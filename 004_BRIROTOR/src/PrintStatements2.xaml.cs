@@ -46,34 +46,36 @@ namespace BRIROTOR
                 foreach(CustomerConfig x in statementThreadData.selectedCustomers)
                     customerIdList.Add(x.CustomerId);
 
-                // Customer IDs go to the service in batches of five. The loop relies on each call
-                // returning one statement per customer sent, so reportList.Count always marks the
-                // next unsent position. For example, 12 customers are fetched as 5, then 5, then
-                // the remaining 2.
+                // Customer IDs go to the service in batches of five, and offset marks the next
+                // unsent position. For example, 12 customers are fetched as 5, then 5, then the
+                // remaining 2.
+                int offset = 0;
                 do
                 {
                     // When fewer than five customers remain, the rest of the list is sent in one
                     // final call.
-                    if (statementThreadData.selectedCustomers.Count - statementThreadData.reportList.Count < 5) 
+                    if (customerIdList.Count - offset < 5) 
                     {
                         statementThreadData.reportList.InsertRange(statementThreadData.reportList.Count, App.WCFClient.getAllStatementsbyCustomers(statementThreadData.startDateTime,
                             statementThreadData.endDateTime,
-                            customerIdList.GetRange(statementThreadData.reportList.Count, customerIdList.Count - statementThreadData.reportList.Count),
+                            customerIdList.GetRange(offset, customerIdList.Count - offset),
                             App.myGlobals.session.ActiveSessionId));
+                        offset = customerIdList.Count;
                     }
                     else 
                     {
                         statementThreadData.reportList.InsertRange(statementThreadData.reportList.Count, App.WCFClient.getAllStatementsbyCustomers(statementThreadData.startDateTime,
                             statementThreadData.endDateTime,
-                            customerIdList.GetRange(statementThreadData.reportList.Count, 5),
+                            customerIdList.GetRange(offset, 5),
                             App.myGlobals.session.ActiveSessionId));
+                        offset += 5;
 
                         // Progress is posted only after full batches of five. The final short
                         // batch is reported through DataDownloadDone instead.
                         printStatements.Dispatcher.BeginInvoke(new Action(() => printStatements.UpdateProgress("Gathered "+statementThreadData.reportList.Count+" customer's data out of "+statementThreadData.selectedCustomers.Count)));
                     }
                 }
-                while (statementThreadData.reportList.Count != statementThreadData.selectedCustomers.Count);
+                while (offset < customerIdList.Count);
 
                 foreach(Statement s in statementThreadData.reportList)
                 {
@@ -123,7 +125,7 @@ namespace BRIROTOR
                 int totalCount = 0;
                 foreach (PrintStatementData data in dataList)
                 {
-                    // A failure for one customer is swallowed here, so the batch moves on to the
+                    // A failure for one customer is logged here, so the batch moves on to the
                     // next customer without counting this one.
                     try 
                     {
@@ -695,6 +697,17 @@ namespace BRIROTOR
                                 }else{
                                     if(detailPageHeight <= 1170){
                                         detailPage2.Children.Add(grainHeader);
+                                    }else{
+                                        detailPageStatementList.Add(detailPageStatementListCounter, new Dictionary<int, StackPanel>());
+                                        detailPageStatementList[detailPageStatementListCounter].Add(1, (StackPanel) CloneUsingXaml(detailPage1));
+                                        detailPageStatementList[detailPageStatementListCounter].Add(2, (StackPanel) CloneUsingXaml(detailPage2));
+                                        detailPageStatementListCounter++;
+
+                                        detailPage1.Children.Clear();
+                                        detailPage2.Children.Clear();
+                                        detailPage1.Children.Add(detailHeaderSP);
+                                        detailPage1.Children.Add(grainHeader);
+                                        detailPageHeight = 0.00;
                                     }
                                 }
 
@@ -950,7 +963,7 @@ namespace BRIROTOR
                         }
                     }
                     catch (Exception ex) { 
-                        ex.ToString(); }
+                        ex.ToString(); throw; }
 
                     try {
                         System.IO.File.Delete(Environment.GetFolderPath(System.Environment.SpecialFolder.Personal) + "\\StatementImage.png");
@@ -970,7 +983,7 @@ namespace BRIROTOR
                     }
                     }
                     catch(Exception ex) {
-                        ex.ToString(); 
+                        App.myGlobals.logger.LogError("Error in Print Statements Thread: PrintData(): customer statement:\r\n" + ex.ToString());
                     }
                 }
                 try
@@ -1012,11 +1025,16 @@ namespace BRIROTOR
                     pagestoPrintMerge.DeleteTempFiles();
                     emailsAndPagestoPrintMerge.DeleteTempFiles();
 
-                    // isThreadAlive is cleared only on this success path. A failure in this block
-                    // is swallowed and leaves it set.
+                    // isThreadAlive is cleared here on success. A failure in this block is logged
+                    // and clears it in the catch below.
                     statementThreadData.isThreadAlive = false;
                 }
-                catch (Exception ex) { ex.ToString(); }
+                catch (Exception ex)
+                {
+                    App.myGlobals.logger.LogError("Error in Print Statements Thread: PrintData():\r\n" + ex.ToString());
+                    statementThreadData.isThreadAlive = false;
+                    printStatements.Dispatcher.BeginInvoke(new Action(() => printStatements.PrintDataDone("Error")));
+                }
             }
             catch (Exception e)
             {

@@ -277,9 +277,8 @@ namespace BRIROTOR
             }
 
 
-            // Unlike the customer search, this cast is not guarded, so a key-up from a source that
-            // is not a text box throws here.
-            TextBox textbox = (TextBox)e.OriginalSource;
+            // A key-up from a source that is not a text box is ignored.
+            TextBox textbox = e.OriginalSource as TextBox;
 
             if (textbox is TextBox)
             {
@@ -392,7 +391,7 @@ namespace BRIROTOR
         /// <param name="e"></param>
         private void ConsigneeListKeyUp(object sender, RoutedEventArgs e)
         {
-            TextBox textbox = (TextBox)e.OriginalSource;
+            TextBox textbox = e.OriginalSource as TextBox;
 
             if (textbox is TextBox)
             {
@@ -707,7 +706,7 @@ namespace BRIROTOR
         /// <param name="e"></param>
         private void InspectorListKeyUp(object sender, RoutedEventArgs e)
         {
-            TextBox textbox = (TextBox)e.OriginalSource;
+            TextBox textbox = e.OriginalSource as TextBox;
             // The inspector flag skips exactly one key-up; it is cleared at the end whatever path
             // was taken.
             if (inspectorBool == false)

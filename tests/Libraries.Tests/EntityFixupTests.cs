@@ -1,3 +1,4 @@
+using System.Linq;
 using POCO_Entities;
 using Xunit;
 
@@ -70,6 +71,8 @@ public class EntityFixupTests
         var src = new Inspection { InspectionId = 5, PanTicketNumber = "T1", GrainGrade = "2", Quantity = 2, BoolComposite = true, ACCAbbreviation = acc };
         src.InspectionFactorDatas.Add(new InspectionFactorData { Factor = factor, Value = 14.2, DisplayValue = "14.2" });
         src.InspectionRemarksSpecialGrades.Add(new InspectionRemarksSpecialGrades { Remarks = "Tough" });
+        var invoice = new Invoice { InvoiceId = 8 };
+        src.Invoices.Add(invoice);
 
         var copy = src.Clone();
 
@@ -77,7 +80,9 @@ public class EntityFixupTests
             copy.Quantity, copy.BoolComposite, copy.ACCAbbreviationId });
         Assert.Same(acc, copy.ACCAbbreviation);
         Assert.Equal(new[] { src, copy }, acc.Inspections);
-        Assert.Same(src.Invoices, copy.Invoices);
+        Assert.NotSame(src.Invoices, copy.Invoices);
+        Assert.Equal(new[] { invoice }, copy.Invoices);
+        Assert.Same(src, invoice.Inspection);
 
         var ifd = Assert.Single(copy.InspectionFactorDatas);
         Assert.NotSame(src.InspectionFactorDatas[0], ifd);
@@ -105,6 +110,10 @@ public class EntityFixupTests
         Assert.Equal(new object[] { 8L, 5, 9, 50m }, new object[] { copy.InvoiceId, copy.InspectionId, copy.CustomerId, copy.InvoiceTotal });
         Assert.Null(copy.Inspection);
         Assert.Equal(0m, copy.SalesTaxTotal);
-        Assert.Same(invoice.InvoiceLineItems, copy.InvoiceLineItems);
+        var added = new InvoiceLineItem { Name = "B" };
+        invoice.InvoiceLineItems.Add(added);
+        Assert.Equal(new[] { "A", "B" }, invoice.InvoiceLineItems.Select(i => i.Name));
+        Assert.Same(invoice, added.Invoice);
+        Assert.Equal(new[] { "A" }, copy.InvoiceLineItems.Select(i => i.Name));
     }
 }
