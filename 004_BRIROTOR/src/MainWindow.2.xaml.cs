@@ -133,22 +133,22 @@ namespace BRIROTOR
                     new WaitCallback(UpdateLoadingMessage), "CertificateTypes");
                 FileStream reading = File.Open(path + "CertificateTypeServiceTypes.xml", FileMode.Open,
                     FileAccess.Read, FileShare.None);
-                BinaryFormatter binformCertTypeDep = new BinaryFormatter();
-                App.myGlobals.certificateTypeList = (List<CertificateTypeServiceType>)binformCertTypeDep.Deserialize(reading);
+                BinaryFormatter formatter = new BinaryFormatter();
+                App.myGlobals.certificateTypeList = (List<CertificateTypeServiceType>)formatter.Deserialize(reading);
                 if (reading != null)
                     reading.Close();
 
                 reading = File.Open(path + "CertificateTypes.xml", FileMode.Open,
                     FileAccess.Read, FileShare.None);
-                binformCertTypeDep = new BinaryFormatter();
-                List<CertificateType> certTypesList = (List<CertificateType>)binformCertTypeDep.Deserialize(reading);
+                formatter = new BinaryFormatter();
+                List<CertificateType> certTypesList = (List<CertificateType>)formatter.Deserialize(reading);
                 if (reading != null)
                     reading.Close();
 
                 reading = File.Open(path + "ServiceTypes.xml", FileMode.Open,
                     FileAccess.Read, FileShare.None);
-                binformCertTypeDep = new BinaryFormatter();
-                List<ServiceType> servTypesList = (List<ServiceType>)binformCertTypeDep.Deserialize(reading);
+                formatter = new BinaryFormatter();
+                List<ServiceType> servTypesList = (List<ServiceType>)formatter.Deserialize(reading);
                 if (reading != null)
                     reading.Close();
 
@@ -165,10 +165,10 @@ namespace BRIROTOR
                 App.myGlobals.logger.LogDebug("MainWindow.xaml.cs: LoadResourcesBackground(): Loading Consignees");
                 this.Dispatcher.Invoke(DispatcherPriority.Normal,
                     new WaitCallback(UpdateLoadingMessage), "Consignees");
-                List<Consignee> cosnigneeList = new List<Consignee>();
-                cosnigneeList = App.WCFClient.getAllConsignees(App.myGlobals.session.ActiveSessionId);
-                cosnigneeList.OrderBy(x => x.Name);
-                currentCount = currentCount + cosnigneeList.Count();
+                List<Consignee> allConsignees = new List<Consignee>();
+                allConsignees = App.WCFClient.getAllConsignees(App.myGlobals.session.ActiveSessionId);
+                allConsignees.OrderBy(x => x.Name);
+                currentCount = currentCount + allConsignees.Count();
                 this.Dispatcher.Invoke(DispatcherPriority.Normal,
                     new WaitCallback(UpdateProgressBar), (int)((currentCount / totalCount) * 100));
 
@@ -176,7 +176,7 @@ namespace BRIROTOR
                 App.myGlobals.consigneeList = new List<Consignee>();
                 foreach (ConsigneeConfig config in App.myGlobals.consigneeConfigList)
                 {
-                    Consignee c = cosnigneeList.Where(x => x.ConsigneeId == config.ConsigneeId).FirstOrDefault();
+                    Consignee c = allConsignees.Where(x => x.ConsigneeId == config.ConsigneeId).FirstOrDefault();
                     if (c == null)
                     {
                         Consignee addC = App.WCFClient.getConsignee(config.ConsigneeId, App.myGlobals.session.ActiveSessionId);
@@ -196,8 +196,8 @@ namespace BRIROTOR
                     new WaitCallback(UpdateLoadingMessage), "Export Countries");
                 reading = File.Open(path + "ExportCountries.xml", FileMode.Open,
                     FileAccess.Read, FileShare.None);
-                binformCertTypeDep = new BinaryFormatter();
-                App.myGlobals.ExportCountryList = (List<ExportCountry>)binformCertTypeDep.Deserialize(reading);
+                formatter = new BinaryFormatter();
+                App.myGlobals.ExportCountryList = (List<ExportCountry>)formatter.Deserialize(reading);
                 if (reading != null)
                     reading.Close();
                 App.myGlobals.ExportCountryList.OrderBy(x => x.Country);
@@ -210,8 +210,8 @@ namespace BRIROTOR
                     new WaitCallback(UpdateLoadingMessage), "Grain Carriers");
                 reading = File.Open(path + "GrainCarriers.xml", FileMode.Open,
                     FileAccess.Read, FileShare.None);
-                binformCertTypeDep = new BinaryFormatter();
-                App.myGlobals.carrierList = (List<GrainCarrier>)binformCertTypeDep.Deserialize(reading);
+                formatter = new BinaryFormatter();
+                App.myGlobals.carrierList = (List<GrainCarrier>)formatter.Deserialize(reading);
                 if (reading != null)
                     reading.Close();
                 App.myGlobals.carrierList.OrderBy(x => x.CarrierType);
@@ -224,8 +224,8 @@ namespace BRIROTOR
                     new WaitCallback(UpdateLoadingMessage), "Sample Methods");
                 reading = File.Open(path + "SampleMethods.xml", FileMode.Open,
                     FileAccess.Read, FileShare.None);
-                binformCertTypeDep = new BinaryFormatter();
-                App.myGlobals.sampleMethodList = (List<SampleMethod>)binformCertTypeDep.Deserialize(reading);
+                formatter = new BinaryFormatter();
+                App.myGlobals.sampleMethodList = (List<SampleMethod>)formatter.Deserialize(reading);
                 if (reading != null)
                     reading.Close();
                 App.myGlobals.sampleMethodList.OrderBy(x => x.ProbeMethod);
@@ -304,8 +304,8 @@ namespace BRIROTOR
                     new WaitCallback(UpdateLoadingMessage), "Inspection Types");
                 reading = File.Open(path + "InspectionTypes.xml", FileMode.Open,
                     FileAccess.Read, FileShare.None);
-                binformCertTypeDep = new BinaryFormatter();
-                App.myGlobals.inspectionTypeList = (List<InspectionType>)binformCertTypeDep.Deserialize(reading);
+                formatter = new BinaryFormatter();
+                App.myGlobals.inspectionTypeList = (List<InspectionType>)formatter.Deserialize(reading);
                 if (reading != null)
                     reading.Close();
                 currentCount = currentCount + App.myGlobals.inspectionTypeList.Count();
@@ -322,8 +322,8 @@ namespace BRIROTOR
                     new WaitCallback(UpdateLoadingMessage), "Agricultural Product Standards");
                 reading = File.Open(path + "Products.xml", FileMode.Open,
                     FileAccess.Read, FileShare.None);
-                binformCertTypeDep = new BinaryFormatter();
-                App.myGlobals.productList = (List<Product>)binformCertTypeDep.Deserialize(reading);
+                formatter = new BinaryFormatter();
+                App.myGlobals.productList = (List<Product>)formatter.Deserialize(reading);
                 if (reading != null)
                     reading.Close();
                 currentCount = currentCount + App.myGlobals.productList.Count();
@@ -332,8 +332,8 @@ namespace BRIROTOR
 
                 reading = File.Open(path + "Commodities.xml", FileMode.Open,
                     FileAccess.Read, FileShare.None);
-                binformCertTypeDep = new BinaryFormatter();
-                App.myGlobals.commodityList = (List<Commodity>)binformCertTypeDep.Deserialize(reading);
+                formatter = new BinaryFormatter();
+                App.myGlobals.commodityList = (List<Commodity>)formatter.Deserialize(reading);
                 if (reading != null)
                     reading.Close();
                 App.myGlobals.commodityList.AddRange(App.WCFClient.getUnofficialCommodities(App.myGlobals.session.ActiveSessionId));
@@ -343,8 +343,8 @@ namespace BRIROTOR
 
                 reading = File.Open(path + "Classes.xml", FileMode.Open,
                     FileAccess.Read, FileShare.None);
-                binformCertTypeDep = new BinaryFormatter();
-                App.myGlobals.classList = (List<Class>)binformCertTypeDep.Deserialize(reading);
+                formatter = new BinaryFormatter();
+                App.myGlobals.classList = (List<Class>)formatter.Deserialize(reading);
                 if (reading != null)
                     reading.Close();
                 currentCount = currentCount + App.myGlobals.classList.Count();
@@ -353,8 +353,8 @@ namespace BRIROTOR
 
                 reading = File.Open(path + "Subclasses.xml", FileMode.Open,
                     FileAccess.Read, FileShare.None);
-                binformCertTypeDep = new BinaryFormatter();
-                App.myGlobals.subclassList = (List<Subclass>)binformCertTypeDep.Deserialize(reading);
+                formatter = new BinaryFormatter();
+                App.myGlobals.subclassList = (List<Subclass>)formatter.Deserialize(reading);
                 if (reading != null)
                     reading.Close();
                 currentCount = currentCount + App.myGlobals.subclassList.Count();
@@ -376,8 +376,8 @@ namespace BRIROTOR
 
                 reading = File.Open(path + "ACCAbbreviations.xml", FileMode.Open,
                     FileAccess.Read, FileShare.None);
-                binformCertTypeDep = new BinaryFormatter();
-                App.myGlobals.accAbbreviationList = (List<ACCAbbreviation>)binformCertTypeDep.Deserialize(reading);
+                formatter = new BinaryFormatter();
+                App.myGlobals.accAbbreviationList = (List<ACCAbbreviation>)formatter.Deserialize(reading);
                 if (reading != null)
                     reading.Close();
                 App.myGlobals.accAbbreviationList.AddRange(App.WCFClient.getUnofficialACCAbbreviations(App.myGlobals.session.ActiveSessionId));
@@ -396,8 +396,8 @@ namespace BRIROTOR
 
                 reading = File.Open(path + "Grades.xml", FileMode.Open,
                     FileAccess.Read, FileShare.None);
-                binformCertTypeDep = new BinaryFormatter();
-                App.myGlobals.gradeList = (List<Grade>)binformCertTypeDep.Deserialize(reading);
+                formatter = new BinaryFormatter();
+                App.myGlobals.gradeList = (List<Grade>)formatter.Deserialize(reading);
                 if (reading != null)
                     reading.Close();
                 App.myGlobals.gradeList.AddRange(App.WCFClient.getUnofficialGrades(App.myGlobals.session.ActiveSessionId));
@@ -407,8 +407,8 @@ namespace BRIROTOR
 
                 reading = File.Open(path + "CAFs.xml", FileMode.Open,
                     FileAccess.Read, FileShare.None);
-                binformCertTypeDep = new BinaryFormatter();
-                App.myGlobals.cafList = (List<CommodityAnalyticalFactor>)binformCertTypeDep.Deserialize(reading);
+                formatter = new BinaryFormatter();
+                App.myGlobals.cafList = (List<CommodityAnalyticalFactor>)formatter.Deserialize(reading);
                 if (reading != null)
                     reading.Close();
                 currentCount = currentCount + App.myGlobals.cafList.Count();
@@ -419,8 +419,8 @@ namespace BRIROTOR
                     new WaitCallback(UpdateLoadingMessage), "Factors");
                 reading = File.Open(path + "Factors.xml", FileMode.Open,
                     FileAccess.Read, FileShare.None);
-                binformCertTypeDep = new BinaryFormatter();
-                App.myGlobals.factorList = (List<Factor>)binformCertTypeDep.Deserialize(reading);
+                formatter = new BinaryFormatter();
+                App.myGlobals.factorList = (List<Factor>)formatter.Deserialize(reading);
                 if (reading != null)
                     reading.Close();
                 currentCount = currentCount + App.myGlobals.factorList.Count();
@@ -437,8 +437,8 @@ namespace BRIROTOR
                     new WaitCallback(UpdateLoadingMessage), "Factor Limits");
                 reading = File.Open(path + "Limits.xml", FileMode.Open,
                     FileAccess.Read, FileShare.None);
-                binformCertTypeDep = new BinaryFormatter();
-                App.myGlobals.limitList = (List<Limit>)binformCertTypeDep.Deserialize(reading);
+                formatter = new BinaryFormatter();
+                App.myGlobals.limitList = (List<Limit>)formatter.Deserialize(reading);
                 if (reading != null)
                     reading.Close();
                 currentCount = currentCount + App.myGlobals.limitList.Count();
@@ -516,8 +516,8 @@ namespace BRIROTOR
                     new WaitCallback(UpdateLoadingMessage), "Aflatoxin Remarks");
                 reading = File.Open(path + "AflatoxinRemarks.xml", FileMode.Open,
                     FileAccess.Read, FileShare.None);
-                binformCertTypeDep = new BinaryFormatter();
-                App.myGlobals.aflatoxinRemarksList = (List<AflatoxinRemarks>)binformCertTypeDep.Deserialize(reading);
+                formatter = new BinaryFormatter();
+                App.myGlobals.aflatoxinRemarksList = (List<AflatoxinRemarks>)formatter.Deserialize(reading);
                 if (reading != null)
                     reading.Close();
                 App.myGlobals.aflatoxinRemarksList.OrderBy(x => x.TestMethod);
@@ -530,8 +530,8 @@ namespace BRIROTOR
                     new WaitCallback(UpdateLoadingMessage), "Rights Definitions");
                 reading = File.Open(path + "RightsDefinitions.xml", FileMode.Open,
                     FileAccess.Read, FileShare.None);
-                binformCertTypeDep = new BinaryFormatter();
-                App.myGlobals.rightsDefinitionsList = (List<RightsDefinition>)binformCertTypeDep.Deserialize(reading);
+                formatter = new BinaryFormatter();
+                App.myGlobals.rightsDefinitionsList = (List<RightsDefinition>)formatter.Deserialize(reading);
                 if (reading != null)
                     reading.Close();
                 currentCount = currentCount + App.myGlobals.rightsDefinitionsList.Count();
@@ -543,8 +543,8 @@ namespace BRIROTOR
                     new WaitCallback(UpdateLoadingMessage), "Vomitoxin Remarks");
                 reading = File.Open(path + "VomitoxinRemarks.xml", FileMode.Open,
                     FileAccess.Read, FileShare.None);
-                binformCertTypeDep = new BinaryFormatter();
-                App.myGlobals.vomitoxinRemarksList = (List<VomitoxinRemarks>)binformCertTypeDep.Deserialize(reading);
+                formatter = new BinaryFormatter();
+                App.myGlobals.vomitoxinRemarksList = (List<VomitoxinRemarks>)formatter.Deserialize(reading);
                 if (reading != null)
                     reading.Close();
                 App.myGlobals.vomitoxinRemarksList.OrderBy(x => x.VomitoxinRemarksId);

@@ -75,7 +75,7 @@ namespace BRIROTOR
 	        // message must be a boxed int. Unboxing any other numeric type throws
 	        // InvalidCastException.
 	        var percentage = (int)message;
-	        App.myGlobals.LoadingPopup.LoadingProgressBar.Value = (double)percentage;
+	        App.myGlobals.LoadingPopup.LoadingProgressBar.Value = percentage;
         }
 		#endregion
 
@@ -138,8 +138,8 @@ namespace BRIROTOR
 
 		private void Inspector_Click(object sender, Telerik.Windows.RadRoutedEventArgs e)
 		{
-			Inspector newIspct = new Inspector();
-			ContentFrame.Navigate(new Inspectors(newIspct));			
+			Inspector newInspector = new Inspector();
+			ContentFrame.Navigate(new Inspectors(newInspector));			
 		}
 
 		private void Configuration_Click(object sender, Telerik.Windows.RadRoutedEventArgs e)
@@ -322,7 +322,7 @@ namespace BRIROTOR
 						{
 							this.WeightEntryCert.Button_Close(sender, e);
 						}
-						this.currentTree = this.proofedRadTree as RadTreeView;
+						this.currentTree = this.proofedRadTree;
 						ProoforPrint_GotFocus(sender, e); ;
 					}
 					else
@@ -330,7 +330,7 @@ namespace BRIROTOR
 						ContentFrame.Source = new Uri("/ContentPages/Home.xaml", UriKind.Relative);
 						// currentTree tells ProoforPrint_GotFocus which tree to fill. It is set
 						// in both branches before the list is filled.
-						this.currentTree = this.proofedRadTree as RadTreeView;
+						this.currentTree = this.proofedRadTree;
 						ProoforPrint_GotFocus(sender, e);
 					}
 
@@ -347,13 +347,13 @@ namespace BRIROTOR
 						{
 							this.WeightEntryCert.Button_Close(sender, e);
 						}
-						this.currentTree = this.printedRadTree as RadTreeView;
+						this.currentTree = this.printedRadTree;
 						ProoforPrint_GotFocus(sender, e);
 					}
 					else
 					{
 						ContentFrame.Source = new Uri("/ContentPages/Home.xaml", UriKind.Relative);
-						this.currentTree = this.printedRadTree as RadTreeView;
+						this.currentTree = this.printedRadTree;
 						ProoforPrint_GotFocus(sender, e);
 					}
 

@@ -536,11 +536,11 @@ namespace BRIROTOR
 			{
 				// This is null when the content frame shows a different page, and then nothing is
 				// refreshed.
-				SendEmailsandFaxes splitFileWindow = (App.myGlobals.BRIROTORMainWindow.ContentFrame.Content as SendEmailsandFaxes);
+				SendEmailsandFaxes sendPage = (App.myGlobals.BRIROTORMainWindow.ContentFrame.Content as SendEmailsandFaxes);
 
-				if (splitFileWindow != null)
+				if (sendPage != null)
 				{
-					splitFileWindow.UpdateListFromRefresh();
+					sendPage.UpdateListFromRefresh();
 				}
 			}
 
@@ -563,17 +563,17 @@ namespace BRIROTOR
 		/// </summary>
 		public void UpdateRadTreeFocus()
 		{
-			string FilePath = LastRadTreeSelection;
-			if (!string.IsNullOrWhiteSpace(FilePath))
+			string selectionPath = LastRadTreeSelection;
+			if (!string.IsNullOrWhiteSpace(selectionPath))
 			{
 				RadTreeViewItem item = null;
 				if (currentTab == "proofingBar")
 				{
-					item = proofedRadTree.GetItemByPath(FilePath, "|");
+					item = proofedRadTree.GetItemByPath(selectionPath, "|");
 				}
 				else
 				{
-					item = printedRadTree.GetItemByPath(FilePath, "|");
+					item = printedRadTree.GetItemByPath(selectionPath, "|");
 				}
 
 				if (item != null)

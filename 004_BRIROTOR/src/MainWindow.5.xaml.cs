@@ -90,7 +90,7 @@ namespace BRIROTOR
 
                         App.myGlobals.logger.LogStatus("MainWindow.xaml.cs: ProoforPrint_GotFocus: Refresh: count inspections not printed by company");
                         // This first count is only logged. The loop recounts before every fetch.
-                        int numInspNotPrinted = (int)App.WCFClient.CountInspectionsNotPrintedbyCompany((int)(App.myGlobals.currentCompanyConfig.InspectionCompany.InspectionCompanyId), App.myGlobals.session.ActiveSessionId);
+                        int numInspNotPrinted = (int)App.WCFClient.CountInspectionsNotPrintedbyCompany(App.myGlobals.currentCompanyConfig.InspectionCompany.InspectionCompanyId, App.myGlobals.session.ActiveSessionId);
                         App.myGlobals.logger.LogStatus("MainWindow.xaml.cs: ProoforPrint_GotFocus: Refresh: inspections not printed: " + numInspNotPrinted);
                         // A new list object replaces the old one. Code that kept a reference to
                         // the previous list keeps the previous contents.
@@ -106,7 +106,7 @@ namespace BRIROTOR
                             if (progress != null)
                                 this.Dispatcher.BeginInvoke(new Action(() => { progress.UpdateProgressMessage("Loading Data...", @"Loading Inspections - " + count); }));
                             
-                            numInspNotPrinted = (int)App.WCFClient.CountInspectionsNotPrintedbyCompany((int)(App.myGlobals.currentCompanyConfig.InspectionCompany.InspectionCompanyId), App.myGlobals.session.ActiveSessionId);
+                            numInspNotPrinted = (int)App.WCFClient.CountInspectionsNotPrintedbyCompany(App.myGlobals.currentCompanyConfig.InspectionCompany.InspectionCompanyId, App.myGlobals.session.ActiveSessionId);
                             // The server count is read again on every pass because inspections can
                             // be printed or added while paging. With 120 waiting, the fetches are
                             // 50, 50 and then 20. Each fetch starts at the current list size as
@@ -116,7 +116,7 @@ namespace BRIROTOR
                                 if (numInspNotPrinted - App.myGlobals.inspectionList.Count > 0)
                                 {
                                     App.myGlobals.logger.LogStatus("MainWindow.xaml.cs: ProoforPrint_GotFocus: Refresh: get " + (numInspNotPrinted - App.myGlobals.inspectionList.Count) + " inspections");
-                                    App.myGlobals.inspectionList.AddRange(App.WCFClient.getAllInspectionsNotPrintedbyCompany((int)(App.myGlobals.currentCompanyConfig.InspectionCompany.InspectionCompanyId), App.myGlobals.inspectionList.Count, (int)(numInspNotPrinted - App.myGlobals.inspectionList.Count), App.myGlobals.session.ActiveSessionId));
+                                    App.myGlobals.inspectionList.AddRange(App.WCFClient.getAllInspectionsNotPrintedbyCompany(App.myGlobals.currentCompanyConfig.InspectionCompany.InspectionCompanyId, App.myGlobals.inspectionList.Count, numInspNotPrinted - App.myGlobals.inspectionList.Count, App.myGlobals.session.ActiveSessionId));
                                     App.myGlobals.logger.LogStatus("MainWindow.xaml.cs: ProoforPrint_GotFocus: Refresh: done getting " + (numInspNotPrinted - App.myGlobals.inspectionList.Count) + " inspections");
                                 }
                                 else
@@ -130,7 +130,7 @@ namespace BRIROTOR
                             else
                             {
                                 App.myGlobals.logger.LogStatus("MainWindow.xaml.cs: ProoforPrint_GotFocus: Refresh: get " + fetchNumber + " inspections");
-                                App.myGlobals.inspectionList.AddRange(App.WCFClient.getAllInspectionsNotPrintedbyCompany((int)(App.myGlobals.currentCompanyConfig.InspectionCompany.InspectionCompanyId), App.myGlobals.inspectionList.Count, fetchNumber, App.myGlobals.session.ActiveSessionId));
+                                App.myGlobals.inspectionList.AddRange(App.WCFClient.getAllInspectionsNotPrintedbyCompany(App.myGlobals.currentCompanyConfig.InspectionCompany.InspectionCompanyId, App.myGlobals.inspectionList.Count, fetchNumber, App.myGlobals.session.ActiveSessionId));
                                 App.myGlobals.logger.LogStatus("MainWindow.xaml.cs: ProoforPrint_GotFocus: Refresh: done getting " + fetchNumber + " inspections");
                             }
                         } while (App.myGlobals.inspectionList.Count < numInspNotPrinted);
@@ -162,7 +162,7 @@ namespace BRIROTOR
                                 i.CustomerConfig = App.myGlobals.custconfigListALL.Where(x => x.CustomerConfigId == i.CustomerConfigId).FirstOrDefault();
                                 if (i.CustomerConfig == null)
                                 {
-                                    i.CustomerConfig = App.WCFClient.getCustomerConfig((int)i.CustomerConfigId, App.myGlobals.session.ActiveSessionId);
+                                    i.CustomerConfig = App.WCFClient.getCustomerConfig(i.CustomerConfigId, App.myGlobals.session.ActiveSessionId);
                                 }
                             }
 
@@ -180,7 +180,7 @@ namespace BRIROTOR
                                 i.CustomerConfigLocation = App.myGlobals.custconfigListALL.Where(x => x.CustomerConfigId == i.CustomerConfigLocationId).FirstOrDefault();
                                 if (i.CustomerConfigLocation == null)
                                 {
-                                    i.CustomerConfigLocation = App.WCFClient.getCustomerConfig((int)i.CustomerConfigLocationId, App.myGlobals.session.ActiveSessionId);
+                                    i.CustomerConfigLocation = App.WCFClient.getCustomerConfig(i.CustomerConfigLocationId, App.myGlobals.session.ActiveSessionId);
                                 }
                             }
 
@@ -198,7 +198,7 @@ namespace BRIROTOR
 
                             if (i.InspectionCompanyConfig == null)
                             {
-                                i.InspectionCompanyConfig = App.WCFClient.getInspectionCompanyConfig((int)i.InspectionCompanyConfigId, App.myGlobals.session.ActiveSessionId);
+                                i.InspectionCompanyConfig = App.WCFClient.getInspectionCompanyConfig(i.InspectionCompanyConfigId, App.myGlobals.session.ActiveSessionId);
                             }
 
                             if (i.InspectionCompanyConfig != null)
@@ -216,7 +216,7 @@ namespace BRIROTOR
                             {
                                 if (i.ServicePointId != 0)
                                 {
-                                    i.ServicePoint = App.WCFClient.getServicePoint((int)i.ServicePointId, App.myGlobals.session.ActiveSessionId);
+                                    i.ServicePoint = App.WCFClient.getServicePoint(i.ServicePointId, App.myGlobals.session.ActiveSessionId);
                                 }
                             }
 
@@ -254,7 +254,7 @@ namespace BRIROTOR
                         // The dictionary maps every inspection still waiting to its last-modified
                         // time on the server. Any id that is not in it is treated as no longer
                         // waiting.
-                        Dictionary<int, DateTime> RefreshDictionary = App.WCFClient.getInspectionRefreshDictionary((int)App.myGlobals.currentCompanyConfig.InspectionCompany.InspectionCompanyId, (DateTime)App.myGlobals.lastInspectionRefreshTime, App.myGlobals.session.ActiveSessionId);
+                        Dictionary<int, DateTime> RefreshDictionary = App.WCFClient.getInspectionRefreshDictionary(App.myGlobals.currentCompanyConfig.InspectionCompany.InspectionCompanyId, (DateTime)App.myGlobals.lastInspectionRefreshTime, App.myGlobals.session.ActiveSessionId);
                         if (progress != null)
                             this.Dispatcher.BeginInvoke(new Action(() => { progress.UpdateProgressMessage("Loading Data...", @"Loading " + RefreshDictionary.Count + @" inspections...1"); }));
 
@@ -357,7 +357,7 @@ namespace BRIROTOR
                                     i.CustomerConfig = App.myGlobals.custconfigListALL.Where(x => x.CustomerConfigId == i.CustomerConfigId).FirstOrDefault();
                                     if (i.CustomerConfig == null)
                                     {
-                                        i.CustomerConfig = App.WCFClient.getCustomerConfig((int)i.CustomerConfigId, App.myGlobals.session.ActiveSessionId);
+                                        i.CustomerConfig = App.WCFClient.getCustomerConfig(i.CustomerConfigId, App.myGlobals.session.ActiveSessionId);
                                     }
                                 }
 
@@ -372,7 +372,7 @@ namespace BRIROTOR
                                     i.CustomerConfigLocation = App.myGlobals.custconfigListALL.Where(x => x.CustomerConfigId == i.CustomerConfigLocationId).FirstOrDefault();
                                     if (i.CustomerConfigLocation == null)
                                     {
-                                        i.CustomerConfigLocation = App.WCFClient.getCustomerConfig((int)i.CustomerConfigLocationId, App.myGlobals.session.ActiveSessionId);
+                                        i.CustomerConfigLocation = App.WCFClient.getCustomerConfig(i.CustomerConfigLocationId, App.myGlobals.session.ActiveSessionId);
                                     }
                                 }
 
@@ -390,7 +390,7 @@ namespace BRIROTOR
 
                                 if (i.InspectionCompanyConfig == null)
                                 {
-                                    i.InspectionCompanyConfig = App.WCFClient.getInspectionCompanyConfig((int)i.InspectionCompanyConfigId, App.myGlobals.session.ActiveSessionId);
+                                    i.InspectionCompanyConfig = App.WCFClient.getInspectionCompanyConfig(i.InspectionCompanyConfigId, App.myGlobals.session.ActiveSessionId);
                                 }
 
 
@@ -405,7 +405,7 @@ namespace BRIROTOR
                                 {
                                     if (i.ServicePointId != 0)
                                     {
-                                        i.ServicePoint = App.WCFClient.getServicePoint((int)i.ServicePointId, App.myGlobals.session.ActiveSessionId);
+                                        i.ServicePoint = App.WCFClient.getServicePoint(i.ServicePointId, App.myGlobals.session.ActiveSessionId);
                                     }
                                 }
 
@@ -418,8 +418,8 @@ namespace BRIROTOR
                                 // the list. A freshly fetched copy is normally a different object,
                                 // so the id lookup that follows is what replaces the existing
                                 // entry in place.
-                                int InspectionSqlListIndex = App.myGlobals.inspectionList.IndexOf(i);
-                                if (InspectionSqlListIndex < 0)
+                                int listIndex = App.myGlobals.inspectionList.IndexOf(i);
+                                if (listIndex < 0)
                                 {
                                     Inspection existingInspection = App.myGlobals.inspectionList.Where(x => x.InspectionId == i.InspectionId).FirstOrDefault();
                                     if (existingInspection == null)
@@ -436,7 +436,7 @@ namespace BRIROTOR
                                 }
                                 else
                                 {
-                                    App.myGlobals.inspectionList[InspectionSqlListIndex] = i;
+                                    App.myGlobals.inspectionList[listIndex] = i;
                                 }
                             }
                         }

@@ -64,11 +64,11 @@ namespace BRIROTOR
                     {
                         
                         App.myGlobals.logger.LogStatus("MainWindow.xaml.cs: Process_Click: apply new values to inspection");   
-                        string inspectionType = treeViewItem.FullPath.ToString();                    
-                        // The inspection type is the first segment of the tree path, before the
+                        string owner = treeViewItem.FullPath.ToString();                    
+                        // The owner (customer node) is the first segment of the tree path, before the
                         // first backslash; a path with no backslash makes IndexOf return -1 and
                         // Substring throw.
-                        inspectionType = inspectionType.Substring(0, inspectionType.IndexOf("\\"));
+                        owner = owner.Substring(0, owner.IndexOf("\\"));
                         
                         //parse the id from the name of the object
                         var pattern = @"(\d+)$";
@@ -121,7 +121,7 @@ namespace BRIROTOR
             App.myGlobals.logger.LogStatus("inspections being printed: " + inspections.Count() + 
                                             " inspections being updated: " + inspectionIds.Count());
             
-            //queue the inspection ids for the printed or proofed update. added 1/30/2014 - US19581-Send certificate by email [5306]
+            //queue the inspection ids for the printed or proofed update.
             if (isToBePrinted) {
                 DateTime startqueue = DateTime.Now;
                 App.myGlobals.logger.LogStatus("MainWindow.xaml.cs: Process_Click: queue items to be printed");
@@ -143,7 +143,7 @@ namespace BRIROTOR
 
 
             int consigneeEnqueueCount = 0, customerEnqueueCount = 0;
-            //Email and Print. added 1/30/2014 - US19581-Send certificate by email [5306]
+            //Email and Print.
             if (inspections.Count > 0) {
 
                 // These track the previous group key; zero is treated as "no group yet", so
@@ -330,8 +330,8 @@ namespace BRIROTOR
             }
 
 
-            DateTime funrefreshtime = DateTime.Now;
-            App.myGlobals.logger.LogStatus("MainWindow.xaml.cs: Process_Click: finished, call refresh " + funrefreshtime + " time to finish: " + ToPrettyFormat(funrefreshtime - start));
+            DateTime processedTime = DateTime.Now;
+            App.myGlobals.logger.LogStatus("MainWindow.xaml.cs: Process_Click: finished, call refresh " + processedTime + " time to finish: " + ToPrettyFormat(processedTime - start));
             // Rebuilds the tree from the updated global list so printed items disappear and
             // proofed flags show.
             ProoforPrint_GotFocus(sender, e);

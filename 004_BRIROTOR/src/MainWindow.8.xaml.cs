@@ -644,16 +644,16 @@ namespace BRIROTOR
             App.myGlobals.isSignaturePadEnabled = false;
             // The service call needs both the user id and the active session id. The rights it
             // returns are matched by RightsDefinitionId against the cached rightsDefinitionsList.
-            List<UserRight> tmp = App.WCFClient.getUserRightbyUserId(App.myGlobals.currentUser.UserId, App.myGlobals.session.ActiveSessionId);
-            foreach (var userRight in tmp)
+            List<UserRight> userRights = App.WCFClient.getUserRightbyUserId(App.myGlobals.currentUser.UserId, App.myGlobals.session.ActiveSessionId);
+            foreach (var userRight in userRights)
             {
                 // FirstOrDefault returns null for an id missing from rightsDefinitionsList.
-                // Reading t.Description would then throw, and the remaining rights would not be
+                // Reading rightsDefinition.Description would then throw, and the remaining rights would not be
                 // applied.
-                var t = App.myGlobals.rightsDefinitionsList.Where(i => i.RightsDefinitionId == userRight.RightsDefinitionId).FirstOrDefault();
+                var rightsDefinition = App.myGlobals.rightsDefinitionsList.Where(i => i.RightsDefinitionId == userRight.RightsDefinitionId).FirstOrDefault();
                 // Matching is by exact, case-sensitive description text. A definition whose text
                 // differs in any way falls through to default and enables nothing.
-                switch (t.Description)
+                switch (rightsDefinition.Description)
                 {
                     // Administrative enables nearly every menu item. It does not enable
                     // Commodity_Weights, the ClassX, ClassY and Classified weights,

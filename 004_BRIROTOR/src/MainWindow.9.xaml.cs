@@ -520,11 +520,10 @@ namespace BRIROTOR
                 int indexOfColon = selected.IndexOf(":");
                 selected = selected.Substring(indexOfColon + 1).Trim();
                 selected = selected.Substring(0, selected.IndexOf(" Content:"));
-                RadTreeView localRadTree = printedRadTree;
 
                 // From here on, currentTree points at the printed tree rather than the proofing
                 // tree.
-                currentTree = localRadTree;
+                currentTree = printedRadTree;
                 List<Inspection> inspsToPrint = new List<Inspection>();
                 foreach (var item in currentTree.CheckedItems)
                 {
@@ -565,7 +564,7 @@ namespace BRIROTOR
                 }
             }
 
-            ((RadTabItem)proofingBar).IsSelected = true;
+            proofingBar.IsSelected = true;
         }
 
         /// <summary>

@@ -165,8 +165,7 @@ namespace BRIROTOR
                     BrushConverter bc = new BrushConverter();
                     // Classified certificates are unofficial. The goldenrod bar and label mark
                     // them apart from the official types.
-                    Brush brush = (Brush)bc.ConvertFrom("#f5d22e");
-                    certColorBar.Background = brush;
+                    certColorBar.Background = (Brush)bc.ConvertFrom("#f5d22e");
                     certColorLabel.Text = "Goldenrod Certificate";
                     DateTimePanel.Visibility = Visibility.Collapsed;
                     ClassifiedWeightPanel.Visibility = Visibility;

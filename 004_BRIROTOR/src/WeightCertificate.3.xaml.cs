@@ -90,11 +90,11 @@ namespace BRIROTOR
                 locationList.SelectedValue = cert.CustomerConfigLocationId;
                 // Location entries come from customerList, so the location id is matched against
                 // CustomerConfigId and the box text is set to that entry's Location.
-                var test = App.myGlobals.customerList.Where(x => x.CustomerConfigId == Convert.ToInt32(locationList.SelectedValue)).FirstOrDefault();
-                if (test != null)
+                var location = App.myGlobals.customerList.Where(x => x.CustomerConfigId == Convert.ToInt32(locationList.SelectedValue)).FirstOrDefault();
+                if (location != null)
                 {
-                    var text = test.Location;
-                    locationList.SelectedItem = test;
+                    var text = location.Location;
+                    locationList.SelectedItem = location;
                     locationList.Text = text;
                     text = "";
                 }
@@ -102,11 +102,11 @@ namespace BRIROTOR
             if (cert.ServicePointId != 0)
             {
                 servicePointList.SelectedValue = cert.ServicePointId;
-                var test = App.myGlobals.servicePointList.Where(x => x.ServicePointId == cert.ServicePointId).FirstOrDefault();
-                servicePointList.SelectedItem = test;
+                var servicePoint = App.myGlobals.servicePointList.Where(x => x.ServicePointId == cert.ServicePointId).FirstOrDefault();
+                servicePointList.SelectedItem = servicePoint;
                 // The inspection keeps the resolved service point object, which is null when the
                 // id is not in servicePointList.
-                App.myGlobals.currentWeightInspection.ServicePoint = test;
+                App.myGlobals.currentWeightInspection.ServicePoint = servicePoint;
             }
 
             // ConsigneeId is compared with both 0 and null, so either means no consignee.

@@ -181,7 +181,7 @@ namespace BRIROTOR
                     // so keys that move the caret or open the list do not refilter. Up and Down
                     // are skipped so the user can walk the drop-down. This previous-text field is
                     // shared with the consignee search.
-                    if (searchText != null && searchText.Length >= 1 && searchText != previousSearchText && ((KeyEventArgs)(object)e).Key != Key.Down && ((KeyEventArgs)(object)e).Key != Key.Up)
+                    if (searchText != null && searchText.Length >= 1 && searchText != previousSearchText && ((KeyEventArgs)e).Key != Key.Down && ((KeyEventArgs)e).Key != Key.Up)
                     {
                         previousSearchText = searchText;
                         try
@@ -271,7 +271,7 @@ namespace BRIROTOR
         {
             // Navigation keys are left to the key-down handler so leaving the field does not start
             // another search.
-            if (((KeyEventArgs)(object)e).Key == Key.Tab || ((KeyEventArgs)(object)e).Key == Key.Return || ((KeyEventArgs)(object)e).Key == Key.Enter)
+            if (((KeyEventArgs)e).Key == Key.Tab || ((KeyEventArgs)e).Key == Key.Return || ((KeyEventArgs)e).Key == Key.Enter)
             {
                 return;
             }
@@ -287,7 +287,7 @@ namespace BRIROTOR
 
                 searchText = this.locationList.Text;
 
-                if (searchText != null && searchText.Length >= 1 && searchText != previousLocationSearch && ((KeyEventArgs)(object)e).Key != Key.Down && ((KeyEventArgs)(object)e).Key != Key.Up)
+                if (searchText != null && searchText.Length >= 1 && searchText != previousLocationSearch && ((KeyEventArgs)e).Key != Key.Down && ((KeyEventArgs)e).Key != Key.Up)
                 {
                     // Both fields are set to the searched text; only the location one is read as
                     // the change check for this list.
@@ -400,7 +400,7 @@ namespace BRIROTOR
 
                 // Consignee search waits for at least two characters and matches code or name by
                 // substring; the first match is always selected, with no exact-code preference.
-                if (searchText != null && searchText.Length >= 2 && searchText != previousSearchText && ((KeyEventArgs)(object)e).Key != Key.Down && ((KeyEventArgs)(object)e).Key != Key.Up)
+                if (searchText != null && searchText.Length >= 2 && searchText != previousSearchText && ((KeyEventArgs)e).Key != Key.Down && ((KeyEventArgs)e).Key != Key.Up)
                 {
                     previousSearchText = searchText;
                     try
@@ -719,7 +719,7 @@ namespace BRIROTOR
                     // Inspectors are matched by initials first and only if no initials match by
                     // name, so a short entry such as "AB" prefers initials over names that contain
                     // the same letters.
-                    if (searchText != null && searchText.Length >= 2 && searchText != previousInspectorSearch && ((KeyEventArgs)(object)e).Key != Key.Down && ((KeyEventArgs)(object)e).Key != Key.Up)
+                    if (searchText != null && searchText.Length >= 2 && searchText != previousInspectorSearch && ((KeyEventArgs)e).Key != Key.Down && ((KeyEventArgs)e).Key != Key.Up)
                     {
                         try
                         {

@@ -505,10 +505,10 @@ namespace BRIROTOR
 			// The RX/CX popup is closed before the server call, because the correct flow then
 			// opens its own dialogs.
 			rxcxPopup.Close();
-			List<Inspection> mostRecent = new List<Inspection>();
+			List<Inspection> ticketInspections = new List<Inspection>();
 			try
 				{
-                mostRecent = App.WCFClient.GetListOfInspectionsByPanTicket(PanTicketNum.Text, App.myGlobals.currentCompanyConfig.InspectionCompanyId, certType.ToLower(), App.myGlobals.session.ActiveSessionId);
+                ticketInspections = App.WCFClient.GetListOfInspectionsByPanTicket(PanTicketNum.Text, App.myGlobals.currentCompanyConfig.InspectionCompanyId, certType.ToLower(), App.myGlobals.session.ActiveSessionId);
 				}
 			catch
 				{
@@ -521,7 +521,7 @@ namespace BRIROTOR
 				return;
 				}
 
-            foreach(Inspection i in mostRecent)
+            foreach(Inspection i in ticketInspections)
                 {
                 // Inspections that come back without a certificate type object get it resolved
                 // from the global list by Id, so the duplicate grid can show the type.
@@ -534,7 +534,7 @@ namespace BRIROTOR
 			// When several inspections share the ticket, ShowDialog blocks until the user
 			// double-clicks a row. The double-click handler stores that row in
 			// selectedInspectionFromDuplicates and closes the window.
-			if (mostRecent.Count > 1)
+			if (ticketInspections.Count > 1)
 				{
                         duplicatePopup = new RadWindow
                         {
@@ -546,7 +546,7 @@ namespace BRIROTOR
                         Owner = App.myGlobals.BRIROTORMainWindow,
                         WindowStartupLocation = WindowStartupLocation.CenterOwner,
                         };
-                        DuplicateGrid.ItemsSource = mostRecent;
+                        DuplicateGrid.ItemsSource = ticketInspections;
                         RadDuplicatePopup.Visibility = Visibility.Visible;
 					    duplicatePopup.Content = RadDuplicatePopup;
 					    duplicatePopup.Closed += duplicatePopup_Closed;
@@ -555,7 +555,7 @@ namespace BRIROTOR
 				    }
 				else
 					{
-					ins = mostRecent.FirstOrDefault();
+					ins = ticketInspections.FirstOrDefault();
 					}
 			if(ins != null)
 			    {
