@@ -13,7 +13,7 @@ using BRIROTOR;
 namespace BRIROTOR
 {
     /// <summary>
-    /// Interaction logic for BRIROTOR_011_Certificate.xaml
+    /// Interaction logic for Certificate.xaml
     /// </summary>
     public partial class Certificate : Page
     {
@@ -114,8 +114,8 @@ namespace BRIROTOR
                 {
                     // Factor rows are fetched only when the collection is empty; rows already
                     // present are never refreshed or merged.
-                    List<InspectionFactorData> l1 = App.WCFClient.GetInspectionFactorData(i.InspectionId,App.myGlobals.session.ActiveSessionId);
-                    foreach (InspectionFactorData item in l1)
+                    List<InspectionFactorData> factorDatas = App.WCFClient.GetInspectionFactorData(i.InspectionId,App.myGlobals.session.ActiveSessionId);
+                    foreach (InspectionFactorData item in factorDatas)
                     {
                         i.InspectionFactorDatas.Add(item);
                     }

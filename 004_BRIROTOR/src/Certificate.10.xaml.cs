@@ -509,8 +509,8 @@ namespace BRIROTOR
                     break;
                 case "Submitted":
                     BoolStowageExam.Visibility = Visibility.Visible;
-                    // The "Submitted" sample method is written before the list is replaced. Line
-                    // 434 then selects by that text.
+                    // The "Submitted" sample method is written before the list is replaced. The
+                    // SelectedItem assignment below then selects by that text.
                     SampleMethodComboBox.Text = "Submitted";
                     // Methods come from the company and carrier pairs for the current inspection
                     // company, without "Weights". Distinct removes methods listed more than once.

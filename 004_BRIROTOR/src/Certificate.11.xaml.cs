@@ -101,11 +101,11 @@ namespace BRIROTOR
 				lblName.Foreground = Brushes.Red; // highlight the label red
 				var regEx = @"(\d+)$"; // only want the numbers from the end of "Label#"
 				Match match = Regex.Match(lblName.Name, regEx); // get the number from "Label#"
-				long foodStuffTypeId = Convert.ToInt64(match.Value); // convert the match to a long
-				reinspectedItems.Add(foodStuffTypeId); // need to reinspect this label/textbox
+				long slot = Convert.ToInt64(match.Value); // convert the match to a long
+				reinspectedItems.Add(slot); // need to reinspect this label/textbox
 
 				// Highlight the corresponding textbox to show that it is being reinspected
-				TextBox txtBox = (TextBox)FactorsPanel.FindName("TextBox" + foodStuffTypeId);
+				TextBox txtBox = (TextBox)FactorsPanel.FindName("TextBox" + slot);
 				// A yellow border (#FFFFEA00) marks factors that are linked, so selecting one of
 				// them also selects every other yellow-bordered factor whose label is still black.
 				// Only labels that are exactly black are pulled in, so a label already red is
@@ -125,8 +125,8 @@ namespace BRIROTOR
 								examine.Foreground = Brushes.Red; // highlight the label red
 								var regEx2 = @"(\d+)$"; // only want the numbers from the end of "Label#"
 								Match match2 = Regex.Match(examine.Name, regEx2); // get the number from "Label#"
-								long foodStuffTypeId2 = Convert.ToInt64(match2.Value); // convert the match to a long
-								reinspectedItems.Add(foodStuffTypeId2); // need to reinspect this label/textbox
+								long linkedSlot = Convert.ToInt64(match2.Value); // convert the match to a long
+								reinspectedItems.Add(linkedSlot); // need to reinspect this label/textbox
 							}
 						}
 					}
@@ -137,12 +137,12 @@ namespace BRIROTOR
 				lblName.Foreground = Brushes.Black;
 				var regEx = @"(\d+)$";
 				Match match = Regex.Match(lblName.Name, regEx);
-				long foodStuffTypeId = Convert.ToInt64(match.Value);
-				reinspectedItems.Remove(foodStuffTypeId); // remove label/textbox from reinspect list
+				long slot = Convert.ToInt64(match.Value);
+				reinspectedItems.Remove(slot); // remove label/textbox from reinspect list
 
 
 				// Get the color of the corresponding textbox to show that it is being reinspected
-				TextBox txtBox = (TextBox)FactorsPanel.FindName("TextBox" + foodStuffTypeId);
+				TextBox txtBox = (TextBox)FactorsPanel.FindName("TextBox" + slot);
 				// Deselecting a yellow-bordered factor also deselects every other red
 				// yellow-bordered factor, keeping the linked group in step both ways.
 				if (txtBox.BorderBrush.ToString() == "#FFFFEA00")
@@ -160,8 +160,8 @@ namespace BRIROTOR
 								examine.Foreground = Brushes.Black; // set the label back to black
 								var regEx2 = @"(\d+)$"; // only want the numbers from the end of "Label#"
 								Match match2 = Regex.Match(examine.Name, regEx2); // get the number from "Label#"
-								long foodStuffTypeId2 = Convert.ToInt64(match2.Value); // convert the match to a long
-								reinspectedItems.Remove(foodStuffTypeId2); // remove label/textbox from reinspect list
+								long linkedSlot = Convert.ToInt64(match2.Value); // convert the match to a long
+								reinspectedItems.Remove(linkedSlot); // remove label/textbox from reinspect list
 							}
 						}
 					}
@@ -476,7 +476,7 @@ namespace BRIROTOR
 		}
 
 
-		// Handle the arrowkeys on phase 1 as a group of textboxes, not the default textbox by textbox method
+		// Handle the arrowkeys as a group of textboxes, not the default textbox by textbox method
 		private void PanTicketNum_KeyDown(object sender, KeyEventArgs e)
 		{
 			// An empty ticket number blocks all navigation out of this box.

@@ -28,7 +28,6 @@ namespace BRIROTOR
         /// </summary>
         private void AflatoxinGrid_KeyDown(object sender, System.Windows.Input.KeyEventArgs e)
         {
-            var originalSource = e.OriginalSource;
             if (e.Key == Key.Return)
             {
                 var uiElement = e.OriginalSource as UIElement;
@@ -59,31 +58,31 @@ namespace BRIROTOR
                             IDWValueAFLA = ar.IDWFormat.ToString();
                         }
                         // The ZZ branch wins when IDWFormat holds both ZZ and XX, so XX stays
-                        // literal in that case. Without a factor 10 entry, IDWValueAFLA keeps the
+                        // literal in that case. Without an aflatoxin factor entry, IDWValueAFLA keeps the
                         // raw IDWFormat set above.
                         if (!string.IsNullOrWhiteSpace(ar.IDWFormat))
                         {
                             if (ar.IDWFormat.Contains("ZZ") == true)
                             {
                                 CalculateGrade();
-                                // Factor 10 is read only after CalculateGrade has refreshed
+                                // The aflatoxin factor is read only after CalculateGrade has refreshed
                                 // calculate.FactorDataList, so its DisplayValue matches the
                                 // current grade inputs.
-                                var contractGrade =
-                                        calculate.FactorDataList.Where(x => x.FactorId == 10).FirstOrDefault();
-                                if (contractGrade != null)
+                                var aflatoxinData =
+                                        calculate.FactorDataList.Where(x => x.FactorId == (long)FactorValueId.Aflatoxin).FirstOrDefault();
+                                if (aflatoxinData != null)
                                 {
-                                    IDWValueAFLA = ar.IDWFormat.Replace("ZZ", contractGrade.DisplayValue);
+                                    IDWValueAFLA = ar.IDWFormat.Replace("ZZ", aflatoxinData.DisplayValue);
                                 }
                             }
                             else if (ar.IDWFormat.Contains("XX") == true)
                             {
                                 CalculateGrade();
-                                var contractGrade =
-                                        calculate.FactorDataList.Where(x => x.FactorId == 10).FirstOrDefault();
-                                if (contractGrade != null)
+                                var aflatoxinData =
+                                        calculate.FactorDataList.Where(x => x.FactorId == (long)FactorValueId.Aflatoxin).FirstOrDefault();
+                                if (aflatoxinData != null)
                                 {
-                                    IDWValueAFLA = ar.IDWFormat.Replace("XX", contractGrade.DisplayValue);
+                                    IDWValueAFLA = ar.IDWFormat.Replace("XX", aflatoxinData.DisplayValue);
                                 }
                             }
                             else
@@ -101,11 +100,11 @@ namespace BRIROTOR
                             if (ar.TestMethod == "Quantitative" && ar.FormatString.Contains("XX") == true)
                             {
                                 CalculateGrade();
-                                var contractGrade =
-                                        calculate.FactorDataList.Where(x => x.FactorId == 10).FirstOrDefault();
-                                // Without a factor 10 entry, XX stays in the remark, as in the
+                                var aflatoxinData =
+                                        calculate.FactorDataList.Where(x => x.FactorId == (long)FactorValueId.Aflatoxin).FirstOrDefault();
+                                // Without an aflatoxin factor entry, XX stays in the remark, as in the
                                 // IDWFormat branch.
-                                remark = ar.FormatString.Replace("XX", contractGrade != null ? contractGrade.DisplayValue : "XX");
+                                remark = ar.FormatString.Replace("XX", aflatoxinData != null ? aflatoxinData.DisplayValue : "XX");
                                 // The last aflatoxin remark is replaced in place so that pressing
                                 // Enter again swaps the remark instead of stacking a second copy.
                                 // The whitespace check stops an empty marker from matching every
@@ -178,9 +177,9 @@ namespace BRIROTOR
                             else if (ar.TestMethod == "HPLC" && ar.FormatString.Contains("XX") == true)
                             {
                                 CalculateGrade();
-                                var contractGrade =
-                                        calculate.FactorDataList.Where(x => x.FactorId == 10).FirstOrDefault();
-                                remark = ar.FormatString.Replace("XX", contractGrade != null ? contractGrade.DisplayValue : "XX");
+                                var aflatoxinData =
+                                        calculate.FactorDataList.Where(x => x.FactorId == (long)FactorValueId.Aflatoxin).FirstOrDefault();
+                                remark = ar.FormatString.Replace("XX", aflatoxinData != null ? aflatoxinData.DisplayValue : "XX");
                                 if (AutoRemarks.Text.Contains(lastAflatoxinRemark) && !string.IsNullOrWhiteSpace(lastAflatoxinRemark))
                                 {
                                     AutoRemarks.Text = AutoRemarks.Text.Replace(lastAflatoxinRemark, " " + remark);
@@ -216,7 +215,7 @@ namespace BRIROTOR
                             remark = ar.FormatString.Replace("XX", txtbox.Text.ToString());
                             decimal ppmvalue;
                             decimal.TryParse(txtbox.Text.ToString(), out ppmvalue);
-                            decimal ppmcalc = Convert.ToDecimal(ppmvalue) / 1000;
+                            decimal ppmcalc = ppmvalue / 1000;
                             string mgkgvalue = Convert.ToString(ppmcalc);
                             remark = remark.Replace("WW", mgkgvalue);
                             // The ppm and mg/kg remarks each keep their own marker, so they are
@@ -259,7 +258,7 @@ namespace BRIROTOR
                                 // as typed.
                                 decimal ppmvalue;
                                 decimal.TryParse(txtbox.Text.ToString(), out ppmvalue);
-                                decimal ppmcalc = Convert.ToDecimal(ppmvalue) / 1000;
+                                decimal ppmcalc = ppmvalue / 1000;
                                 string mgkgvalue = Convert.ToString(ppmcalc);
                                 remark = remark.Replace("TT", mgkgvalue + " mg/kg");
 

@@ -196,7 +196,7 @@ namespace BRIROTOR
                     // property sets that follow would then throw, so DisplayOrder must stay within
                     // 0..18.
                     TextBox TEXTBOX = (TextBox)FactorsPanel.FindName("TextBox" + data.DisplayOrder);
-                    if(data.FactorId == 519)
+                    if(data.FactorId == (long)FactorValueId.StarLink)
                     {
                         TEXTBOX.GotFocus += new System.Windows.RoutedEventHandler(this.starlinkGotFocus);
 
@@ -232,7 +232,7 @@ namespace BRIROTOR
                             IDWValueDON = data.IDWValue;
                         }
 
-                        if (data.FactorId == 255)
+                        if (data.FactorId == (long)FactorValueId.IDK)
                         {
                             txtBoxStage1 = data.Stage1Value.ToString();
                             txtBoxStage2 = data.Stage2Value.ToString();
@@ -344,12 +344,12 @@ namespace BRIROTOR
                             AsisStarchCalc = Convert.ToDecimal(data.MoistureSpecified);
                         }
 
-                        if (data.FactorId == 348)
+                        if (data.FactorId == (long)FactorValueId.Odor)
                         {
                             odorTextValue = data.DisplayValue;
                         }
 
-                        if (data.FactorId == 10)
+                        if (data.FactorId == (long)FactorValueId.Aflatoxin)
                         {
                             loadedAflatoxinRemark = data.AflaFormatText;
                             lastAflatoxinRemark = data.AflaFormatText;
@@ -483,7 +483,7 @@ namespace BRIROTOR
                                     IDWValueDON = data.IDWValue;
                                 }
 
-                                if (data.FactorId == 255)
+                                if (data.FactorId == (long)FactorValueId.IDK)
                                 {
                                     txtBoxStage1 = data.Stage1Value.ToString();
                                     txtBoxStage2 = data.Stage2Value.ToString();
@@ -581,12 +581,12 @@ namespace BRIROTOR
                                     AsisStarchCalc = Convert.ToDecimal(data.MoistureSpecified);
                                 }
 
-                                if (data.FactorId == 348)
+                                if (data.FactorId == (long)FactorValueId.Odor)
                                 {
                                     odorTextValue = data.DisplayValue;
                                 }
 
-                                if (data.FactorId == 10)
+                                if (data.FactorId == (long)FactorValueId.Aflatoxin)
                                 {
                                     loadedAflatoxinRemark = data.AflaFormatText;
                                     lastAflatoxinRemark = data.AflaFormatText;
@@ -613,8 +613,8 @@ namespace BRIROTOR
                 foreach(var item in App.myGlobals.currentInspection.InspectionRemarksSpecialGrades)
                 {
                     // The null check after the equality test adds nothing, because a null FactorId
-                    // already fails the comparison with 348.
-                    if(item.FactorId == 348 && item.FactorId != null)//348 is odor
+                    // already fails the comparison with the odor id.
+                    if(item.FactorId == (long)FactorValueId.Odor && item.FactorId != null)
                     {
                         odorComboBoxYesNoLblSelectedPublic = item.OdorYesNo;
                     }
@@ -780,13 +780,13 @@ namespace BRIROTOR
                     }
                 }
                 
-                // Stones are shown only when exactly two records exist for factor 521. One must
+                // Stones are shown only when exactly two records exist for the stones factor. One must
                 // have unit "ct" and one "%", or the Value reads below throw. The Add calls also
                 // throw if stonesValues already has these keys from an earlier load.
-                if (App.myGlobals.currentInspection.InspectionFactorDatas.Where(x => x.FactorId == 521).ToList().Count == 2)
+                if (App.myGlobals.currentInspection.InspectionFactorDatas.Where(x => x.FactorId == (long)FactorValueId.Stones).ToList().Count == 2)
                 {
-                    POCO_Entities.InspectionFactorData stonesCt = App.myGlobals.currentInspection.InspectionFactorDatas.Where(x => x.FactorId == 521 && x.Units == "ct").FirstOrDefault();
-                    POCO_Entities.InspectionFactorData stonesPct = App.myGlobals.currentInspection.InspectionFactorDatas.Where(x => x.FactorId == 521 && x.Units == "%").FirstOrDefault();
+                    POCO_Entities.InspectionFactorData stonesCt = App.myGlobals.currentInspection.InspectionFactorDatas.Where(x => x.FactorId == (long)FactorValueId.Stones && x.Units == "ct").FirstOrDefault();
+                    POCO_Entities.InspectionFactorData stonesPct = App.myGlobals.currentInspection.InspectionFactorDatas.Where(x => x.FactorId == (long)FactorValueId.Stones && x.Units == "%").FirstOrDefault();
                     stonesValues.Add("ct", Convert.ToDecimal(stonesCt.Value));
                     stonesValues.Add("%", Convert.ToDecimal(stonesPct.Value));
                     StonesCtTxt.Text = stonesCt.DisplayValue;

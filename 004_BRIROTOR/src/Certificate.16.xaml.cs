@@ -214,8 +214,8 @@ namespace BRIROTOR
             // becomes null when no mapping matches.
             if (carrierList.SelectedValue != null)
             {
-                Certificate.gc gc = new Certificate.gc { grainCarrierID = Convert.ToInt64(carrierList.SelectedValue), sampleMethodID = Convert.ToInt64(SampleMethodComboBox.SelectedValue) };
-                App.myGlobals.currentInspection.CompanyCarrierSampleMethod = App.myGlobals.companyCarrierSampleMethodList.Where(new Func<CompanyCarrierSampleMethod, bool>(gc.bgs)).Take(1).FirstOrDefault<CompanyCarrierSampleMethod>();
+                CarrierSampleMethodMatch match = new CarrierSampleMethodMatch { grainCarrierID = Convert.ToInt64(carrierList.SelectedValue), sampleMethodID = Convert.ToInt64(SampleMethodComboBox.SelectedValue) };
+                App.myGlobals.currentInspection.CompanyCarrierSampleMethod = App.myGlobals.companyCarrierSampleMethodList.Where(new Func<CompanyCarrierSampleMethod, bool>(match.Matches)).Take(1).FirstOrDefault<CompanyCarrierSampleMethod>();
             }
 
             //find out sampleMethod is Mechinary Top or Local Probe

@@ -74,7 +74,7 @@ namespace BRIROTOR
             currentWeightInspection.Quantity = Convert.ToInt32(this.Quantity.Text);
             currentWeightInspection.InspectionFactorDatas = null;
 
-            FeeDefinition myFactorDatas = null;
+            FeeDefinition feeToBeSelected = null;
             // When a weight inspection already exists, its weigh master and start and end times
             // carry over to the new one.
             if (App.myGlobals.currentWeightInspection != null)
@@ -121,8 +121,8 @@ namespace BRIROTOR
 
                 weightCertSelectPopup = new Telerik.Windows.Controls.RadWindow();
                 // The weight certificate page opens in "edit" mode with the inspection built
-                // above; myFactorDatas is always null here.
-                WeightCertContentFrame.Navigate(new WeightCertificate(currentWeightInspection, "edit", mainWindow, myFactorDatas, true, oldFocus, false));
+                // above; feeToBeSelected is always null here.
+                WeightCertContentFrame.Navigate(new WeightCertificate(currentWeightInspection, "edit", mainWindow, feeToBeSelected, true, oldFocus, false));
                 weightCertPopup.Owner = App.myGlobals.BRIROTORMainWindow;
                 weightCertPopup.WindowStartupLocation = System.Windows.WindowStartupLocation.CenterOwner;
                 this.RadWeightCertPopup.Visibility = Visibility.Visible;
@@ -218,9 +218,9 @@ namespace BRIROTOR
                 string lookfor = @"(\d+)$";
                 System.Text.RegularExpressions.Match match = System.Text.RegularExpressions.Regex.Match(txtbox.Name, lookfor);
 
-                var elemental = Convert.ToInt64(match.Value);
+                var slot = Convert.ToInt64(match.Value);
 
-                TextBlock labelName = (TextBlock)this.FactorsPanel.FindName("Label" + elemental);
+                TextBlock labelName = (TextBlock)this.FactorsPanel.FindName("Label" + slot);
                 if (labelName.Text == "STLK")
                 {
                     string starlink = "";
@@ -275,7 +275,7 @@ namespace BRIROTOR
                     // choices the user made.
                     this.starlinkPopup.ShowDialog();
 
-                    TextBox txtName = (TextBox)this.FactorsPanel.FindName("TextBox" + elemental);
+                    TextBox txtName = (TextBox)this.FactorsPanel.FindName("TextBox" + slot);
                     // The factor value is set only when a StarLink entry was chosen: "Positive"
                     // gives 1 and any other text gives 0.
                     if (this.StarlinkComboBox.SelectedValue != null)
@@ -347,26 +347,26 @@ namespace BRIROTOR
 
                     sgList = sgList.Where(x => x.MyValue != null).Distinct().ToList();
 
-                    var al = new List<string>();
-                    var alCopy = new List<string>();
+                    var duplicates = new List<string>();
+                    var seen = new List<string>();
 
-                    // al collects every repeat occurrence of a value. Removing the first match
+                    // duplicates collects every repeat occurrence of a value. Removing the first match
                     // once per repeat leaves exactly one entry per value. For example, A, A, B
-                    // gives al = [A], and the list becomes A, B.
+                    // gives duplicates = [A], and the list becomes A, B.
                     foreach (var item in sgList)
                     {
-                        if (!(alCopy.Contains(item.MyValue)))
+                        if (!(seen.Contains(item.MyValue)))
                         {
-                            alCopy.Add(item.MyValue);
+                            seen.Add(item.MyValue);
                         }
                         else
                         {
-                            al.Add(item.MyValue);
+                            duplicates.Add(item.MyValue);
                         }
 
                     }
 
-                    foreach (var item in al)
+                    foreach (var item in duplicates)
                     {
                         sgList.Remove(sgList.Where(x => x.MyValue == item).FirstOrDefault());
                     }

@@ -72,12 +72,12 @@ namespace BRIROTOR
         /// Predicate that picks the company carrier sample method of one carrier and one sample
         /// method.
         /// </summary>
-        private class gc
+        private class CarrierSampleMethodMatch
         {
             public long grainCarrierID;
             public long sampleMethodID;
 
-            public bool bgs(CompanyCarrierSampleMethod c)
+            public bool Matches(CompanyCarrierSampleMethod c)
             {
                 return c.GrainCarrierId == grainCarrierID && c.SampleMethodId == sampleMethodID;
             }
@@ -556,8 +556,8 @@ namespace BRIROTOR
                 }
                 foreach (InspectionFactorData result in calculated)
                 {
-                    string units = factorId == 521 && result.Units != null ? result.Units : unit.Text;
-                    InspectionFactorData ifd = ins.InspectionFactorDatas.Where(x => x.FactorId == factorId && (factorId != 521 || x.Units == units) && !factorDatas.Contains(x)).FirstOrDefault();
+                    string units = factorId == (long)FactorValueId.Stones && result.Units != null ? result.Units : unit.Text;
+                    InspectionFactorData ifd = ins.InspectionFactorDatas.Where(x => x.FactorId == factorId && (factorId != (long)FactorValueId.Stones || x.Units == units) && !factorDatas.Contains(x)).FirstOrDefault();
                     if (ifd == null)
                     {
                         ifd = new InspectionFactorData();
@@ -565,8 +565,8 @@ namespace BRIROTOR
                     ifd.Factor = App.myGlobals.factorList.Where(x => x.FactorId == factorId).FirstOrDefault();
                     ifd.FactorId = factorId;
                     ifd.DisplayOrder = i;
-                    ifd.Value = factorValues.ContainsKey(factorId) && factorId != 521 ? factorValues[factorId] : result.Value;
-                    ifd.DisplayValue = factorId == 521 ? result.DisplayValue : box.Text;
+                    ifd.Value = factorValues.ContainsKey(factorId) && factorId != (long)FactorValueId.Stones ? factorValues[factorId] : result.Value;
+                    ifd.DisplayValue = factorId == (long)FactorValueId.Stones ? result.DisplayValue : box.Text;
                     ifd.Units = units;
                     ifd.Precision = result.Precision;
                     ifd.CertificateText = result.CertificateText;
@@ -652,10 +652,10 @@ namespace BRIROTOR
                     remarks.Add(new InspectionRemarksSpecialGrades { FactorId = ifd.FactorId, Remarks = statement.Trim(), Value = Convert.ToDecimal(ifd.Value) });
                 }
             }
-            if (factorDatas.Any(x => x.FactorId == 348))
+            if (factorDatas.Any(x => x.FactorId == (long)FactorValueId.Odor))
             {
                 string odor = OdorComboBox.Text == null || OdorComboBox.Text == "None" ? "ODOR - OK" : OdorComboBox.Text;
-                remarks.Add(new InspectionRemarksSpecialGrades { FactorId = 348, Remarks = odor, OdorYesNo = odorComboBoxYesNoLblSelectedPublic });
+                remarks.Add(new InspectionRemarksSpecialGrades { FactorId = (long)FactorValueId.Odor, Remarks = odor, OdorYesNo = odorComboBoxYesNoLblSelectedPublic });
             }
             string generalRemarks = AutoRemarks.Text;
             foreach (InspectionRemarksSpecialGrades r in remarks)
@@ -1248,11 +1248,11 @@ namespace BRIROTOR
             }
             txtBoxIDKTotal = (stage1 + stage2).ToString();
 
-            // The IDK factor (255) box shows the kernel count of both stages.
+            // The IDK factor box shows the kernel count of both stages.
             isIDKComplete = true;
-            if (factor_textbox_Dictionary.ContainsValue(255))
+            if (factor_textbox_Dictionary.ContainsValue((long)FactorValueId.IDK))
             {
-                long slot = factor_textbox_Dictionary.Where(x => x.Value == 255).First().Key;
+                long slot = factor_textbox_Dictionary.Where(x => x.Value == (long)FactorValueId.IDK).First().Key;
                 ((TextBox)FactorsPanel.FindName("TextBox" + slot)).Text = txtBoxIDKTotal;
             }
             idkPopup.Close();
@@ -1262,9 +1262,9 @@ namespace BRIROTOR
         {
             // The IDK box goes back to the last completed count.
             cancelIDK = true;
-            if (factor_textbox_Dictionary.ContainsValue(255))
+            if (factor_textbox_Dictionary.ContainsValue((long)FactorValueId.IDK))
             {
-                long slot = factor_textbox_Dictionary.Where(x => x.Value == 255).First().Key;
+                long slot = factor_textbox_Dictionary.Where(x => x.Value == (long)FactorValueId.IDK).First().Key;
                 ((TextBox)FactorsPanel.FindName("TextBox" + slot)).Text = txtBoxIDKTotal;
             }
             idkPopup.Close();

@@ -229,11 +229,11 @@ namespace BRIROTOR
 						// The list holds remarks for the chosen kit followed by all remarks whose
 						// method is "Optional". A kit that matches nothing still leaves the
 						// optional ones.
-						List<AflatoxinRemarks> dslist = App.myGlobals.aflatoxinRemarksList.Where(x => x.TestKit == savedValue).ToList();
-						List<AflatoxinRemarks> aptlist = App.myGlobals.aflatoxinRemarksList.Where(x => x.TestMethod == "Optional").ToList();
-						dslist.AddRange(aptlist.ToList());
+						List<AflatoxinRemarks> kitRemarks = App.myGlobals.aflatoxinRemarksList.Where(x => x.TestKit == savedValue).ToList();
+						List<AflatoxinRemarks> optionalRemarks = App.myGlobals.aflatoxinRemarksList.Where(x => x.TestMethod == "Optional").ToList();
+						kitRemarks.AddRange(optionalRemarks.ToList());
 
-						AflatoxinGrid.ItemsSource = dslist;
+						AflatoxinGrid.ItemsSource = kitRemarks;
 
 						aflaPopup = new Telerik.Windows.Controls.RadWindow();
 
@@ -423,9 +423,9 @@ namespace BRIROTOR
 								    // row.
 								    if (Current <= 18)
 								    {
-									    // StarLink (519) is asked for before its row is labelled.
+									    // StarLink is asked for before its row is labelled.
 									    // The row is then set from the popup's answer.
-									    if (factor.FactorId == 519)    // StarLink factor
+									    if (factor.FactorId == (long)FactorValueId.StarLink)
 									    {
                                             string starLinkValue = "";
                                             string starLinkResult = "";
@@ -469,29 +469,29 @@ namespace BRIROTOR
 										    this.starlinkPopup.Owner = App.myGlobals.BRIROTORMainWindow;
 										    this.starlinkPopup.WindowStartupLocation = WindowStartupLocation.CenterOwner;
 										    this.starlinkPopup.ShowDialog();
-										    TextBox strinkFactorTextbox = (TextBox)this.FactorsPanel.FindName("TextBox" + Current);
-										    TextBlock strinkLabelTextblock = (TextBlock)this.FactorsPanel.FindName("Label" + Current);
+										    TextBox starlinkFactorTextbox = (TextBox)this.FactorsPanel.FindName("TextBox" + Current);
+										    TextBlock starlinkLabelTextblock = (TextBlock)this.FactorsPanel.FindName("Label" + Current);
 										    // Closing without a selection leaves the row's text
 										    // and handlers as they were.
 										    if (this.StarlinkComboBox.SelectedValue != null)
 										    {
 											    // Removing before adding keeps exactly one handler
 											    // when StarLink is picked again.
-											    strinkFactorTextbox.GotFocus -= new RoutedEventHandler(starlinkGotFocus);
-											    strinkFactorTextbox.GotFocus += new RoutedEventHandler(starlinkGotFocus);
-											    if (strinkLabelTextblock != null)
+											    starlinkFactorTextbox.GotFocus -= new RoutedEventHandler(starlinkGotFocus);
+											    starlinkFactorTextbox.GotFocus += new RoutedEventHandler(starlinkGotFocus);
+											    if (starlinkLabelTextblock != null)
 											    {
-												    strinkLabelTextblock.Text = "STLK";
+												    starlinkLabelTextblock.Text = "STLK";
 											    }
 											    // Positive is stored as 1; any other result is
 											    // stored as 0.
 											    if (this.PosNegComboBox.Text == "Positive")
 											    {
-												    strinkFactorTextbox.Text = "1";
+												    starlinkFactorTextbox.Text = "1";
 											    }
 											    else
 											    {
-												    strinkFactorTextbox.Text = "0";
+												    starlinkFactorTextbox.Text = "0";
 											    }
 											    StarlinkRemark = this.StarlinkComboBox.Text + "," + this.PosNegComboBox.Text;
 										    }
@@ -519,7 +519,7 @@ namespace BRIROTOR
 
 								    // The odor popup runs after the row is labelled, so the chosen
 								    // code lands in the ODOR row itself.
-								    if (factor.FactorId == 348 && Current <= 18)	// ODOR factor Id = 348
+								    if (factor.FactorId == (long)FactorValueId.Odor && Current <= 18)
 								    {
 									    // Each new ODOR selection starts from "None".
 									    this.OdorComboBox.Text = "None";
@@ -549,7 +549,6 @@ namespace BRIROTOR
 												    odorFactorTextbox.IsEnabled = true;
 												    odorFactorTextbox.Text = "1";
 												    odorTextValue = odorFactorTextbox.Text;
-												    string odorCommentData = Convert.ToString(this.odorComboBoxYesNo.SelectedItem);
 												    break;
 
 											    case "musty":
@@ -599,7 +598,7 @@ namespace BRIROTOR
 										    Current++;
 									    }
 
-									    if (commAnalyticFactor.FactorId == 348 && Current <= 18)	// ODOR factor Id = 348
+									    if (commAnalyticFactor.FactorId == (long)FactorValueId.Odor && Current <= 18)
 									    {
 										    this.OdorComboBox.Text = "None";
 										    this.OdorComboBox.IsTabStop = true;
@@ -629,7 +628,6 @@ namespace BRIROTOR
 													    OdorFactorTextbox.IsEnabled = true;
 													    OdorFactorTextbox.Text = "1";
 													    odorTextValue = OdorFactorTextbox.Text;
-													    string odorCommentData = Convert.ToString(this.odorComboBoxYesNo.SelectedItem);
 													    break;
 
 												    case "musty":
@@ -666,12 +664,12 @@ namespace BRIROTOR
 										    TextBlock unitLbl = (TextBlock)this.FactorsPanel.FindName("UnitLbl" + Current.ToString().Trim());
 										    unitLbl.Text = commAnalyticFactor.UnitsAbbreviation;
 
-										    if (commAnalyticFactor.FactorId == 348)	// ODOR factor Id = 348
+										    if (commAnalyticFactor.FactorId == (long)FactorValueId.Odor)
 										    {
 											    // After ODOR is placed, focus moves to the next
 											    // row's text box.
-											    TextBox odorAndStarLinkTextbox = (TextBox)this.FactorsPanel.FindName("TextBox" + (Current + 1));
-											    if (odorAndStarLinkTextbox != null) { odorAndStarLinkTextbox.Focus(); }
+											    TextBox nextRowTextbox = (TextBox)this.FactorsPanel.FindName("TextBox" + (Current + 1));
+											    if (nextRowTextbox != null) { nextRowTextbox.Focus(); }
 											    e.Handled = true;
 										    }
 									    }
@@ -701,8 +699,8 @@ namespace BRIROTOR
 					string pattern = @"(\d+)$";
 					Match match = Regex.Match(SenderTextbox.Name, pattern);
 					long Current = Convert.ToInt64(match.Value);
-					TextBox vomitaGradeTextbox = (TextBox)this.FactorsPanel.FindName("TextBox" + (Current + 1));
-					if (vomitaGradeTextbox != null) { vomitaGradeTextbox.Focus(); }
+					TextBox nextRowTextbox = (TextBox)this.FactorsPanel.FindName("TextBox" + (Current + 1));
+					if (nextRowTextbox != null) { nextRowTextbox.Focus(); }
 					e.Handled = true;
 				}
 			}

@@ -262,7 +262,7 @@ namespace BRIROTOR {
             for (var ix = 1; ix <= 18; ix++)
             {
                 var boxName = (TextBox)FactorsPanel.FindName("TextBox" + ix);
-                var textBox = (TextBlock)FactorsPanel.FindName("Label" + ix);
+                var factorLabel = (TextBlock)FactorsPanel.FindName("Label" + ix);
 
                 if (!string.IsNullOrWhiteSpace(boxName.Text))
                 {
@@ -274,7 +274,7 @@ namespace BRIROTOR {
                         where x.FactorId == factor_textbox_Dictionary[ix]
                         select x.DisplayValue).FirstOrDefault();
                     
-                    if (textBox.Text == "ODOR")
+                    if (factorLabel.Text == "ODOR")
                     {
                         // A zero or "None" odor gets one "ODOR - OK" remark. The Contains check
                         // stops it being added again, but any earlier remark that already contains
@@ -290,7 +290,7 @@ namespace BRIROTOR {
 
                     if (certType == "Unofficial")
                     {
-                        if (textBox.Text == "STLK")
+                        if (factorLabel.Text == "STLK")
                         {
                             if (!AutoRemarks.Text.Contains("Starlink"))
                             {
@@ -316,7 +316,7 @@ namespace BRIROTOR {
                                 }
                             }
                         }
-                        if (textBox.Text == "OIL")
+                        if (factorLabel.Text == "OIL")
                         {
                             // Safflower on unofficial certificates always states 8 percent
                             // moisture basis. This goes into AutoRemarks, not Results, and it is
@@ -335,15 +335,14 @@ namespace BRIROTOR {
                                 // For other "SF" commodities it uses AsisOilValue when that field
                                 // is set, otherwise the calculated display value, and always at a
                                 // 10.0% basis.
-                                if (textBox.Text == "OIL" && calculate.commodity.Abbreviation == "SF")
+                                if (factorLabel.Text == "OIL" && calculate.commodity.Abbreviation == "SF")
                                 {
                                     // AsisOilValue is cleared at the end of every run, so the
                                     // stored value only affects the first calculation after it is
                                     // set.
                                     if (AsisOilValue == "")
                                     {
-                                        var val = "Oil content " + fieldName + " %, 10.0% moisture basis";
-                                        AsisOilCertText = val;
+                                        AsisOilCertText = "Oil content " + fieldName + " %, 10.0% moisture basis";
                                         // The Contains("Oil") check means the first oil line wins.
                                         // Any existing result containing "Oil" also stops a new
                                         // oil line.
@@ -354,8 +353,7 @@ namespace BRIROTOR {
                                     }
                                     else
                                     {
-                                        var val = "Oil content " + AsisOilValue + " %, 10.0% moisture basis";
-                                        AsisOilCertText = val;
+                                        AsisOilCertText = "Oil content " + AsisOilValue + " %, 10.0% moisture basis";
                                         if (Results.Text != null && !Results.Text.Contains("Oil"))
                                         {
                                             Results.Text += AsisOilCertText + "\r\n";
@@ -363,7 +361,7 @@ namespace BRIROTOR {
                                     }
                                 }
 
-                                if (textBox.Text == "OIL" && calculate.commodity.Abbreviation != "SF")
+                                if (factorLabel.Text == "OIL" && calculate.commodity.Abbreviation != "SF")
                                 {
                                     var checkString = "Oil";
                                     // The as-is / specified moisture controls are shown only for
@@ -379,8 +377,7 @@ namespace BRIROTOR {
                                             if (specifiedCheckBox.IsChecked == false &&
                                                 specifiedCheckBox.IsChecked != null)
                                             {
-                                                var val = "Oil " + fieldName + " %, dry matter basis";
-                                                AsisOilCertText = val;
+                                                AsisOilCertText = "Oil " + fieldName + " %, dry matter basis";
                                                 if (Results.Text != null && !Results.Text.Contains(checkString))
                                                 {
                                                     Results.Text += AsisOilCertText + "\r\n";
@@ -393,8 +390,7 @@ namespace BRIROTOR {
                                             if (specifiedCheckBox.IsChecked == false &&
                                                 specifiedCheckBox.IsChecked != null)
                                             {
-                                                var val = "Oil " + fieldName + " % as is dry matter basis";
-                                                AsisOilCertText = val;
+                                                AsisOilCertText = "Oil " + fieldName + " % as is dry matter basis";
                                                 if (Results.Text != null && !Results.Text.Contains(checkString))
                                                 {
                                                     Results.Text += AsisOilCertText + "\r\n";
@@ -426,8 +422,7 @@ namespace BRIROTOR {
                                                     var moistureValue =
                                                         answer.ToString("0.00", CultureInfo.InvariantCulture);
 
-                                                    var val = "Oil " + moistureValue + " % moisture basis";
-                                                    AsisOilCertText = val;
+                                                    AsisOilCertText = "Oil " + moistureValue + " % moisture basis";
                                                     if (Results.Text != null && !Results.Text.Contains(checkString))
                                                     {
                                                         Results.Text += AsisOilCertText + "\r\n";
@@ -472,8 +467,7 @@ namespace BRIROTOR {
                                             if (specifiedCheckBox.IsChecked == false &&
                                                 specifiedCheckBox.IsChecked != null)
                                             {
-                                                var val = "Oil " + fieldName + " %, 13.0% moisture basis";
-                                                AsisOilCertText = val;
+                                                AsisOilCertText = "Oil " + fieldName + " %, 13.0% moisture basis";
                                                 if (Results.Text != null && !Results.Text.Contains(checkString))
                                                 {
                                                     Results.Text += AsisOilCertText + "\r\n";
@@ -486,8 +480,7 @@ namespace BRIROTOR {
                                             if (specifiedCheckBox.IsChecked == false &&
                                                 specifiedCheckBox.IsChecked != null)
                                             {
-                                                var val = "Oil " + fieldName + " % as is moisture basis";
-                                                AsisOilCertText = val;
+                                                AsisOilCertText = "Oil " + fieldName + " % as is moisture basis";
                                                 if (Results.Text != null && !Results.Text.Contains(checkString))
                                                 {
                                                     Results.Text += AsisOilCertText + "\r\n";
@@ -515,8 +508,7 @@ namespace BRIROTOR {
                                                     var moistureValue =
                                                         answer.ToString("0.00", CultureInfo.InvariantCulture);
 
-                                                    var val = "Oil " + moistureValue + " % moisture basis";
-                                                    AsisOilCertText = val;
+                                                    AsisOilCertText = "Oil " + moistureValue + " % moisture basis";
                                                     if (Results.Text != null && !Results.Text.Contains(checkString))
                                                     {
                                                         Results.Text += AsisOilCertText + "\r\n";
@@ -550,8 +542,7 @@ namespace BRIROTOR {
                                         // Any other non-SF commodity, other than C and SB, reports
                                         // oil at a 10.0% basis with no as-is choice. This else
                                         // belongs only to the SB test, so it also runs for "C".
-                                        var val = "Oil " + fieldName + " %, 10.0% moisture basis";
-                                        AsisOilCertText = val;
+                                        AsisOilCertText = "Oil " + fieldName + " %, 10.0% moisture basis";
                                         if (Results.Text != null && !Results.Text.Contains(checkString))
                                         {
                                             Results.Text += AsisOilCertText + "\r\n";
@@ -564,36 +555,32 @@ namespace BRIROTOR {
                         // Unofficial protein and starch lines show the raw display value with no
                         // basis. The two branches are identical, the as-is controls are hidden,
                         // and the append has no duplicate check.
-                        if (textBox.Text == "PROT")
+                        if (factorLabel.Text == "PROT")
                         {
                             asIsCheckBoxGroup.Visibility = Visibility.Hidden;
                             if (AsisProteinValue == "")
                             {
-                                var val = "Protein " + fieldName;
-                                AsisProteinCertText = val;
+                                AsisProteinCertText = "Protein " + fieldName;
                                 Results.Text += AsisProteinCertText + "\r\n";
                             }
                             else
                             {
-                                var val = "Protein " + fieldName;
-                                AsisProteinCertText = val;
+                                AsisProteinCertText = "Protein " + fieldName;
                                 Results.Text += AsisProteinCertText + "\r\n";
                             }
                         }
 
-                        if (textBox.Text == "STRH")
+                        if (factorLabel.Text == "STRH")
                         {
                             asIsCheckBoxGroup.Visibility = Visibility.Hidden;
                             if (AsisStarchValue == "")
                             {
-                                var val = "Starch " + fieldName;
-                                AsisStarchCertText = val;
+                                AsisStarchCertText = "Starch " + fieldName;
                                 Results.Text += AsisStarchCertText + "\r\n";
                             }
                             else
                             {
-                                var val = "Starch " + fieldName;
-                                AsisStarchCertText = val;
+                                AsisStarchCertText = "Starch " + fieldName;
                                 Results.Text += AsisStarchCertText + "\r\n";
                             }
                         }
@@ -603,12 +590,11 @@ namespace BRIROTOR {
                         // The official path repeats the oil logic without the Safflower remark and
                         // without the 10.0% fallback for other commodities. A commodity other than
                         // SF, C or SB gets no oil line here.
-                        if (textBox.Text == "OIL" && calculate.commodity.Abbreviation == "SF")
+                        if (factorLabel.Text == "OIL" && calculate.commodity.Abbreviation == "SF")
                         {
                             if (AsisOilValue == "")
                             {
-                                var val = "Oil content " + fieldName + " %, 10.0% moisture basis";
-                                AsisOilCertText = val;
+                                AsisOilCertText = "Oil content " + fieldName + " %, 10.0% moisture basis";
                                 if (Results.Text != null && !Results.Text.Contains("Oil"))
                                 {
                                     Results.Text += AsisOilCertText + "\r\n";
@@ -616,8 +602,7 @@ namespace BRIROTOR {
                             }
                             else
                             {
-                                var val = "Oil content " + AsisOilValue + " %, 10.0% moisture basis";
-                                AsisOilCertText = val;
+                                AsisOilCertText = "Oil content " + AsisOilValue + " %, 10.0% moisture basis";
                                 if (Results.Text != null && !Results.Text.Contains("Oil"))
                                 {
                                     Results.Text += AsisOilCertText + "\r\n";
@@ -625,7 +610,7 @@ namespace BRIROTOR {
                             }
                         }
 
-                        if (textBox.Text == "OIL" && calculate.commodity.Abbreviation != "SF")
+                        if (factorLabel.Text == "OIL" && calculate.commodity.Abbreviation != "SF")
                         {
                             var checkString = "Oil";
                             asIsCheckBoxGroup.Visibility = Visibility.Visible;
@@ -635,8 +620,7 @@ namespace BRIROTOR {
                                 {
                                     if (specifiedCheckBox.IsChecked == false && specifiedCheckBox.IsChecked != null)
                                     {
-                                        var val = "Oil " + fieldName + " %, dry matter basis";
-                                        AsisOilCertText = val;
+                                        AsisOilCertText = "Oil " + fieldName + " %, dry matter basis";
                                         if (Results.Text != null && !Results.Text.Contains(checkString))
                                         {
                                             Results.Text += AsisOilCertText + "\r\n";
@@ -648,8 +632,7 @@ namespace BRIROTOR {
                                 {
                                     if (specifiedCheckBox.IsChecked == false && specifiedCheckBox.IsChecked != null)
                                     {
-                                        var val = "Oil " + fieldName + " % as is dry matter basis";
-                                        AsisOilCertText = val;
+                                        AsisOilCertText = "Oil " + fieldName + " % as is dry matter basis";
                                         if (Results.Text != null && !Results.Text.Contains(checkString))
                                         {
                                             Results.Text += AsisOilCertText + "\r\n";
@@ -673,8 +656,7 @@ namespace BRIROTOR {
                                             AsisOilCalc = Convert.ToDecimal(SpecifiedTextBox.Text);
                                             var moistureValue = answer.ToString("0.00", CultureInfo.InvariantCulture);
 
-                                            var val = "Oil " + moistureValue + " % moisture basis";
-                                            AsisOilCertText = val;
+                                            AsisOilCertText = "Oil " + moistureValue + " % moisture basis";
                                             if (Results.Text != null && !Results.Text.Contains(checkString))
                                             {
                                                 Results.Text += AsisOilCertText + "\r\n";
@@ -711,8 +693,7 @@ namespace BRIROTOR {
                                 {
                                     if (specifiedCheckBox.IsChecked == false && specifiedCheckBox.IsChecked != null)
                                     {
-                                        var val = "Oil " + fieldName + " %, 13.0% moisture basis";
-                                        AsisOilCertText = val;
+                                        AsisOilCertText = "Oil " + fieldName + " %, 13.0% moisture basis";
                                         if (Results.Text != null && !Results.Text.Contains(checkString))
                                         {
                                             Results.Text += AsisOilCertText + "\r\n";
@@ -724,8 +705,7 @@ namespace BRIROTOR {
                                 {
                                     if (specifiedCheckBox.IsChecked == false && specifiedCheckBox.IsChecked != null)
                                     {
-                                        var val = "Oil " + fieldName + " % as is moisture basis";
-                                        AsisOilCertText = val;
+                                        AsisOilCertText = "Oil " + fieldName + " % as is moisture basis";
                                         if (Results.Text != null && !Results.Text.Contains(checkString))
                                         {
                                             Results.Text += AsisOilCertText + "\r\n";
@@ -748,8 +728,7 @@ namespace BRIROTOR {
                                             AsisOilCalc = Convert.ToDecimal(SpecifiedTextBox.Text);
                                             var moistureValue = answer.ToString("0.00", CultureInfo.InvariantCulture);
 
-                                            var val = "Oil " + moistureValue + " % moisture basis";
-                                            AsisOilCertText = val;
+                                            AsisOilCertText = "Oil " + moistureValue + " % moisture basis";
                                             if (Results.Text != null && !Results.Text.Contains(checkString))
                                             {
                                                 Results.Text += AsisOilCertText + "\r\n";
@@ -780,7 +759,7 @@ namespace BRIROTOR {
                             }
                         }
 
-                        if (textBox.Text == "PROT")
+                        if (factorLabel.Text == "PROT")
                         {
                             var checkString = "Protein";
                             asIsCheckBoxGroup.Visibility = Visibility.Visible;
@@ -793,8 +772,7 @@ namespace BRIROTOR {
                                 {
                                     if (specifiedCheckBox.IsChecked == false && specifiedCheckBox.IsChecked != null)
                                     {
-                                        var val = "Protein " + fieldName + " %, dry matter basis";
-                                        AsisProteinCertText = val;
+                                        AsisProteinCertText = "Protein " + fieldName + " %, dry matter basis";
                                         if (Results.Text != null && !Results.Text.Contains(checkString))
                                         {
                                             Results.Text += AsisProteinCertText + "\r\n";
@@ -806,8 +784,7 @@ namespace BRIROTOR {
                                 {
                                     if (specifiedCheckBox.IsChecked == false && specifiedCheckBox.IsChecked != null)
                                     {
-                                        var val = "Protein " + fieldName + " % as is dry matter basis";
-                                        AsisProteinCertText = val;
+                                        AsisProteinCertText = "Protein " + fieldName + " % as is dry matter basis";
                                         if (Results.Text != null && !Results.Text.Contains(checkString))
                                         {
                                             Results.Text += AsisProteinCertText + "\r\n";
@@ -829,8 +806,7 @@ namespace BRIROTOR {
                                             AsisProteinCalc = Convert.ToDecimal(SpecifiedTextBox.Text);
                                             var moistureValue = answer.ToString("0.00", CultureInfo.InvariantCulture);
 
-                                            var val = "Protein " + moistureValue + " % moisture basis";
-                                            AsisProteinCertText = val;
+                                            AsisProteinCertText = "Protein " + moistureValue + " % moisture basis";
                                             if (Results.Text != null && !Results.Text.Contains(checkString))
                                             {
                                                 Results.Text += AsisProteinCertText + "\r\n";
@@ -866,8 +842,7 @@ namespace BRIROTOR {
                                 {
                                     if (specifiedCheckBox.IsChecked == false && specifiedCheckBox.IsChecked != null)
                                     {
-                                        var val = "Protein " + fieldName + " %, 12.0% moisture basis";
-                                        AsisProteinCertText = val;
+                                        AsisProteinCertText = "Protein " + fieldName + " %, 12.0% moisture basis";
                                         if (Results.Text != null && !Results.Text.Contains(checkString))
                                         {
                                             Results.Text += AsisProteinCertText + "\r\n";
@@ -879,8 +854,7 @@ namespace BRIROTOR {
                                 {
                                     if (specifiedCheckBox.IsChecked == false && specifiedCheckBox.IsChecked != null)
                                     {
-                                        var val = "Protein " + fieldName + " % as is moisture basis";
-                                        AsisProteinCertText = val;
+                                        AsisProteinCertText = "Protein " + fieldName + " % as is moisture basis";
                                         if (Results.Text != null && !Results.Text.Contains(checkString))
                                         {
                                             Results.Text += AsisProteinCertText + "\r\n";
@@ -905,8 +879,7 @@ namespace BRIROTOR {
                                             AsisProteinCalc = Convert.ToDecimal(SpecifiedTextBox.Text);
                                             var moistureValue = answer.ToString("0.00", CultureInfo.InvariantCulture);
 
-                                            var val = "Protein " + moistureValue + " % moisture basis";
-                                            AsisProteinCertText = val;
+                                            AsisProteinCertText = "Protein " + moistureValue + " % moisture basis";
                                             if (Results.Text != null && !Results.Text.Contains(checkString))
                                             {
                                                 Results.Text += AsisProteinCertText + "\r\n";
@@ -942,8 +915,7 @@ namespace BRIROTOR {
                                 {
                                     if (specifiedCheckBox.IsChecked == false && specifiedCheckBox.IsChecked != null)
                                     {
-                                        var val = "Protein " + fieldName + " %, 13.0% moisture basis";
-                                        AsisProteinCertText = val;
+                                        AsisProteinCertText = "Protein " + fieldName + " %, 13.0% moisture basis";
                                         if (Results.Text != null && !Results.Text.Contains(checkString))
                                         {
                                             Results.Text += AsisProteinCertText + "\r\n";
@@ -955,8 +927,7 @@ namespace BRIROTOR {
                                 {
                                     if (specifiedCheckBox.IsChecked == false && specifiedCheckBox.IsChecked != null)
                                     {
-                                        var val = "Protein " + fieldName + " % as is moisture basis";
-                                        AsisProteinCertText = val;
+                                        AsisProteinCertText = "Protein " + fieldName + " % as is moisture basis";
                                         if (Results.Text != null && !Results.Text.Contains(checkString))
                                         {
                                             Results.Text += AsisProteinCertText + "\r\n";
@@ -978,8 +949,7 @@ namespace BRIROTOR {
                                             AsisProteinCalc = Convert.ToDecimal(SpecifiedTextBox.Text);
                                             var moistureValue = answer.ToString("0.00", CultureInfo.InvariantCulture);
 
-                                            var val = "Protein " + moistureValue + " % moisture basis";
-                                            AsisProteinCertText = val;
+                                            AsisProteinCertText = "Protein " + moistureValue + " % moisture basis";
                                             if (Results.Text != null && !Results.Text.Contains(checkString))
                                             {
                                                 Results.Text += AsisProteinCertText + "\r\n";
@@ -1017,8 +987,7 @@ namespace BRIROTOR {
                                 {
                                     if (specifiedCheckBox.IsChecked == false && specifiedCheckBox.IsChecked != null)
                                     {
-                                        var val = "Protein " + fieldName + " %, dry matter basis";
-                                        AsisProteinCertText = val;
+                                        AsisProteinCertText = "Protein " + fieldName + " %, dry matter basis";
                                         if (Results.Text != null && !Results.Text.Contains(checkString))
                                         {
                                             Results.Text += AsisProteinCertText + "\r\n";
@@ -1030,8 +999,7 @@ namespace BRIROTOR {
                                 {
                                     if (specifiedCheckBox.IsChecked == false && specifiedCheckBox.IsChecked != null)
                                     {
-                                        var val = "Protein " + fieldName + " % as is dry matter basis";
-                                        AsisProteinCertText = val;
+                                        AsisProteinCertText = "Protein " + fieldName + " % as is dry matter basis";
                                         if (Results.Text != null && !Results.Text.Contains(checkString))
                                         {
                                             Results.Text += AsisProteinCertText + "\r\n";
@@ -1053,8 +1021,7 @@ namespace BRIROTOR {
                                             AsisProteinCalc = Convert.ToDecimal(SpecifiedTextBox.Text);
                                             var moistureValue = answer.ToString("0.00", CultureInfo.InvariantCulture);
 
-                                            var val = "Protein " + moistureValue + " % moisture basis";
-                                            AsisProteinCertText = val;
+                                            AsisProteinCertText = "Protein " + moistureValue + " % moisture basis";
                                             if (Results.Text != null && !Results.Text.Contains(checkString))
                                             {
                                                 Results.Text += AsisProteinCertText + "\r\n";
@@ -1085,7 +1052,7 @@ namespace BRIROTOR {
                             }
                         }
 
-                        if (textBox.Text == "STRH")
+                        if (factorLabel.Text == "STRH")
                         {
                             var checkString = "Starch";
                             asIsCheckBoxGroup.Visibility = Visibility.Visible;
@@ -1095,8 +1062,7 @@ namespace BRIROTOR {
                                 {
                                     if (specifiedCheckBox.IsChecked == false && specifiedCheckBox.IsChecked != null)
                                     {
-                                        var val = "Starch " + fieldName + " %, dry matter basis";
-                                        AsisStarchCertText = val;
+                                        AsisStarchCertText = "Starch " + fieldName + " %, dry matter basis";
                                         if (Results.Text != null && !Results.Text.Contains(checkString))
                                         {
                                             Results.Text += AsisStarchCertText + "\r\n";
@@ -1108,8 +1074,7 @@ namespace BRIROTOR {
                                 {
                                     if (specifiedCheckBox.IsChecked == false && specifiedCheckBox.IsChecked != null)
                                     {
-                                        var val = "Starch " + fieldName + " % as is dry matter basis";
-                                        AsisStarchCertText = val;
+                                        AsisStarchCertText = "Starch " + fieldName + " % as is dry matter basis";
                                         if (Results.Text != null && !Results.Text.Contains(checkString))
                                         {
                                             Results.Text += AsisStarchCertText + "\r\n";
@@ -1131,8 +1096,7 @@ namespace BRIROTOR {
                                             AsisStarchCalc = Convert.ToDecimal(SpecifiedTextBox.Text);
                                             var moistureValue = answer.ToString("0.00", CultureInfo.InvariantCulture);
 
-                                            var val = "Starch " + moistureValue + " % moisture basis";
-                                            AsisStarchCertText = val;
+                                            AsisStarchCertText = "Starch " + moistureValue + " % moisture basis";
                                             if (Results.Text != null && !Results.Text.Contains(checkString))
                                             {
                                                 Results.Text += AsisStarchCertText + "\r\n";
@@ -1167,7 +1131,7 @@ namespace BRIROTOR {
                     // The DON templates carry placeholders: "XX" is replaced by the value and "ZZ"
                     // by a not-detected sentence. After the first replacement no placeholder is
                     // left, so later runs keep the first value.
-                    if (textBox.Text == "DON")
+                    if (factorLabel.Text == "DON")
                     {
                         if (txtBoxDON.Contains("XX"))
                         {
@@ -1183,7 +1147,7 @@ namespace BRIROTOR {
                         }
                     }
 
-                    if (textBox.Text == "AFLA")
+                    if (factorLabel.Text == "AFLA")
                     {
                         // A freshly built aflatoxin remark takes priority over a loaded one and
                         // clears it. The three parts are joined with a trailing space, both for
@@ -1205,7 +1169,7 @@ namespace BRIROTOR {
                         }
                     }
 
-                    if (textBox.Text == "FUM")
+                    if (factorLabel.Text == "FUM")
                     {
                         // The fumonisin remark is appended on every run with no duplicate check,
                         // and the box shows FumonisinDisplayValue instead of the calculator value.
@@ -1213,7 +1177,7 @@ namespace BRIROTOR {
                         boxName.Text = FumonisinDisplayValue;
                     }
 
-                    if (textBox.Text == "ZEAR")
+                    if (factorLabel.Text == "ZEAR")
                     {
                         // When all four zearalenone texts exist, the checked radio buttons decide
                         // which ones are used. Otherwise the single certificate text is used. Any
@@ -1254,7 +1218,7 @@ namespace BRIROTOR {
 
                     // Factor 348 keeps its Yes/No wording in the box. A numeric result shows the
                     // odor combo's selection instead, and 0 is shown as "None".
-                    if (factor_textbox_Dictionary[ix] == 348)
+                    if (factor_textbox_Dictionary[ix] == (long)FactorValueId.Odor)
                     {
                         if (fieldName == "Yes" || fieldName == "No")
                         {
@@ -1262,9 +1226,6 @@ namespace BRIROTOR {
                         }
                         else
                         {
-                            // The value read here is never used, and it is null when no odor
-                            // item is selected.
-                            var odorComboBoxObject = odorComboBoxYesNo.SelectedItem?.ToString();
                             boxName.Text = odorComboBoxYesNoLblSelectedPublic;
                             if (fieldName == "0")
                             {
@@ -1292,12 +1253,12 @@ namespace BRIROTOR {
             AsisProteinValue = "";
             AsisStarchValue = "";
 
-            var foo = calculate.gradeData;
-            if (foo != null)
+            var gradeData = calculate.gradeData;
+            if (gradeData != null)
             {
-                foreach (var item in foo.SpecialGrade)
+                foreach (var item in gradeData.SpecialGrade)
                 {
-                    // Each special grade is appended to the current grade text. Line 1327 later
+                    // Each special grade is appended to the current grade text. The GrainGrade.Text assignment at the end of this method
                     // replaces that text whenever gradeData exists, which is the same condition
                     // that allows this loop to run.
                     GrainGrade.Text = GrainGrade.Text + " " + item.Key;
@@ -1335,9 +1296,9 @@ namespace BRIROTOR {
                 AutoRemarks.Text += BlackLightStatus() + "\r\n";
             }
 
-            if (foo != null)
+            if (gradeData != null)
             {
-                foreach (var autoRemarks in foo.Remarks)
+                foreach (var autoRemarks in gradeData.Remarks)
                 {
                     if (!string.IsNullOrWhiteSpace(autoRemarks.Key))
                     {
@@ -1355,7 +1316,7 @@ namespace BRIROTOR {
                         {
                         }
                         else if (autoRemarks.Key == "Sample Grade due to insect-damaged kernels" &&
-                                 foo.isGraded == false)
+                                 gradeData.isGraded == false)
                         {
                         }
                         else
@@ -1371,7 +1332,7 @@ namespace BRIROTOR {
                     }
                 }
 
-                foreach (var results in foo.CertificateText)
+                foreach (var results in gradeData.CertificateText)
                 {
                     if (!string.IsNullOrWhiteSpace(results))
                     {
@@ -1502,7 +1463,7 @@ namespace BRIROTOR {
 
                 // This replaces the grade text with the calculator's official grade text,
                 // overwriting the special grades appended earlier.
-                GrainGrade.Text = foo.OfficalGradeText;
+                GrainGrade.Text = gradeData.OfficalGradeText;
             }
         }
     }

@@ -148,8 +148,7 @@ namespace BRIROTOR
                     // After the grade list is rebuilt for the subclass code, "None" is forced as
                     // the displayed grade. This overrides any grade restored from the current
                     // inspection.
-                    string thisone = "None";
-                    UnofficialGradeComboBox.Text = thisone;
+                    UnofficialGradeComboBox.Text = "None";
                 }
 
                 // create __ OR BETTER window
@@ -573,11 +572,10 @@ namespace BRIROTOR
             // "UnitLbl12" gives 12. It then finds the matching TextBox12 and Label12.
             string pattern = @"(\d+)$";
             System.Text.RegularExpressions.Match result = System.Text.RegularExpressions.Regex.Match(unitTextBox.Name, pattern);
-            long countyInt = Convert.ToInt64(result.Value);
+            long slot = Convert.ToInt64(result.Value);
 
-            TextBox factorTextBoxTB = (TextBox)FactorsPanel.FindName("TextBox" + countyInt);
-            TextBlock factorTextBlck = (TextBlock)FactorsPanel.FindName("Label" + countyInt);
-            TextBlock unitTextBlck = (TextBlock)FactorsPanel.FindName("UnitLbl" + countyInt);
+            TextBlock factorTextBlck = (TextBlock)FactorsPanel.FindName("Label" + slot);
+            TextBlock unitTextBlck = (TextBlock)FactorsPanel.FindName("UnitLbl" + slot);
 
             // The factor is found by the abbreviation shown in the label, together with the grain
             // code box. Both come from the current display, not from factor_textbox_Dictionary.

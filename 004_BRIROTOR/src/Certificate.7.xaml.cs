@@ -24,13 +24,13 @@ namespace BRIROTOR
                     // it leaves the last total in place.
                     if (!String.IsNullOrWhiteSpace(unDEF.Text))
                     {
-                        decimal scabTotal = 0;
+                        decimal defectTotal = 0;
                         decimal unDefDec = 0;
 
                         // Unreadable text throws, so the catch below reports it instead of
                         // counting it as zero.
                         unDefDec = decimal.Parse(unDEF.Text);
-                        scabTotal = unDefDec;
+                        defectTotal = unDefDec;
 
                         // The third value is added only when the second box is filled. For
                         // example, 1.2, 0.3 and 0.5 give 2.0, but 1.2, blank and 0.5 give 1.2.
@@ -38,16 +38,16 @@ namespace BRIROTOR
                         {
                             decimal scabDecimal = 0;
                             scabDecimal = decimal.Parse(scab.Text);
-                            scabTotal = unDefDec + scabDecimal;
+                            defectTotal = unDefDec + scabDecimal;
 
                             if (!String.IsNullOrWhiteSpace(braz.Text))
                             {
                                 decimal brazDecimal = 0;
                                 brazDecimal = decimal.Parse(braz.Text);
-                                scabTotal = unDefDec + scabDecimal + brazDecimal;
+                                defectTotal = unDefDec + scabDecimal + brazDecimal;
                             }
                         }
-                        DEF_total.Text = scabTotal.ToString();
+                        DEF_total.Text = defectTotal.ToString();
                     }
                 }
             }

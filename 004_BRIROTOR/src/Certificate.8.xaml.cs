@@ -119,9 +119,7 @@ namespace BRIROTOR
                 if (txtbox.Text.Length == 1 && txtbox.Text.Contains(".") && txtbox.Text != "")
                 {
                     // A lone "." becomes "0", so the later decimal conversions do not throw on it.
-                    decimal valueTxt = 0;
-                    // decimal 0 formats as "0".
-                    txtbox.Text = valueTxt.ToString();
+                    txtbox.Text = "0";
                 }
                 //Exemption checkbox was checked let them pass validation and save exactly what was typed.
                 if (exemptionChckBox.IsChecked == true)
@@ -268,7 +266,7 @@ namespace BRIROTOR
                 if (found != null)
                 {
                     // The flag decides only whether the stones popup opens for the stones factor.
-                    bool hasAflatoxinMsg = false;
+                    bool showStonesPopup = false;
                     long accAbbreviationId = found.ACCAbbreviationId;
                     // These abbreviation ids turn on the stones popup. Any other grain code
                     // records stones without the popup.
@@ -277,12 +275,12 @@ namespace BRIROTOR
                         accAbbreviationId == 88 || accAbbreviationId == 89 || accAbbreviationId == 90 || accAbbreviationId == 91)
                     {
                         // The flag is only read by the stones check just below.
-                        hasAflatoxinMsg = true;
+                        showStonesPopup = true;
                     }
                     //Stones
                     if (txtbk24.Text == "STON" && !string.IsNullOrWhiteSpace(txtbox.Text))
                     {
-                        if (hasAflatoxinMsg)
+                        if (showStonesPopup)
                         {
                             // A new window is made on each focus loss and wrapped around the same
                             // page panel, RadStonesPopup.
@@ -381,10 +379,10 @@ namespace BRIROTOR
 
                     // The value text is inserted exactly as typed, so "5.50" stays "5.50" in the
                     // statement.
-                    var newWEAR1 = zearTemplate1.Replace("XX", txtbox.Text).Replace("UU", txtblk2.Text);
-                    var newWEAR2 = zearTemplate2.Replace("XX", txtbox.Text).Replace("UU", txtblk2.Text);
-                    var newWEAR3 = zearTemplate3.Replace("XX", txtbox.Text).Replace("UU", txtblk2.Text);
-                    var newWEAR4 = zearTemplate4.Replace("XX", txtbox.Text).Replace("UU", txtblk2.Text);
+                    var newZEAR1 = zearTemplate1.Replace("XX", txtbox.Text).Replace("UU", txtblk2.Text);
+                    var newZEAR2 = zearTemplate2.Replace("XX", txtbox.Text).Replace("UU", txtblk2.Text);
+                    var newZEAR3 = zearTemplate3.Replace("XX", txtbox.Text).Replace("UU", txtblk2.Text);
+                    var newZEAR4 = zearTemplate4.Replace("XX", txtbox.Text).Replace("UU", txtblk2.Text);
 
                     // These templates have no UU, so the unit Replace on them does nothing.
                     var newZEARValue1 = txtBoxZEARValue1.Replace("XX", txtbox.Text).Replace("UU", txtblk2.Text);
@@ -394,15 +392,15 @@ namespace BRIROTOR
 
                     // The same wording is shown in the popup and saved in the txtBoxZEAR fields
                     // for its close handler.
-                    txtBlockZear1.Text = newWEAR1;
-                    txtBlockZear2.Text = newWEAR2;
-                    txtBlockZear3.Text = newWEAR3;
-                    txtBlockZear4.Text = newWEAR4;
+                    txtBlockZear1.Text = newZEAR1;
+                    txtBlockZear2.Text = newZEAR2;
+                    txtBlockZear3.Text = newZEAR3;
+                    txtBlockZear4.Text = newZEAR4;
 
-                    txtBoxZEAR1 = newWEAR1;
-                    txtBoxZEAR2 = newWEAR2;
-                    txtBoxZEAR3 = newWEAR3;
-                    txtBoxZEAR4 = newWEAR4;
+                    txtBoxZEAR1 = newZEAR1;
+                    txtBoxZEAR2 = newZEAR2;
+                    txtBoxZEAR3 = newZEAR3;
+                    txtBoxZEAR4 = newZEAR4;
 
                     IDWValueZEAR1 = (newZEARValue1);
                     IDWValueZEAR2 = (newZEARValue2);
@@ -471,15 +469,15 @@ namespace BRIROTOR
 
                         // Remarks for the chosen kit come first in the grid, followed by every
                         // remark whose TestMethod is "Optional".
-                        List<AflatoxinRemarks> daqSelected = App.myGlobals.aflatoxinRemarksList.Where(x => x.TestKit == aflatoxinKit).ToList();
+                        List<AflatoxinRemarks> kitRemarks = App.myGlobals.aflatoxinRemarksList.Where(x => x.TestKit == aflatoxinKit).ToList();
                         //The optional remarks are always shown together with the remarks of the selected kit
-                        List<AflatoxinRemarks> qualitativeExclusionIfQuant = App.myGlobals.aflatoxinRemarksList.Where(x => x.TestMethod == "Optional").ToList();
+                        List<AflatoxinRemarks> optionalRemarks = App.myGlobals.aflatoxinRemarksList.Where(x => x.TestMethod == "Optional").ToList();
                         // A remark whose kit matches and whose method is "Optional" is listed
                         // twice.
-                        daqSelected.AddRange(qualitativeExclusionIfQuant.ToList()); //Concat all together
+                        kitRemarks.AddRange(optionalRemarks.ToList()); //Concat all together
                         // The list is a new one on each pass, so the grid shows only this pass's
                         // remarks.
-                        AflatoxinGrid.ItemsSource = daqSelected;
+                        AflatoxinGrid.ItemsSource = kitRemarks;
 
                         aflaPopup = new RadWindow();
 
@@ -536,10 +534,10 @@ namespace BRIROTOR
 
                         // Same grid content as the first pass: remarks for the kit, then all
                         // optional remarks.
-                        List<AflatoxinRemarks> daqSelected = App.myGlobals.aflatoxinRemarksList.Where(x => x.TestKit == aflatoxinKit).ToList();
-                        List<AflatoxinRemarks> qualitativeExclusionIfQuant = App.myGlobals.aflatoxinRemarksList.Where(x => x.TestMethod == "Optional").ToList();
-                        daqSelected.AddRange(qualitativeExclusionIfQuant.ToList()); //Concat all together
-                        AflatoxinGrid.ItemsSource = daqSelected;
+                        List<AflatoxinRemarks> kitRemarks = App.myGlobals.aflatoxinRemarksList.Where(x => x.TestKit == aflatoxinKit).ToList();
+                        List<AflatoxinRemarks> optionalRemarks = App.myGlobals.aflatoxinRemarksList.Where(x => x.TestMethod == "Optional").ToList();
+                        kitRemarks.AddRange(optionalRemarks.ToList()); //Concat all together
+                        AflatoxinGrid.ItemsSource = kitRemarks;
 
                         aflaPopup = new RadWindow();
 
@@ -901,8 +899,7 @@ namespace BRIROTOR
                     }
                     // The yes/no odor choice is copied to a public field so other code can read
                     // it.
-                    var odorComboBoxYesNoLblSelectedPriv = odorComboBoxYesNo.Text;
-                    odorComboBoxYesNoLblSelectedPublic = odorComboBoxYesNoLblSelectedPriv;
+                    odorComboBoxYesNoLblSelectedPublic = odorComboBoxYesNo.Text;
                 }
 
                 // Gets a "y" for each filled-in factor that is required. Its count tells how many
@@ -933,7 +930,7 @@ namespace BRIROTOR
                             // This lookup is case-sensitive, unlike the one near the top of the
                             // method.
                             ACCAbbreviation acc = App.myGlobals.accAbbreviationList.Where(x => x.Abbreviation == grainCode.Text).FirstOrDefault();
-                            ((GridViewDataControl)UnitsGrid).KeyboardCommandProvider = new CustomKeyboardProvider(UnitsGrid);
+                            UnitsGrid.KeyboardCommandProvider = new CustomKeyboardProvider(UnitsGrid);
                             // A KeyDown handler is added every time the units window opens, so one
                             // key press can trigger it more than once.
                             this.UnitsGrid.KeyDown += new KeyEventHandler(radGridView_KeyDown);
@@ -945,7 +942,7 @@ namespace BRIROTOR
                             // its " !" marker.
                             List<CommodityAnalyticalFactor> cafSelected = App.myGlobals.cafList.Where(x => x.FactorId == (long)EnumUtils.GetValueFromDescription<FactorValueId>(txtbk1.Tag.ToString())).ToList();
 
-                            ((GridViewDataControl)UnitsGrid).ItemsSource = cafSelected;
+                            UnitsGrid.ItemsSource = cafSelected;
 
                             // Fixed 350 by 150 units window.
                             unitsPopup = new RadWindow();

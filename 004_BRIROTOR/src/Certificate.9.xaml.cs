@@ -130,23 +130,23 @@ namespace BRIROTOR
                         if (ar.IDWFormat.Contains("ZZ"))
                         {
                           CalculateGrade();
-                         // FactorId 10 is the factor whose display value replaces the marker. When
+                         // The aflatoxin factor is the one whose display value replaces the marker. When
                          // it is absent, the text from the assignment above is kept unchanged.
-                         InspectionFactorData grade = calculate.FactorDataList.Where(x => x.FactorId == 10).FirstOrDefault();
+                         InspectionFactorData aflatoxinData = calculate.FactorDataList.Where(x => x.FactorId == (long)FactorValueId.Aflatoxin).FirstOrDefault();
 
-                         if (grade != null)
+                         if (aflatoxinData != null)
                          {
-                             IDWValueAFLA = ar.IDWFormat.Replace("ZZ",grade.DisplayValue);
+                             IDWValueAFLA = ar.IDWFormat.Replace("ZZ",aflatoxinData.DisplayValue);
                          }
                         }
                         else if (ar.IDWFormat.Contains("XX"))
                         {
                             CalculateGrade();
-                            InspectionFactorData grade = calculate.FactorDataList.Where(x => x.FactorId == 10).FirstOrDefault();
+                            InspectionFactorData aflatoxinData = calculate.FactorDataList.Where(x => x.FactorId == (long)FactorValueId.Aflatoxin).FirstOrDefault();
 
-                            if (grade != null)
+                            if (aflatoxinData != null)
                             {
-                                IDWValueAFLA = ar.IDWFormat.Replace("XX", grade.DisplayValue);
+                                IDWValueAFLA = ar.IDWFormat.Replace("XX", aflatoxinData.DisplayValue);
                             }
                         }
                         else
@@ -159,11 +159,11 @@ namespace BRIROTOR
                         if (ar.TestMethod == "Quantitative" && ar.FormatString.Contains("XX"))
                         {
                           CalculateGrade();
-                            InspectionFactorData grade = calculate.FactorDataList.Where(x => x.FactorId == 10).FirstOrDefault();
+                            InspectionFactorData aflatoxinData = calculate.FactorDataList.Where(x => x.FactorId == (long)FactorValueId.Aflatoxin).FirstOrDefault();
                            
-                            if(grade!=null)
+                            if(aflatoxinData!=null)
                             {
-                                remark = ar.FormatString.Replace("XX", grade.DisplayValue);
+                                remark = ar.FormatString.Replace("XX", aflatoxinData.DisplayValue);
                             }
 
                            // The IsNullOrWhiteSpace check matters because Contains of an empty
@@ -192,7 +192,7 @@ namespace BRIROTOR
                             isomerPopup.Header = "Individual Aflatoxin Isomers";
                             RadIsomerPopup.Visibility = Visibility.Visible;
                             isomerPopup.Content = RadIsomerPopup;
-                            isomerPopup.Owner = (ContentControl)App.myGlobals.BRIROTORMainWindow;
+                            isomerPopup.Owner = App.myGlobals.BRIROTORMainWindow;
                             isomerPopup.WindowStartupLocation = WindowStartupLocation.CenterOwner;
                             isomerPopup.Closed += isomerPopup_Closed;
                             // ShowDialog blocks until the popup closes, so the combo box selection
@@ -234,10 +234,10 @@ namespace BRIROTOR
                         else if (ar.TestMethod == "HPLC" && ar.FormatString.Contains("XX"))
                         {
                             CalculateGrade();
-                            InspectionFactorData grade = calculate.FactorDataList.Where(x => x.FactorId == 10).FirstOrDefault();
-                            if (grade != null)
+                            InspectionFactorData aflatoxinData = calculate.FactorDataList.Where(x => x.FactorId == (long)FactorValueId.Aflatoxin).FirstOrDefault();
+                            if (aflatoxinData != null)
                             {
-                                remark = ar.FormatString.Replace("XX", grade.DisplayValue);
+                                remark = ar.FormatString.Replace("XX", aflatoxinData.DisplayValue);
                             }
 
                             if (AutoRemarks.Text.Contains(lastAflatoxinRemark) && !string.IsNullOrWhiteSpace(lastAflatoxinRemark))
@@ -273,7 +273,7 @@ namespace BRIROTOR
                         // 1000 for the WW value, so 2500 gives 2.5.
                         decimal PPM;
                         decimal.TryParse(txtbox.Text.ToString(), out PPM);
-                        var ppm = (decimal)PPM / 1000;
+                        var ppm = PPM / 1000;
                         string ppmconvert = Convert.ToString(ppm);
                         remark = remark.Replace("WW", ppmconvert);
 
@@ -301,7 +301,7 @@ namespace BRIROTOR
                         mgkggPopup.Header = "Conversion ppm=mg/kg (or) ppb=µg/kg";
                         mgkggPopup.Content = RadMgKgGPopup;
                         RadMgKgGPopup.Visibility = Visibility.Visible;
-                        mgkggPopup.Owner = (ContentControl)App.myGlobals.BRIROTORMainWindow;
+                        mgkggPopup.Owner = App.myGlobals.BRIROTORMainWindow;
                         mgkggPopup.WindowStartupLocation = WindowStartupLocation.CenterOwner;
                         mgkggPopup.Closed += mgkggPopup_Closed;
                         mgkggPopup.ShowDialog();
@@ -317,7 +317,7 @@ namespace BRIROTOR
                             // gives 0.02 mg/kg.
                             decimal MGKG;
                             decimal.TryParse(txtbox.Text.ToString(), out MGKG);
-                            var mgkg = (decimal)MGKG / 1000;
+                            var mgkg = MGKG / 1000;
                             string mgkgconvert = Convert.ToString(mgkg);
                             remark = remark.Replace("TT", mgkgconvert + " mg/kg");
                         }
