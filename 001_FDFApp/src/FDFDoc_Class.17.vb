@@ -11,7 +11,7 @@ Partial Public Class FDFDoc_Class
     Implements IDisposable
 
     '-----------------------------------------------------
-    ' XMLExportString
+    ' XFDFExportString
     '-----------------------------------------------------
     Private Function XFDFExportString() As String
 
@@ -37,7 +37,7 @@ Partial Public Class FDFDoc_Class
     End Function
 
     '-----------------------------------------------------
-    ' XMLExportBuffer
+    ' XFDFExportBuffer
     '-----------------------------------------------------
     Private Function XFDFExportBuffer() As Char()
 
@@ -55,9 +55,7 @@ Partial Public Class FDFDoc_Class
     '-----------------------------------------------------
     Private Function PDFExportString() As String
 
-        Dim by As Byte()
-        by = PDFData
-        Return (ByteArray2String(by))
+        Return ByteArray2String(PDFData)
 
     End Function
 
@@ -66,9 +64,7 @@ Partial Public Class FDFDoc_Class
     '-----------------------------------------------------
     Private Function PDFExportBuffer(Optional ByVal AppendSaves As Boolean = True) As Char()
 
-        Dim by As Byte()
-        by = PDFData
-        Return (ByteArray2CharArray(by))
+        Return ByteArray2CharArray(PDFData)
 
     End Function
     Private Function getEncodedString(ByVal str As String) As String
@@ -92,9 +88,7 @@ Partial Public Class FDFDoc_Class
     '-----------------------------------------------------
     Private Function PDFExportStream() As Stream
 
-        Dim bytes As Byte()
-        bytes = PDFData
-        Return (ByteArray2Stream(bytes))
+        Return ByteArray2Stream(PDFData)
 
     End Function
 
@@ -104,9 +98,7 @@ Partial Public Class FDFDoc_Class
     '-----------------------------------------------------
     Private Function PDFExportByte() As Byte()
 
-        Dim Bytes As Byte()
-        Bytes = PDFData
-        Return (Bytes)
+        Return PDFData
 
     End Function
 
@@ -284,7 +276,7 @@ Partial Public Class FDFDoc_Class
     End Function
 
     '-----------------------------------------------------
-    ' String2ByteArray
+    ' StringCharToByteArray
     '-----------------------------------------------------
     Private Function StringCharToByteArray(ByVal str As String) As Byte()
 
@@ -302,11 +294,9 @@ Partial Public Class FDFDoc_Class
     ' StringToByteArray
     '-----------------------------------------------------
     Private Function StringToByteArray(ByVal str As String) As Byte()
-        Dim sMsg As String
-        sMsg = str
         ' Expects decimal byte values separated by single spaces. "72 105" gives {72, 105}. A
         ' double space yields an empty token and Convert.ToByte throws.
-        Dim cArray() As String = sMsg.Split(" ") ' <- space-delimited
+        Dim cArray() As String = str.Split(" ") ' <- space-delimited
         Dim bArray(cArray.Length - 1) As Byte
         For i As Integer = 0 To cArray.Length - 1
             bArray(i) = Convert.ToByte(cArray(i))

@@ -58,31 +58,31 @@ Partial Public Class FDFDoc_Class
             If FDFData IsNot Nothing Then
                 ' PDF and XPDF data always goes out as the PDF buffer, whatever eFDFType asks for.
                 If Determine_Type(FDFData) = FDFType.PDF Then
-                    str = New String(CType(Me.PDFExportBuffer(True), Char()))
+                    str = New String(Me.PDFExportBuffer(True))
                 ElseIf Determine_Type(FDFData) = FDFType.XPDF Then
-                    str = New String(CType(Me.PDFExportBuffer(True), Char()))
+                    str = New String(Me.PDFExportBuffer(True))
                 Else
                     Select Case eFDFType
                         Case FDFType.FDF
-                            str = New String(CType(Me.FDFExportBuffer(AppendSaves), Char()))
+                            str = New String(Me.FDFExportBuffer(AppendSaves))
                         Case FDFType.XFDF
-                            str = New String(CType(Me.XFDFExportBuffer(), Char()))
+                            str = New String(Me.XFDFExportBuffer())
                         Case FDFType.XML
-                            str = New String(CType(Me.XMLExportBuffer(), Char()))
+                            str = New String(Me.XMLExportBuffer())
                         Case FDFType.XDP
-                            str = New String(CType(Me.XDPExportBuffer(), Char()))
+                            str = New String(Me.XDPExportBuffer())
                     End Select
                 End If
             Else
                 Select Case eFDFType
                     Case FDFType.FDF
-                        str = New String(CType(Me.FDFExportBuffer(AppendSaves), Char()))
+                        str = New String(Me.FDFExportBuffer(AppendSaves))
                     Case FDFType.XFDF
-                        str = New String(CType(Me.XFDFExportBuffer(), Char()))
+                        str = New String(Me.XFDFExportBuffer())
                     Case FDFType.XML
-                        str = New String(CType(Me.XMLExportBuffer(), Char()))
+                        str = New String(Me.XMLExportBuffer())
                     Case FDFType.XDP
-                        str = New String(CType(Me.XDPExportBuffer(), Char()))
+                        str = New String(Me.XDPExportBuffer())
                 End Select
             End If
             FDFSavetoArray = CType(str & "", Char())
@@ -113,8 +113,7 @@ Partial Public Class FDFDoc_Class
     End Function
 
     Private Function ByteArrayToStr(ByVal dBytes() As Byte) As String
-        Dim str As String = _defaultEncoding.GetString(dBytes)
-        Return str
+        Return _defaultEncoding.GetString(dBytes)
     End Function
 
     '
@@ -272,11 +271,7 @@ Partial Public Class FDFDoc_Class
     Private Function ExportBuffer(ByVal str As String) As Char()
         ' Returns FDF data in a string array
 
-        Dim Buffer() As Char
-
-        Buffer = str.ToCharArray
-
-        Return Buffer
+        Return str.ToCharArray
 
     End Function
 
@@ -447,8 +442,8 @@ Partial Public Class FDFDoc_Class
             _FDF(_CurFDFDoc).FormName = SubFormNames(SubFormNames.Length - 1)
             _FDF(_CurFDFDoc).DocType = FDFDocType.XDPForm
             _FDF(_CurFDFDoc).FormLevel = String.Join("/", SubFormNames)
-            _FDF(_CurFDFDoc).FormLevel = _FDF(_CurFDFDoc).FormLevel.TrimStart(CType("/", Char))
-            _FDF(_CurFDFDoc).FormLevel = _FDF(_CurFDFDoc).FormLevel.TrimEnd(CType("/", Char))
+            _FDF(_CurFDFDoc).FormLevel = _FDF(_CurFDFDoc).FormLevel.TrimStart("/"c)
+            _FDF(_CurFDFDoc).FormLevel = _FDF(_CurFDFDoc).FormLevel.TrimEnd("/"c)
             _FDF(_CurFDFDoc).FormLevel = _FDF(_CurFDFDoc).FormLevel.Replace("//", "/")
             ReDim _FDF(_CurFDFDoc).struc_FDFFields(0)
             ReDim _FDF(_CurFDFDoc).struc_FDFActions(0)

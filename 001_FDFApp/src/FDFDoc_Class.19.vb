@@ -288,7 +288,7 @@ Partial Public Class FDFDoc_Class
             FDFDoc = 0
             FDFFld = 0
 
-            Dim s_UserForm As String
+            Dim parentFormPath As String
 
             If _FDF.Length > 0 Then
                 For FDFDoc = 0 To _FDF.Length - 1
@@ -308,18 +308,18 @@ Partial Public Class FDFDoc_Class
                                     ' When parent names are given, a form without a FormLevel
                                     ' never matches, and the call falls back to the last document.
                                     If Not String_IsNullOrEmpty(_FDF(FDFDoc).FormLevel) Then
-                                        s_UserForm = String.Join("/", ParentFormNames).ToLower()
+                                        parentFormPath = String.Join("/", ParentFormNames).ToLower()
                                         ' Collapses a single empty entry: {"Root", "", "Sub"}
                                         ' joins to "root//sub" and becomes "root/sub". Two empty
                                         ' entries in a row give "///", which only shrinks to "//".
-                                        s_UserForm = s_UserForm.Replace("//", "/")
-                                        s_UserForm = s_UserForm.TrimStart("/"c)
-                                        s_UserForm = s_UserForm.TrimEnd("/"c)
+                                        parentFormPath = parentFormPath.Replace("//", "/")
+                                        parentFormPath = parentFormPath.TrimStart("/"c)
+                                        parentFormPath = parentFormPath.TrimEnd("/"c)
 
                                         ' With parents {"Root", "Sub"} and FormName "Page", the
                                         ' form matches only if its FormLevel is "root/sub/page",
                                         ' in any case.
-                                        If _FDF(FDFDoc).FormLevel.ToLower() = s_UserForm.ToLower() & "/" & FormName.ToLower Then
+                                        If _FDF(FDFDoc).FormLevel.ToLower() = parentFormPath.ToLower() & "/" & FormName.ToLower Then
                                             'Reset form
                                             _CurFDFDoc = FDFDoc
                                             Exit For

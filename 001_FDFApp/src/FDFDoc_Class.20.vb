@@ -463,7 +463,7 @@ Partial Public Class FDFDoc_Class
                 AspxPage.Response.ContentType = "application/pdf"
                 ' The extension check ignores case: "report" becomes "report.pdf" while
                 ' "Report.PDF" stays as is.
-                If Not FileName.ToString.ToLower.EndsWith(".pdf") Then FileName = FileName & ".pdf"
+                If Not FileName.ToLower.EndsWith(".pdf") Then FileName = FileName & ".pdf"
                 ' Only a name passed as exactly ".pdf" gets here, since an empty name already left
                 ' above.
                 If FileName = ".pdf" Then FileName = "DownloadFile.pdf"
@@ -496,22 +496,22 @@ Partial Public Class FDFDoc_Class
 
                     Case FDFType.FDF
                         AspxPage.Response.ContentType = appFDF.MimeFDF
-                        If Not FileName.ToString.ToLower.EndsWith(".fdf") Then FileName = FileName & ".fdf"
+                        If Not FileName.ToLower.EndsWith(".fdf") Then FileName = FileName & ".fdf"
                     Case FDFType.PDF
                         AspxPage.Response.ContentType = appFDF.MimePDF
-                        If Not FileName.ToString.ToLower.EndsWith(".pdf") Then FileName = FileName & ".pdf"
+                        If Not FileName.ToLower.EndsWith(".pdf") Then FileName = FileName & ".pdf"
                     Case FDFType.XPDF
                         AspxPage.Response.ContentType = appFDF.MimePDF
-                        If Not FileName.ToString.ToLower.EndsWith(".pdf") Then FileName = FileName & ".pdf"
+                        If Not FileName.ToLower.EndsWith(".pdf") Then FileName = FileName & ".pdf"
                     Case FDFType.XDP
                         AspxPage.Response.ContentType = appFDF.MimeXDP
-                        If Not FileName.ToString.ToLower.EndsWith(".xdp") Then FileName = FileName & ".xdp"
+                        If Not FileName.ToLower.EndsWith(".xdp") Then FileName = FileName & ".xdp"
                     Case FDFType.XFDF
                         AspxPage.Response.ContentType = appFDF.MimeXFDF
-                        If Not FileName.ToString.ToLower.EndsWith(".xfdf") Then FileName = FileName & ".xfdf"
+                        If Not FileName.ToLower.EndsWith(".xfdf") Then FileName = FileName & ".xfdf"
                     Case FDFType.XML
                         AspxPage.Response.ContentType = appFDF.MimeXML
-                        If Not FileName.ToString.ToLower.EndsWith(".xml") Then FileName = FileName & ".xml"
+                        If Not FileName.ToLower.EndsWith(".xml") Then FileName = FileName & ".xml"
                 End Select
 
                 AspxPage.Response.AppendHeader("Content-Disposition", "attachment; filename=""" & FileName & """")

@@ -44,15 +44,15 @@ Partial Public Class FDFDoc_Class
 
                 ' The extension match ignores case. ".xfdf" cannot match the ".fdf" test, because
                 ' the character before "fdf" is "x" rather than a dot.
-                If FileName.ToString.ToLower.EndsWith(".fdf") = True Then
+                If FileName.ToLower.EndsWith(".fdf") = True Then
                     AspxPage.Response.ContentType = appfdf.MimeFDF
-                ElseIf FileName.ToString.ToLower.EndsWith(".pdf") = True Then
+                ElseIf FileName.ToLower.EndsWith(".pdf") = True Then
                     AspxPage.Response.ContentType = appfdf.MimePDF
-                ElseIf FileName.ToString.ToLower.EndsWith(".xdp") = True Then
+                ElseIf FileName.ToLower.EndsWith(".xdp") = True Then
                     AspxPage.Response.ContentType = appfdf.MimeXDP
-                ElseIf FileName.ToString.ToLower.EndsWith(".xfdf") = True Then
+                ElseIf FileName.ToLower.EndsWith(".xfdf") = True Then
                     AspxPage.Response.ContentType = appfdf.MimeXFDF
-                ElseIf FileName.ToString.ToLower.EndsWith(".xml") = True Then
+                ElseIf FileName.ToLower.EndsWith(".xml") = True Then
                     AspxPage.Response.ContentType = appfdf.MimeXML
                 Else
                     ' Any other extension is sent as generic binary data.
@@ -529,9 +529,8 @@ Partial Public Class FDFDoc_Class
     ''' Writes each form as a flat sibling element. Nesting comes only from WriteXDPSubforms.
     ''' </summary>
     Private Function WriteXMLFormFields() As String
-        ' nWriteSubDepth is an index into _FDF and the source of default names, not a nesting
-        ' depth.
-        Dim nWriteSubDepth = 0
+        ' formIndex is an index into _FDF and the source of default names.
+        Dim formIndex = 0
         Dim nWriteSubCurrentDepth = 0
 
         Dim strXML As String = ""
@@ -552,13 +551,13 @@ Partial Public Class FDFDoc_Class
                     ' An entry whose FormLevel equals the previous one, compared case-sensitively,
                     ' is skipped, and the index is not advanced for it.
                     If strFormLevelPrevious = "" Or Not strFormLevelPrevious = fdf.FormLevel Or fdf.FormLevel = Nothing Then
-                        If Not fdf.struc_FDFFields Is Nothing And _FDF(nWriteSubDepth).WrittenXDP = False Then
+                        If Not fdf.struc_FDFFields Is Nothing And _FDF(formIndex).WrittenXDP = False Then
 
-                            _FDF(nWriteSubDepth).WrittenXDP = True
+                            _FDF(formIndex).WrittenXDP = True
 
                             If String_IsNullOrEmpty(fdf.FormName & "") = True Then
                                 ' Default names are 1-based, so index 0 becomes "form1".
-                                fdf.FormName = "form" & (nWriteSubDepth + 1)
+                                fdf.FormName = "form" & (formIndex + 1)
                             End If
 
                             If String_IsNullOrEmpty(fdf.FormLevel & "") = True Then
@@ -621,7 +620,7 @@ Partial Public Class FDFDoc_Class
                                 ' output is discarded.
                                 Throw New Exception(ex.Message, ex)
                             Finally
-                                _FDF(nWriteSubDepth).WrittenXDP = True
+                                _FDF(formIndex).WrittenXDP = True
                                 If fdf.FormLevel.ToLower <> strFormLevelPrevious.ToLower Then
                                     If fdf.FormName <> "root" Then
                                         strXML &= "</" & fdf.FormName & ">"
@@ -636,7 +635,7 @@ Partial Public Class FDFDoc_Class
 
                         End If
 
-                        nWriteSubDepth += 1
+                        formIndex += 1
 
                     End If
                 Next

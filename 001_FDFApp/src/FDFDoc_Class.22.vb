@@ -246,8 +246,8 @@ Partial Public Class FDFDoc_Class
 
         Dim fdfsubform As FDFDoc_Class.FDFDocument
         Dim fdffld As FDFDoc_Class.FDFField
-        Dim parts() As String
-        Dim parts1() As String
+        Dim formLevelParts() As String
+        Dim subformLevelParts() As String
 
 
         Try
@@ -320,9 +320,9 @@ Partial Public Class FDFDoc_Class
                         'but, we need to make sure that if we haven't written the parent-parent of the form we're going to write
                         'that we go ahead and write those out as well. 
                         'store the current form level in a local array
-                        parts1 = fdfsubform.FormLevel.Split("/")
+                        subformLevelParts = fdfsubform.FormLevel.Split("/")
                         'store the function request form level in a local array
-                        parts = formLevel.Split("/")
+                        formLevelParts = formLevel.Split("/")
                         'find how far the fdfSubForm equals the formLevel
 
                         pos = -1
@@ -331,8 +331,8 @@ Partial Public Class FDFDoc_Class
                             ' or -1 if none. An index past either array's end leaves the loop
                             ' through the empty Catch. Example: formLevel "a/b" and level "a/b/c"
                             ' match at 0 and 1, so pos = 1.
-                            For j = 0 To parts.Length
-                                If parts1(j) = parts(j) Then
+                            For j = 0 To formLevelParts.Length
+                                If subformLevelParts(j) = formLevelParts(j) Then
                                     pos = pos + 1
                                 Else
                                     Exit For
@@ -344,7 +344,7 @@ Partial Public Class FDFDoc_Class
                         ' formLevel must be a full prefix of this subform's path, and the path
                         ' must be longer. "a/b/c" and "a/b/c/d" both qualify under "a/b". Segments
                         ' are compared with their case.
-                        If pos = parts.Length - 1 And parts1.Length > parts.Length And Not fdfsubform.WrittenXDP Then
+                        If pos = formLevelParts.Length - 1 And subformLevelParts.Length > formLevelParts.Length And Not fdfsubform.WrittenXDP Then
                             If Not fdfsubform.struc_FDFFields Is Nothing Then
                                 ' count only feeds default names. After two written entries the
                                 ' next nameless one becomes "subform3".

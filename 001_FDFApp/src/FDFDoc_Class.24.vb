@@ -46,7 +46,7 @@ Partial Public Class FDFDoc_Class
         Else
             Reader = New PdfReader(PDFForm, DefaultEncoding.GetBytes(ownerPassword))
         End If
-        Dim outputSteam As New IO.MemoryStream
+        Dim outputStream As New IO.MemoryStream
         Dim stamper As PdfStamper
 
 
@@ -66,7 +66,7 @@ Partial Public Class FDFDoc_Class
 
             If XDPElm Is Nothing Then Return Nothing
 
-            stamper = New PdfStamper(Reader, outputSteam)
+            stamper = New PdfStamper(Reader, outputStream)
             ' Encryption must be set on the stamper before Close, because Close is when the output
             ' is written.
             stamper.SetEncryption(EncryptionStrength, OpenPassword, ModificationPassword, Permissions)
@@ -91,8 +91,8 @@ Partial Public Class FDFDoc_Class
             ' overloads hand this same stream back.
             stamper.Writer().CloseStream = False : stamper.Close()
 
-            If (Not outputSteam Is Nothing) Then
-                Dim pdfBytes As Byte() = GetUsedBytesOnly(outputSteam)
+            If (Not outputStream Is Nothing) Then
+                Dim pdfBytes As Byte() = GetUsedBytesOnly(outputStream)
                 Me.PDFData = pdfBytes
                 Return pdfBytes
             Else
@@ -128,7 +128,7 @@ Partial Public Class FDFDoc_Class
         End If
 
 
-        Dim outputSteam As New IO.MemoryStream
+        Dim outputStream As New IO.MemoryStream
         Dim stamper As PdfStamper
 
         Try
@@ -145,7 +145,7 @@ Partial Public Class FDFDoc_Class
             If XDPElm Is Nothing Then Return Nothing
 
 
-            stamper = New PdfStamper(Reader, outputSteam)
+            stamper = New PdfStamper(Reader, outputStream)
 
             If (stamper.AcroFields.Fields.Count() <> 0) Then : Dim acroFields = stamper.AcroFields
                 acroFields.MergeXfaData(XDPElm)
@@ -158,8 +158,8 @@ Partial Public Class FDFDoc_Class
             stamper.FormFlattening = Flatten
 
             stamper.Writer().CloseStream = False : stamper.Close()
-            If (Not outputSteam Is Nothing) Then
-                Dim pdfBytes As Byte() = GetUsedBytesOnly(outputSteam)
+            If (Not outputStream Is Nothing) Then
+                Dim pdfBytes As Byte() = GetUsedBytesOnly(outputStream)
                 Me.PDFData = pdfBytes
                 Return pdfBytes
             Else
@@ -196,7 +196,7 @@ Partial Public Class FDFDoc_Class
             Reader = New PdfReader(PDFForm, DefaultEncoding.GetBytes(ownerPassword))
         End If
 
-        Dim outputSteam As New IO.MemoryStream
+        Dim outputStream As New IO.MemoryStream
         Dim stamper As PdfStamper
 
         Try
@@ -210,7 +210,7 @@ Partial Public Class FDFDoc_Class
 
             If XDPElm Is Nothing Then Return Nothing
 
-            stamper = New PdfStamper(Reader, outputSteam)
+            stamper = New PdfStamper(Reader, outputStream)
             stamper.SetEncryption(EncryptionStrength, OpenPassword, ModificationPassword, Permissions)
 
             If (stamper.AcroFields.Fields.Count () <> 0) Then : Dim acroFields = stamper.AcroFields
@@ -224,8 +224,8 @@ Partial Public Class FDFDoc_Class
             stamper.FormFlattening = Flatten
 
             stamper.Writer().CloseStream = False : stamper.Close()
-            If (Not outputSteam Is Nothing) Then
-                Dim pdfBytes As Byte() = GetUsedBytesOnly(outputSteam)
+            If (Not outputStream Is Nothing) Then
+                Dim pdfBytes As Byte() = GetUsedBytesOnly(outputStream)
                 Me.PDFData = pdfBytes
                 Return pdfBytes
             Else
@@ -261,7 +261,7 @@ Partial Public Class FDFDoc_Class
             Reader = New PdfReader(PDFForm, DefaultEncoding.GetBytes(ownerPassword))
         End If
 
-        Dim outputSteam As New IO.MemoryStream
+        Dim outputStream As New IO.MemoryStream
         Dim stamper As PdfStamper
 
         Try
@@ -275,7 +275,7 @@ Partial Public Class FDFDoc_Class
 
             If XDPElm Is Nothing Then Return Nothing
 
-            stamper = New PdfStamper(Reader, outputSteam)
+            stamper = New PdfStamper(Reader, outputStream)
             stamper.SetEncryption(EncryptionStrength, OpenPassword, ModificationPassword, Permissions)
 
             If (stamper.AcroFields.Fields.Count () <> 0) Then : Dim acroFields = stamper.AcroFields
@@ -289,8 +289,8 @@ Partial Public Class FDFDoc_Class
             stamper.FormFlattening = Flatten
 
             stamper.Writer().CloseStream = False : stamper.Close()
-            If (Not outputSteam Is Nothing) Then
-                Dim pdfBytes As Byte() = GetUsedBytesOnly(outputSteam)
+            If (Not outputStream Is Nothing) Then
+                Dim pdfBytes As Byte() = GetUsedBytesOnly(outputStream)
                 Me.PDFData = pdfBytes
                 Return pdfBytes
             Else
@@ -330,7 +330,7 @@ Partial Public Class FDFDoc_Class
             Reader = New PdfReader(myPDFFormPath, DefaultEncoding.GetBytes(ownerPassword))
         End If
 
-        Dim outputSteam As New IO.MemoryStream
+        Dim outputStream As New IO.MemoryStream
         Dim stamper As PdfStamper
 
         Try
@@ -350,7 +350,7 @@ Partial Public Class FDFDoc_Class
             If XDPElm Is Nothing Then Return Nothing
 
 
-            stamper = New PdfStamper(Reader, outputSteam)
+            stamper = New PdfStamper(Reader, outputStream)
 
             If (stamper.AcroFields.Fields.Count () <> 0) Then : Dim acroFields = stamper.AcroFields
                 acroFields.MergeXfaData(XDPElm)
@@ -364,8 +364,8 @@ Partial Public Class FDFDoc_Class
 
 
             stamper.Writer().CloseStream = False : stamper.Close()
-            If (Not outputSteam Is Nothing) Then
-                Dim pdfBytes As Byte() = GetUsedBytesOnly(outputSteam)
+            If (Not outputStream Is Nothing) Then
+                Dim pdfBytes As Byte() = GetUsedBytesOnly(outputStream)
                 Me.PDFData = pdfBytes
                 Return pdfBytes
             Else
@@ -384,7 +384,7 @@ Partial Public Class FDFDoc_Class
     ''' A button with no /A action gets a new submit action. A button that already has one gets its
     ''' /F entry overwritten.
     ''' </summary>
-    Private Sub PDF_iTextSharp_SetSubmitButtonURLs(ByRef myPDFStamer As PdfStamper, _
+    Private Sub PDF_iTextSharp_SetSubmitButtonURLs(ByRef myPDFStamper As PdfStamper, _
                                                   ByRef myPDFReader As PdfReader)
         Dim i As Integer
         Dim kvps As IDictionary(Of String, AcroFields.Item)
@@ -402,7 +402,7 @@ Partial Public Class FDFDoc_Class
                             Try
                                 Dim mPRAStream As Pdf.PdfDictionary
                                 Dim mPRIndirectReference As iTextSharp.text.pdf.PRIndirectReference
-                                Dim mAcroFields As iTextSharp.text.pdf.AcroFields = myPDFStamer.AcroFields
+                                Dim mAcroFields As iTextSharp.text.pdf.AcroFields = myPDFStamper.AcroFields
                                 kvps = mAcroFields.Fields
                                 Dim mACFI As iTextSharp.text.pdf.AcroFields.Item = mAcroFields.GetFieldItem(mystruc_FDFAction.FieldName & "")
                                 ' Only the first widget of the field is read, so other widgets of
@@ -449,14 +449,14 @@ Partial Public Class FDFDoc_Class
 
     End Sub
 
-    Private Sub PDF_iTextSharp_AddCloseDocActionToButton(ByRef myPDFStamer As PdfStamper, _
+    Private Sub PDF_iTextSharp_AddCloseDocActionToButton(ByRef myPDFStamper As PdfStamper, _
                                                   ByRef myPDFReader As PdfReader, ByVal buttonName As String)
         ' The script closes the document and is registered as document-level JavaScript on the
         ' stamper's writer.
-        Dim ja = iTextSharp.text.pdf.PdfAction.JavaScript("this.closeDoc(true);\r", myPDFStamer.Writer)
-        myPDFStamer.Writer.AddJavaScript(ja)
+        Dim ja = iTextSharp.text.pdf.PdfAction.JavaScript("this.closeDoc(true);\r", myPDFStamper.Writer)
+        myPDFStamper.Writer.AddJavaScript(ja)
 
-        Dim mAcroFields = myPDFStamer.AcroFields
+        Dim mAcroFields = myPDFStamper.AcroFields
         Dim kvps As IDictionary(Of String, AcroFields.Item)
         kvps = mAcroFields.Fields
         Dim acroFieldItem = mAcroFields.GetFieldItem(buttonName)
@@ -489,7 +489,7 @@ Partial Public Class FDFDoc_Class
             Reader = New PdfReader(myPDFFormPath, DefaultEncoding.GetBytes(ownerPassword))
         End If
 
-        Dim outputSteam As New IO.MemoryStream
+        Dim outputStream As New IO.MemoryStream
         Dim stamper As PdfStamper
 
         Try
@@ -506,7 +506,7 @@ Partial Public Class FDFDoc_Class
             If XDPElm Is Nothing Then Return Nothing
 
 
-            stamper = New PdfStamper(Reader, outputSteam)
+            stamper = New PdfStamper(Reader, outputStream)
 
             If (stamper.AcroFields.Fields.Count () <> 0) Then : Dim acroFields = stamper.AcroFields
                 acroFields.MergeXfaData(XDPElm)
@@ -520,8 +520,8 @@ Partial Public Class FDFDoc_Class
 
 
             stamper.Writer().CloseStream = False : stamper.Close()
-            If (Not outputSteam Is Nothing) Then
-                Dim pdfBytes As Byte() = GetUsedBytesOnly(outputSteam)
+            If (Not outputStream Is Nothing) Then
+                Dim pdfBytes As Byte() = GetUsedBytesOnly(outputStream)
                 Me.PDFData = pdfBytes
                 Return pdfBytes
             Else
@@ -562,7 +562,7 @@ Partial Public Class FDFDoc_Class
             Reader = New PdfReader(myPDFFormPath, DefaultEncoding.GetBytes(ownerPassword))
         End If
 
-        Dim outputSteam As New IO.MemoryStream
+        Dim outputStream As New IO.MemoryStream
         Dim stamper As PdfStamper
 
         Try
@@ -576,7 +576,7 @@ Partial Public Class FDFDoc_Class
 
             If XDPElm Is Nothing Then Return Nothing
 
-            stamper = New PdfStamper(Reader, outputSteam)
+            stamper = New PdfStamper(Reader, outputStream)
             stamper.SetEncryption(EncryptionStrength, OpenPassword, ModificationPassword, Permissions)
 
             If (stamper.AcroFields.Fields.Count () <> 0) Then : Dim acroFields = stamper.AcroFields
@@ -591,10 +591,10 @@ Partial Public Class FDFDoc_Class
 
             stamper.Writer().CloseStream = False : stamper.Close()
 
-            If (Not outputSteam Is Nothing) Then
-                Me.PDFData = GetUsedBytesOnly(outputSteam)
+            If (Not outputStream Is Nothing) Then
+                Me.PDFData = GetUsedBytesOnly(outputStream)
                 ' The stream is left open, and the caller owns it from here.
-                Return outputSteam
+                Return outputStream
             Else
                 Return Nothing
             End If
@@ -633,7 +633,7 @@ Partial Public Class FDFDoc_Class
             Reader = New PdfReader(myPDFFormPath, DefaultEncoding.GetBytes(ownerPassword))
         End If
 
-        Dim outputSteam As New IO.MemoryStream
+        Dim outputStream As New IO.MemoryStream
         Dim stamper As PdfStamper
 
         Try
@@ -647,7 +647,7 @@ Partial Public Class FDFDoc_Class
 
             If XDPElm Is Nothing Then Return Nothing
 
-            stamper = New PdfStamper(Reader, outputSteam)
+            stamper = New PdfStamper(Reader, outputStream)
             stamper.SetEncryption(EncryptionStrength, OpenPassword, ModificationPassword, Permissions)
 
             If (stamper.AcroFields.Fields.Count () <> 0) Then : Dim acroFields = stamper.AcroFields
@@ -662,9 +662,9 @@ Partial Public Class FDFDoc_Class
 
             stamper.Writer().CloseStream = False : stamper.Close()
 
-            If (Not outputSteam Is Nothing) Then
-                Me.PDFData = GetUsedBytesOnly(outputSteam)
-                Return outputSteam
+            If (Not outputStream Is Nothing) Then
+                Me.PDFData = GetUsedBytesOnly(outputStream)
+                Return outputStream
             Else
                 Return Nothing
             End If
@@ -702,7 +702,7 @@ Partial Public Class FDFDoc_Class
             Reader = New PdfReader(myPDFFormPath, DefaultEncoding.GetBytes(ownerPassword))
         End If
 
-        Dim outputSteam As New IO.MemoryStream
+        Dim outputStream As New IO.MemoryStream
         Dim stamper As PdfStamper
 
         Try
@@ -717,7 +717,7 @@ Partial Public Class FDFDoc_Class
 
             If XDPElm Is Nothing Then Return Nothing
 
-            stamper = New PdfStamper(Reader, outputSteam)
+            stamper = New PdfStamper(Reader, outputStream)
 
             If (stamper.AcroFields.Fields.Count () <> 0) Then : Dim acroFields = stamper.AcroFields
                 acroFields.MergeXfaData(XDPElm)
@@ -731,9 +731,9 @@ Partial Public Class FDFDoc_Class
 
             stamper.Writer().CloseStream = False : stamper.Close()
 
-            If (Not outputSteam Is Nothing) Then
-                Me.PDFData = GetUsedBytesOnly(outputSteam)
-                Return outputSteam
+            If (Not outputStream Is Nothing) Then
+                Me.PDFData = GetUsedBytesOnly(outputStream)
+                Return outputStream
             Else
                 Return Nothing
             End If

@@ -280,8 +280,7 @@ Partial Public Class FDFDoc_Class
             PDFStamperObj.Close()
 
             If Not PDFFlattened2Stream Is Nothing Then
-                Dim FDFTemp As Byte() = GetUsedBytesOnly(PDFFlattened2Stream)
-                PDFData = FDFTemp
+                PDFData = GetUsedBytesOnly(PDFFlattened2Stream)
                 ' Rewound so the caller reads from the first byte; the caller owns the open
                 ' stream and should dispose it.
                 PDFFlattened2Stream.Position = 0
@@ -338,8 +337,7 @@ Partial Public Class FDFDoc_Class
             PDFStamperObj.Close()
 
             If Not PDFFlattened2Stream Is Nothing Then
-                Dim FDFTemp As Byte() = GetUsedBytesOnly(PDFFlattened2Stream)
-                PDFData = FDFTemp
+                PDFData = GetUsedBytesOnly(PDFFlattened2Stream)
                 PDFFlattened2Stream.Position = 0
                 Return PDFFlattened2Stream
             End If

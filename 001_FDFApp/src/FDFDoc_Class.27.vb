@@ -27,10 +27,10 @@ Partial Public Class FDFDoc_Class
 
         Dim l_Symmetric As New Encryption.Symmetric(EncryptionProvider, True)
 
-        '2. Assign the Key property a new Encryption.Data object containing the key. 
+        'Assign the Key property a new Encryption.Data object containing the key. 
         l_Symmetric.Key = New Encryption.Data(EncryptionKey)
 
-        '4. Call Decrypt on the encrypted file and assign the result to
+        'Call Decrypt on the encrypted file and assign the result to
         '   the object you declared above.
         sr = Nothing
         Try
@@ -71,16 +71,16 @@ Partial Public Class FDFDoc_Class
 
         Dim l_Symmetric As New Encryption.Symmetric(EncryptionProvider, True)
 
-        '2. Assign the Key property a new Encryption.Data object containing the key. 
+        'Assign the Key property a new Encryption.Data object containing the key. 
         l_Symmetric.Key = New Encryption.Data(EncryptionKey)
 
-        '4. Call Decrypt on the encrypted file and assign the result to
+        'Call Decrypt on the encrypted file and assign the result to
         '   the object you declared above.
         ms = Nothing
         Try
             ms = New MemoryStream(EncryptedFile)
             ' Decrypts directly from the caller's bytes without touching disk.
-            l_PDFFileData = l_Symmetric.Decrypt(CType(ms, IO.Stream))
+            l_PDFFileData = l_Symmetric.Decrypt(ms)
         Finally
             If Not ms Is Nothing Then ms.Close()
         End Try
@@ -109,10 +109,10 @@ Partial Public Class FDFDoc_Class
 
         Dim l_Symmetric As New Encryption.Symmetric(EncryptionProvider, True)
 
-        '2. Assign the Key property a new Encryption.Data object containing the key. 
+        'Assign the Key property a new Encryption.Data object containing the key. 
         l_Symmetric.Key = New Encryption.Data(EncryptionKey)
 
-        '4. Call Decrypt on the encrypted file and assign the result to
+        'Call Decrypt on the encrypted file and assign the result to
         '   the object you declared above.
         sr = Nothing
         Try
@@ -139,13 +139,13 @@ Partial Public Class FDFDoc_Class
         Dim l_Asymmetric As New Encryption.Asymmetric
         Dim l_Symmetric As New Encryption.Symmetric(EncryptionProvider, True)
 
-        '2. Assign the Key property a new Encryption.Data object containing the key. 
+        'Assign the Key property a new Encryption.Data object containing the key. 
         l_Symmetric.Key = New Encryption.Data(EncryptionKey)
 
-        '3. Declare an Encryption.Data object to hold the encrypted file.
+        'Declare an Encryption.Data object to hold the encrypted file.
         Dim l_EncryptedFile As New Encryption.Data
 
-        '4. Call Encrypt on the PDF file stream and assign the result to
+        'Call Encrypt on the PDF file stream and assign the result to
         '   the object you declared above.
         l_EncryptedFile = l_Symmetric.Encrypt(FDFSavetoStream(FileType, True))
 
@@ -159,13 +159,13 @@ Partial Public Class FDFDoc_Class
         Dim l_Asymmetric As New Encryption.Asymmetric
         Dim l_Symmetric As New Encryption.Symmetric(EncryptionProvider, True)
 
-        '2. Assign the Key property a new Encryption.Data object containing the key. 
+        'Assign the Key property a new Encryption.Data object containing the key. 
         l_Symmetric.Key = New Encryption.Data(EncryptionKey)
 
-        '3. Declare an Encryption.Data object to hold the encrypted file.
+        'Declare an Encryption.Data object to hold the encrypted file.
         Dim l_EncryptedFile As New Encryption.Data
 
-        '4. Call Encrypt on the PDF file stream and assign the result to
+        'Call Encrypt on the PDF file stream and assign the result to
         '   the object you declared above.
         l_EncryptedFile = l_Symmetric.Encrypt(FDFSavetoStream(FileType, True))
 
@@ -180,13 +180,13 @@ Partial Public Class FDFDoc_Class
         Dim l_Asymmetric As New Encryption.Asymmetric
         Dim l_Symmetric As New Encryption.Symmetric(EncryptionProvider, True)
 
-        '2. Assign the Key property a new Encryption.Data object containing the key. 
+        'Assign the Key property a new Encryption.Data object containing the key. 
         l_Symmetric.Key = New Encryption.Data(EncryptionKey)
 
-        '3. Declare an Encryption.Data object to hold the encrypted file.
+        'Declare an Encryption.Data object to hold the encrypted file.
         l_PDFFileData = New Encryption.Data
 
-        '4. Call Encrypt on the PDF file stream and assign the result to
+        'Call Encrypt on the PDF file stream and assign the result to
         '   the object you declared above.
         l_PDFFileData = l_Symmetric.Encrypt(FDFSavetoStream(FileType, True))
 

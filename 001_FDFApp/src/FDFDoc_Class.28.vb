@@ -384,9 +384,7 @@ Partial Public Class FDFDoc_Class
     ''' <returns>Base64 String</returns>
     ''' <remarks></remarks>
     Public Function ConvertToBase64String(ByVal Filebytes() As Byte) As String
-        Dim strBase64 As String = ""
-        strBase64 = Convert.ToBase64String(Filebytes)
-        Return strBase64
+        Return Convert.ToBase64String(Filebytes)
     End Function
 
     ''' <summary>
@@ -398,7 +396,6 @@ Partial Public Class FDFDoc_Class
     ''' <remarks></remarks>
     Public Function ConvertToBase64String(ByVal image As System.Drawing.Image, ByVal newFormat As System.Drawing.Imaging.ImageFormat) As String
         ' Exceptions from Save are not caught here and reach the caller.
-        Dim strBase64 As String = ""
         Dim bytes As Byte()
         Dim mstream As New MemoryStream()
         image.Save(mstream, newFormat)
@@ -409,8 +406,7 @@ Partial Public Class FDFDoc_Class
         End If
         bytes = New Byte(CInt(mstream.Length) - 1) {}
         mstream.Read(bytes, 0, CInt(mstream.Length))
-        strBase64 = Convert.ToBase64String(bytes)
-        Return strBase64
+        Return Convert.ToBase64String(bytes)
     End Function
 
     ''' <summary>
@@ -420,7 +416,6 @@ Partial Public Class FDFDoc_Class
     ''' <returns>Base64 String</returns>
     ''' <remarks></remarks>
     Public Function ConvertToBase64String(ByVal image As System.Drawing.Image) As String
-        Dim strBase64 As String = ""
         Dim bytes As Byte()
         Dim mstream As New MemoryStream()
         ' RawFormat keeps the format the image was loaded from instead of converting it.
@@ -431,8 +426,7 @@ Partial Public Class FDFDoc_Class
         End If
         bytes = New Byte(CInt(mstream.Length) - 1) {}
         mstream.Read(bytes, 0, CInt(mstream.Length))
-        strBase64 = Convert.ToBase64String(bytes)
-        Return strBase64
+        Return Convert.ToBase64String(bytes)
     End Function
 
     ''' <summary>
@@ -444,8 +438,7 @@ Partial Public Class FDFDoc_Class
     Public Function ConvertToBase64Byte(ByVal FileBytes() As Byte) As Byte()
         ' Base64 text is ASCII, so 3 input bytes become 4 characters and so 4 bytes.
         Dim strBase64 As String = Convert.ToBase64String(FileBytes)
-        Dim encoding As System.Text.Encoding = System.Text.Encoding.Default
-        Return encoding.GetBytes(strBase64)
+        Return System.Text.Encoding.Default.GetBytes(strBase64)
     End Function
 
     Public Function ConvertFromBase64ToString(ByVal strEncodedBase64 As String, ByVal ToEncoding As System.Text.Encoding) As String
@@ -453,8 +446,7 @@ Partial Public Class FDFDoc_Class
         ' Invalid Base64 throws FormatException, which is not caught here.
         decodedBytes = Convert.FromBase64String(strEncodedBase64)
         ' ToEncoding decides how the decoded bytes are read as text.
-        Dim strDecoded As String = ToEncoding.GetString(decodedBytes)
-        Return strDecoded
+        Return ToEncoding.GetString(decodedBytes)
     End Function
     Public Function ConvertFromBase64ToByte(ByVal strEncodedBase64 As String, ByVal ToEncoding As System.Text.Encoding) As Byte()
         Dim decodedBytes As Byte()
@@ -462,8 +454,7 @@ Partial Public Class FDFDoc_Class
         decodedBytes = Convert.FromBase64String(strEncodedBase64)
         ' The decoded bytes are read as UTF-8 and written in ToEncoding. They come back unchanged
         ' only when they are UTF-8 text and ToEncoding is UTF8.
-        Dim decodedByte As Byte() = System.Text.Encoding.Convert(System.Text.Encoding.UTF8, ToEncoding, decodedBytes)
-        Return decodedByte
+        Return System.Text.Encoding.Convert(System.Text.Encoding.UTF8, ToEncoding, decodedBytes)
     End Function
 
     ''' <summary>
