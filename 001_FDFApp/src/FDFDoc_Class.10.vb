@@ -424,7 +424,7 @@ Partial Public Class FDFDoc_Class
     ' Returns:       N/I
     '------------------------------------------------------------------------------------------------------
     Public Sub FDFSetOnImportJavaScript(ByVal bstrScript As String, ByVal bBefore As Boolean)
-        Dim bNewScript As Boolean
+        Dim replaceExisting As Boolean
         Dim lPos As Integer
 
         Dim aFDFImportScript As FDFImportScript
@@ -439,16 +439,16 @@ Partial Public Class FDFDoc_Class
                     ' index 0.
                     If aFDFImportScript.Before = bBefore And aFDFImportScript.ScriptCode <> "" Then
                         ' found one
-                        bNewScript = True
+                        replaceExisting = True
                         Exit For
                     Else
 
-                        bNewScript = False
+                        replaceExisting = False
                         Exit For
                     End If
                 Next
             End If
-            If bNewScript = True Then
+            If replaceExisting = True Then
                     _FDF(_CurFDFDoc).struc_ImportScripts(lPos).Before = bBefore
                 _FDF(_CurFDFDoc).struc_ImportScripts(lPos).ScriptCode = bstrScript
             Else
@@ -501,12 +501,12 @@ Partial Public Class FDFDoc_Class
     ' Returns:       N/I
     '------------------------------------------------------------------------------------------------------
     Public Sub FDFSetHideAction(ByVal FieldName As String, ByVal whichTrigger As FDFActionTrigger, ByVal bstrTheTarget As String, Optional ByVal isHide As Boolean = True)
-        Dim bNew As Boolean
+        Dim replaceExisting As Boolean
         Dim lPos As Integer
 
         Dim aFDFHideAction As FDFHideAction
         Try
-            ' Looks for the first action on the same field name; with no actions stored yet, bNew
+            ' Looks for the first action on the same field name; with no actions stored yet, replaceExisting
             ' stays False and the first action is created below.
             If Not (_FDF(_CurFDFDoc).struc_HideActions Is Nothing) Then
                 For Each aFDFHideAction In _FDF(_CurFDFDoc).struc_HideActions
@@ -514,10 +514,10 @@ Partial Public Class FDFDoc_Class
                     If aFDFHideAction.FieldName = FieldName Then
                         If whichTrigger = FDFActionTrigger.FDFUp And aFDFHideAction.Trigger = FDFActionTrigger.FDFUp _
                         Or whichTrigger <> FDFActionTrigger.FDFUp Then
-                            bNew = True
+                            replaceExisting = True
                             Exit For
                         Else
-                            bNew = False
+                            replaceExisting = False
                             Exit For
                         End If
                     End If
@@ -527,7 +527,7 @@ Partial Public Class FDFDoc_Class
                     lPos = lPos + 1
                 Next
             End If
-            If bNew = True Then
+            If replaceExisting = True Then
 
                 _FDF(_CurFDFDoc).struc_HideActions(lPos).FieldName = FieldName
                 _FDF(_CurFDFDoc).struc_HideActions(lPos).Trigger = whichTrigger

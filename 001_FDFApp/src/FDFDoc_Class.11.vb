@@ -11,7 +11,7 @@ Partial Public Class FDFDoc_Class
 
     Public Sub FDFSetImportDataAction(ByVal FieldName As String, ByVal whichTrigger As FDFActionTrigger, ByVal bstrTheFile As String)
         Try
-            Dim b As Boolean
+            Dim replaceExisting As Boolean
             Dim cnt As Integer
             If Not _FDF(_CurFDFDoc).struc_ImportDataAction Is Nothing Then
                 For Each Imp As FDFImportDataAction In _FDF(_CurFDFDoc).struc_ImportDataAction
@@ -22,20 +22,20 @@ Partial Public Class FDFDoc_Class
                         ' Any other trigger replaces the first same-named entry whatever its
                         ' trigger.
                         If (whichTrigger = FDFActionTrigger.FDFUp And Imp.Trigger = FDFActionTrigger.FDFUp) Or whichTrigger <> FDFActionTrigger.FDFUp Then
-                            b = True '' found item & replace
+                            replaceExisting = True '' found item & replace
                         Else
-                            b = False
+                            replaceExisting = False
                         End If
                         Exit For
                     Else
-                        ' cnt counts only the non-matching entries before Exit For, so when b is
+                        ' cnt counts only the non-matching entries before Exit For, so when replaceExisting is
                         ' True it is the index of the matching entry. For example, a match at the
                         ' third element leaves cnt = 2.
                         cnt += 1
                     End If
                 Next
             End If
-            If b = True Then
+            If replaceExisting = True Then
                 _FDF(_CurFDFDoc).struc_ImportDataAction(cnt).FieldName = FieldName
                 _FDF(_CurFDFDoc).struc_ImportDataAction(cnt).Trigger = whichTrigger
                 _FDF(_CurFDFDoc).struc_ImportDataAction(cnt).FileName = bstrTheFile
@@ -62,15 +62,15 @@ Partial Public Class FDFDoc_Class
 
     Public Sub FDFSetNamedAction(ByVal FieldName As String, ByVal whichTrigger As FDFActionTrigger, ByVal theName As String)
         Try
-            Dim b As Boolean
+            Dim replaceExisting As Boolean
             Dim cnt As Integer
             If Not _FDF(_CurFDFDoc).struc_NamedActions Is Nothing Then
                 For Each act As FDFNamedAction In _FDF(_CurFDFDoc).struc_NamedActions
                     If act.FieldName = FieldName Then
                         If (whichTrigger = FDFActionTrigger.FDFUp And act.Trigger = FDFActionTrigger.FDFUp) Or whichTrigger <> FDFActionTrigger.FDFUp Then
-                            b = True '' found item & replace
+                            replaceExisting = True '' found item & replace
                         Else
-                            b = False
+                            replaceExisting = False
                         End If
                         Exit For
                     Else
@@ -78,7 +78,7 @@ Partial Public Class FDFDoc_Class
                     End If
                 Next
             End If
-            If b = True Then
+            If replaceExisting = True Then
                 _FDF(_CurFDFDoc).struc_NamedActions(cnt).FieldName = FieldName
                 _FDF(_CurFDFDoc).struc_NamedActions(cnt).Trigger = whichTrigger
                 _FDF(_CurFDFDoc).struc_NamedActions(cnt).Name = theName
@@ -100,7 +100,7 @@ Partial Public Class FDFDoc_Class
 
     Private Sub FDFAddJSAction(ByVal FieldName As String, ByVal whichTrigger As FDFActionTrigger, ByVal theScript As String)
         Try
-            Dim b As Boolean
+            Dim replaceExisting As Boolean
             Dim cnt As Integer
             ' Script, reset and URL actions share struc_FDFActions. An action of one kind
             ' therefore replaces a same-named entry of another kind under the matching rule above,
@@ -109,9 +109,9 @@ Partial Public Class FDFDoc_Class
                 For Each act As FDFActions In _FDF(_CurFDFDoc).struc_FDFActions
                     If act.FieldName = FieldName Then
                         If (whichTrigger = FDFActionTrigger.FDFUp And act.Trigger = FDFActionTrigger.FDFUp) Or whichTrigger <> FDFActionTrigger.FDFUp Then
-                            b = True '' found item & replace
+                            replaceExisting = True '' found item & replace
                         Else
-                            b = False
+                            replaceExisting = False
                         End If
                         Exit For
                     Else
@@ -119,7 +119,7 @@ Partial Public Class FDFDoc_Class
                     End If
                 Next
             End If
-            If b = True Then
+            If replaceExisting = True Then
                 ' Writes go through the array index rather than the loop variable, so the stored
                 ' element itself is updated whether the element type is a structure or a class.
                 _FDF(_CurFDFDoc).struc_FDFActions(cnt).FieldName = FieldName
@@ -146,15 +146,15 @@ Partial Public Class FDFDoc_Class
 
     Public Sub FDFSetResetFormAction(ByVal FieldName As String, ByVal whichTrigger As FDFActionTrigger)
         Try
-            Dim b As Boolean
+            Dim replaceExisting As Boolean
             Dim cnt As Integer
             If Not _FDF(_CurFDFDoc).struc_FDFActions Is Nothing Then
                 For Each act As FDFActions In _FDF(_CurFDFDoc).struc_FDFActions
                     If act.FieldName = FieldName Then
                         If (whichTrigger = FDFActionTrigger.FDFUp And act.Trigger = FDFActionTrigger.FDFUp) Or whichTrigger <> FDFActionTrigger.FDFUp Then
-                            b = True '' found item & replace
+                            replaceExisting = True '' found item & replace
                         Else
-                            b = False
+                            replaceExisting = False
                         End If
                         Exit For
                     Else
@@ -162,7 +162,7 @@ Partial Public Class FDFDoc_Class
                     End If
                 Next
             End If
-            If b = True Then
+            If replaceExisting = True Then
                 _FDF(_CurFDFDoc).struc_FDFActions(cnt).FieldName = FieldName
                 _FDF(_CurFDFDoc).struc_FDFActions(cnt).Trigger = whichTrigger
                 ' A replaced entry keeps its previous JavaScript_URL, because only the name,
@@ -186,15 +186,15 @@ Partial Public Class FDFDoc_Class
 
     Public Sub FDFSetURIAction(ByVal FieldName As String, ByVal whichTrigger As FDFActionTrigger, ByVal URl As String)
         Try
-            Dim b As Boolean
+            Dim replaceExisting As Boolean
             Dim cnt As Integer
             If Not _FDF(_CurFDFDoc).struc_FDFActions Is Nothing Then
                 For Each act As FDFActions In _FDF(_CurFDFDoc).struc_FDFActions
                     If act.FieldName = FieldName Then
                         If (whichTrigger = FDFActionTrigger.FDFUp And act.Trigger = FDFActionTrigger.FDFUp) Or whichTrigger <> FDFActionTrigger.FDFUp Then
-                            b = True '' found item & replace
+                            replaceExisting = True '' found item & replace
                         Else
-                            b = False
+                            replaceExisting = False
                         End If
                         Exit For
                     Else
@@ -202,7 +202,7 @@ Partial Public Class FDFDoc_Class
                     End If
                 Next
             End If
-            If b = True Then
+            If replaceExisting = True Then
                 _FDF(_CurFDFDoc).struc_FDFActions(cnt).FieldName = FieldName
                 _FDF(_CurFDFDoc).struc_FDFActions(cnt).Trigger = whichTrigger
                 _FDF(_CurFDFDoc).struc_FDFActions(cnt).JavaScript_URL = URl

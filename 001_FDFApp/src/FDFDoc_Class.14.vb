@@ -8,7 +8,7 @@ Partial Public Class FDFDoc_Class
     ''' matching entry for the field or appends a new one.
     ''' </summary>
     Private Sub FDFAddSubmitAction(ByVal FieldName As String, ByVal whichTrigger As FDFActionTrigger, ByVal theURL As String)
-        Dim MyActionToAdd As Boolean
+        Dim replaceExisting As Boolean
         Dim iCounter As Integer
         Dim MyAction As FDFActions
         Try
@@ -16,7 +16,7 @@ Partial Public Class FDFDoc_Class
             ' below.
             Select Case whichTrigger
                 Case FDFActionTrigger.FDFEnter, FDFActionTrigger.FDFExit, FDFActionTrigger.FDFOnBlur, FDFActionTrigger.FDFOnFocus, FDFActionTrigger.FDFUp, FDFActionTrigger.FDFDown
-                    MyActionToAdd = False
+                    replaceExisting = False
                 Case Else
                     _FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcBadParameter, "Error: SubmitAction must use FDFActionTrigger [FDFEnter, FDFExit, FDFOnBlur, FDFOnFocus, FDFUp, FDFDown] only", "FDFDoc.FDFAddSubmitAction", 1)
             End Select
@@ -30,10 +30,10 @@ Partial Public Class FDFDoc_Class
                         ' non-FDFUp entry for the field appends instead, so one field can hold
                         ' several actions.
                         If (whichTrigger = FDFActionTrigger.FDFUp And MyAction.Trigger = FDFActionTrigger.FDFUp) Or whichTrigger <> FDFActionTrigger.FDFUp Then
-                            MyActionToAdd = True
+                            replaceExisting = True
                             Exit For
                         Else
-                            MyActionToAdd = False
+                            replaceExisting = False
                             Exit For
                         End If
                     End If
@@ -43,9 +43,9 @@ Partial Public Class FDFDoc_Class
                 Next MyAction
             End If
 
-            ' If no entry has this FieldName, MyActionToAdd keeps the False set in the Select
+            ' If no entry has this FieldName, replaceExisting keeps the False set in the Select
             ' above, and the action is appended.
-            If MyActionToAdd = True Then
+            If replaceExisting = True Then
                 _FDF(_CurFDFDoc).struc_FDFActions(iCounter).FieldName = FieldName
                 _FDF(_CurFDFDoc).struc_FDFActions(iCounter).Trigger = whichTrigger
                 _FDF(_CurFDFDoc).struc_FDFActions(iCounter).JavaScript_URL = theURL

@@ -293,11 +293,9 @@ Partial Public Class FDFDoc_Class
 
         Dim tmpRequest As System.Net.WebRequest
         Dim tmpResponse As System.Net.WebResponse
-        Dim strUrl As String
 
         If IsValidUrl(PDFPath) Then
-            strUrl = PDFPath
-            tmpRequest = WebRequest.Create(strUrl)
+            tmpRequest = WebRequest.Create(PDFPath)
             tmpResponse = tmpRequest.GetResponse()
             ' The caller owns the returned stream and must close it, and this also applies to the
             ' file stream below.
@@ -305,8 +303,7 @@ Partial Public Class FDFDoc_Class
 
         ElseIf System.IO.File.Exists(PDFPath) Then
             ' The file is opened read-only, so other readers are not blocked from reading it.
-            Dim fStream As New FileStream(PDFPath, FileMode.Open, IO.FileAccess.Read)
-            Return fStream
+            Return New FileStream(PDFPath, FileMode.Open, IO.FileAccess.Read)
 
 
         Else

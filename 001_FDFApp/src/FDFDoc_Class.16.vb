@@ -303,8 +303,8 @@ Partial Public Class FDFDoc_Class : Implements IDisposable
             End Select
             ResetActions()
             WriteFields = tmpString
-        Catch y As Exception
-            _FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcInternalError, "Error: " & y.Message, "FDFApp.WriteFields", 1)
+        Catch ex As Exception
+            _FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcInternalError, "Error: " & ex.Message, "FDFApp.WriteFields", 1)
             WriteFields = ""
 
         End Try
@@ -382,8 +382,8 @@ Partial Public Class FDFDoc_Class : Implements IDisposable
                     tmpString = "</xfa:data></xfa:datasets><pdf href=""" & CheckXMLReservedWords(FDFGetFile & "") & """ xmlns=""http://ns.adobe.com/xdp/pdf/""/></xdp:xdp>"
             End Select
             WriteEnd = tmpString
-        Catch y As Exception
-            _FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcInternalError, "Error: " & y.Message, "FDFApp.WriteEnd", 1)
+        Catch ex As Exception
+            _FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcInternalError, "Error: " & ex.Message, "FDFApp.WriteEnd", 1)
             WriteEnd = ""
         End Try
     End Function

@@ -46,8 +46,7 @@ Partial Public Class FDFDoc_Class
         Else
             ' The owner password is turned into bytes with DefaultEncoding. A password with
             ' characters outside that encoding will not match the one stored in the form.
-            Dim passBytes As Byte() = DefaultEncoding.GetBytes(ownerPassword)
-            ReaderOwner = New PdfReader(PDFFormName, passBytes)
+            ReaderOwner = New PdfReader(PDFFormName, DefaultEncoding.GetBytes(ownerPassword))
         End If
         PDFStream = New MemoryStream
         Try
@@ -101,8 +100,7 @@ Partial Public Class FDFDoc_Class
             If String_IsNullOrEmpty(ownerPassword) Then
                 ReaderOwner = New PdfReader(PDFStream)
             Else
-                Dim passBytes As Byte() = DefaultEncoding.GetBytes(ownerPassword)
-                ReaderOwner = New PdfReader(PDFStream, passBytes)
+                ReaderOwner = New PdfReader(PDFStream, DefaultEncoding.GetBytes(ownerPassword))
             End If
 
         Else
@@ -120,8 +118,7 @@ Partial Public Class FDFDoc_Class
             If String_IsNullOrEmpty(ownerPassword) Then
                 ReaderOwner = New PdfReader(PDFFormName)
             Else
-                Dim passBytes As Byte() = DefaultEncoding.GetBytes(ownerPassword)
-                ReaderOwner = New PdfReader(PDFFormName, passBytes)
+                ReaderOwner = New PdfReader(PDFFormName, DefaultEncoding.GetBytes(ownerPassword))
             End If
 
         End If
@@ -174,8 +171,7 @@ Partial Public Class FDFDoc_Class
         If String_IsNullOrEmpty(ownerPassword) Then
             ReaderOwner = New PdfReader(PDFStream)
         Else
-            Dim passBytes As Byte() = DefaultEncoding.GetBytes(ownerPassword)
-            ReaderOwner = New PdfReader(PDFStream, passBytes)
+            ReaderOwner = New PdfReader(PDFStream, DefaultEncoding.GetBytes(ownerPassword))
         End If
 
         PDFStream2 = New MemoryStream
@@ -226,8 +222,7 @@ Partial Public Class FDFDoc_Class
         If String_IsNullOrEmpty(ownerPassword) Then
             ReaderOwner = New PdfReader(PDFForm)
         Else
-            Dim passBytes As Byte() = DefaultEncoding.GetBytes(ownerPassword)
-            ReaderOwner = New PdfReader(PDFForm, passBytes)
+            ReaderOwner = New PdfReader(PDFForm, DefaultEncoding.GetBytes(ownerPassword))
         End If
         PDFStream = New MemoryStream
         Try
@@ -269,8 +264,7 @@ Partial Public Class FDFDoc_Class
         If String_IsNullOrEmpty(ownerPassword) Then
             ReaderOwner = New PdfReader(PDFForm)
         Else
-            Dim passBytes As Byte() = DefaultEncoding.GetBytes(ownerPassword)
-            ReaderOwner = New PdfReader(PDFForm, passBytes)
+            ReaderOwner = New PdfReader(PDFForm, DefaultEncoding.GetBytes(ownerPassword))
         End If
 
         PDFStream = New MemoryStream
@@ -329,7 +323,7 @@ Partial Public Class FDFDoc_Class
                 ' follow. They are added to the output as one JavaScript action. When only import
                 ' scripts exist, they are added on their own.
                 If (HasDocJavaScripts() Or HasDocOnImportJavaScripts()) Then
-                    Dim gg As String = ""
+                    Dim importScripts As String = ""
                     js = ""
                     If (HasDocJavaScripts()) Then
                         js &= GetDocJavaScripts(True)
@@ -344,11 +338,11 @@ Partial Public Class FDFDoc_Class
                         End If
                     Else
                         If (HasDocOnImportJavaScripts()) Then
-                            gg = FDFGetImportJSActions(True, True)
-                            gg = FDFCheckCharReverse(gg)
+                            importScripts = FDFGetImportJSActions(True, True)
+                            importScripts = FDFCheckCharReverse(importScripts)
 
                             Dim pdfWriter As PdfWriter = stamper.Writer
-                            Dim pdfAction As PdfAction = PdfAction.JavaScript(gg, pdfWriter)
+                            Dim pdfAction As PdfAction = PdfAction.JavaScript(importScripts, pdfWriter)
                             pdfWriter.AddJavaScript(pdfAction)
 
                         End If
@@ -492,8 +486,7 @@ Partial Public Class FDFDoc_Class
         If String_IsNullOrEmpty(ownerPassword) Then
             ReaderOwner = New PdfReader(PDFForm)
         Else
-            Dim passBytes As Byte() = DefaultEncoding.GetBytes(ownerPassword)
-            ReaderOwner = New PdfReader(PDFForm, passBytes)
+            ReaderOwner = New PdfReader(PDFForm, DefaultEncoding.GetBytes(ownerPassword))
         End If
         PDFStream = New MemoryStream
         Try
@@ -534,8 +527,7 @@ Partial Public Class FDFDoc_Class
         If String_IsNullOrEmpty(ownerPassword) Then
             ReaderOwner = New PdfReader(PDFForm)
         Else
-            Dim passBytes As Byte() = DefaultEncoding.GetBytes(ownerPassword)
-            ReaderOwner = New PdfReader(PDFForm, passBytes)
+            ReaderOwner = New PdfReader(PDFForm, DefaultEncoding.GetBytes(ownerPassword))
         End If
 
         PDFStream = New MemoryStream
@@ -589,8 +581,7 @@ Partial Public Class FDFDoc_Class
         If String_IsNullOrEmpty(ownerPassword) Then
             ReaderOwner = New PdfReader(PDFFormName)
         Else
-            Dim passBytes As Byte() = DefaultEncoding.GetBytes(ownerPassword)
-            ReaderOwner = New PdfReader(PDFFormName, passBytes)
+            ReaderOwner = New PdfReader(PDFFormName, DefaultEncoding.GetBytes(ownerPassword))
         End If
         PDFStream = New MemoryStream
         Try
@@ -632,7 +623,7 @@ Partial Public Class FDFDoc_Class
             ' A name that is not in the form leaves the stamper unchanged.
             If (Not fields.Fields(fieldname) Is Nothing) Then
                 Dim field As iTextSharp.text.pdf.AcroFields.Item
-                field = CType(hFields(fieldname), AcroFields.Item)
+                field = hFields(fieldname)
                 '// for buttons, widget_refs only *has* one even if it is an array...
                 Dim indirectReference As PRIndirectReference
                 ' Only the first widget is changed. A button placed in several spots keeps its old

@@ -450,8 +450,8 @@ Partial Public Class FDFDoc_Class
                     End If
                 End If
             Next
-            ' CloseStream False keeps msPDF open after Document.Close(), so the PdfReader at
-            ' 434 can read the concatenated PDF from it.
+            ' CloseStream False keeps msPDF open after Document.Close(), so the PdfReader
+            ' below can read the concatenated PDF from it.
             Document.Writer.CloseStream = False  'avoids exception thrown when PDFstamp.Clos() called.
         Catch ex As Exception
             _FDFErrors.FDFAddError(FDFErc.FDFErcFileSysErr, "Error: " & ex.Message, "FDFDoc.PDFConcatenateForms2File", 1)
@@ -541,7 +541,7 @@ Partial Public Class FDFDoc_Class
             Next
 
             ' With CloseStream False, fs stays open after Document.Close(). It must be closed
-            ' at 499 before newPDFFile is reopened for reading.
+            ' below before newPDFFile is reopened for reading.
             Document.Writer.CloseStream = False
             Document.Close()
             If Not fs Is Nothing Then
@@ -603,7 +603,7 @@ Partial Public Class FDFDoc_Class
             Next
 
             ' With CloseStream False, fs stays open after Document.Close(). It must be closed
-            ' at 554 before newPDFFile is reopened for reading.
+            ' below before newPDFFile is reopened for reading.
             Document.Writer.CloseStream = False
             Document.Close()
             If Not fs Is Nothing Then
@@ -657,7 +657,7 @@ Partial Public Class FDFDoc_Class
                 End If
             Next
             ' CloseStream False keeps msPDF open after Document.Close(), so its buffer can
-            ' still be read at 616.
+            ' still be read below.
             Document.Writer.CloseStream = False  'avoids exception thrown when PDFstamp.Clos() called.
         Catch ex As Exception
             _FDFErrors.FDFAddError(FDFErc.FDFErcFileSysErr, "Error: " & ex.Message, "FDFDoc.PDFConcatenateForms2File", 1)
@@ -718,7 +718,7 @@ Partial Public Class FDFDoc_Class
                 End If
             Next
             ' CloseStream False keeps msPDF open after Document.Close(), so its buffer can
-            ' still be read at 671.
+            ' still be read below.
             Document.Writer.CloseStream = False  'avoids exception thrown when PDFstamp.Clos() called.
         Catch ex As Exception
             _FDFErrors.FDFAddError(FDFErc.FDFErcFileSysErr, "Error: " & ex.Message, "FDFDoc.PDFConcatenateForms2File", 1)
@@ -806,7 +806,7 @@ Partial Public Class FDFDoc_Class
                 ix += 1
             Next
             ' With CloseStream False, Document.Close() leaves fs open. It is closed explicitly
-            ' at 734 before the file is read back.
+            ' below before the file is read back.
             Document.Writer.CloseStream = False
             Document.Close()
 

@@ -124,14 +124,14 @@ Partial Public Class FDFDoc_Class
                         writer.AddDocument(reader)
                     ElseIf Not FDFDocs(docCount) Is Nothing And Not FDFDocs(docCount).FDFGetFile Is Nothing Then
                         If FDFDocs(docCount).FDFGetFile.Length > 0 Then
-                            Dim msXDP As New MemoryStream
+                            Dim msPDF As New MemoryStream
                             'Fill the form data into the PDF street
                             Dim tmp() As Byte = PDFMergeFDF2Buf(FDFDocs(docCount), FDFDocs(docCount).FDFGetFile, Flatten, "")
-                            msXDP.Write(tmp, 0, tmp.Length)
-                            If msXDP.CanSeek Then
-                                msXDP.Position = 0
+                            msPDF.Write(tmp, 0, tmp.Length)
+                            If msPDF.CanSeek Then
+                                msPDF.Position = 0
                             End If
-                            reader = New PdfReader(msXDP)
+                            reader = New PdfReader(msPDF)
                             writer.AddDocument(reader)
                         End If
                     End If
@@ -277,11 +277,11 @@ Partial Public Class FDFDoc_Class
             ' FDFGetFile adds no pages.
             For Each FDFDoc In FDFDocs
                 If Not FDFDocs(docCount) Is Nothing And FDFDocs(docCount).FDFGetFile.Length > 0 Then
-                    Dim msXDP As New MemoryStream
+                    Dim msPDF As New MemoryStream
                     'Fill the form data into the PDF street
                     Dim tmp() As Byte = PDFMergeFDF2Buf(FDFDocs(docCount), FDFDocs(docCount).FDFGetFile, Flatten, "")
-                    msXDP.Write(tmp, 0, tmp.Length)
-                    reader = New PdfReader(msXDP.ToArray)
+                    msPDF.Write(tmp, 0, tmp.Length)
+                    reader = New PdfReader(msPDF.ToArray)
                     'Merge the not filled PDF (FDFDoc.FDFReplaceFileREf=PDF file from template) to the filled PDF streeam
                     writer.AddDocument(reader)
                 End If
@@ -381,11 +381,11 @@ Partial Public Class FDFDoc_Class
                     'Merge the not filled PDF ( (FDFDoc.FDFGetFile must have content) to the filled PDF streeam
                     writer.AddDocument(reader)
                 ElseIf Not FDFDocs(docCount) Is Nothing And FDFDocs(docCount).FDFGetFile.Length > 0 Then
-                    Dim msXDP As New MemoryStream
+                    Dim msPDF As New MemoryStream
                     'Fill the form data into the PDF street
                     Dim tmp() As Byte = PDFMergeFDF2Buf(FDFDocs(docCount), FDFDocs(docCount).FDFGetFile, Flatten, "")
-                    msXDP.Write(tmp, 0, tmp.Length)
-                    reader = New PdfReader(msXDP.ToArray)
+                    msPDF.Write(tmp, 0, tmp.Length)
+                    reader = New PdfReader(msPDF.ToArray)
                     'Merge the not filled PDF (FDFDoc.FDFReplaceFileREf=PDF file from template) to the filled PDF streeam
                     writer.AddDocument(reader)
                 End If

@@ -109,86 +109,86 @@ Partial Public Class FDFDoc_Class
                 End If
             End If
 
-            For Each General In myFDFFields
+            For Each thisField In myFDFFields
                 struc_Item = New AcroFields.Item()
-                If Not General.FieldName Is Nothing Then
+                If Not thisField.FieldName Is Nothing Then
                     ' Stored fields with no matching field in the PDF return Nothing here and are
                     ' skipped.
-                    struc_Item = form.GetFieldItem(General.FieldName)
+                    struc_Item = form.GetFieldItem(thisField.FieldName)
                     If Not struc_Item Is Nothing Then
-                        If Not General.FieldName Is Nothing Then
-                            If Not General.FieldValue Is Nothing Then
+                        If Not thisField.FieldName Is Nothing Then
+                            If Not thisField.FieldValue Is Nothing Then
 
-                                If Not General.FieldValue Is Nothing And General.DisplayValue Is Nothing And Not General.DisplayName Is Nothing Then
+                                If Not thisField.FieldValue Is Nothing And thisField.DisplayValue Is Nothing And Not thisField.DisplayName Is Nothing Then
                                     ' SetListOption takes the export values first and the display
                                     ' names second, and iTextSharp expects both arrays to have the
                                     ' same length.
-                                    If General.FieldValue.Length = General.DisplayValue.Length Then
-                                        form.SetListOption(General.FieldName & "", FDFCheckCharReverse2(General.FieldValue), FDFCheckCharReverse2(General.DisplayName))
+                                    If thisField.FieldValue.Length = thisField.DisplayValue.Length Then
+                                        form.SetListOption(thisField.FieldName & "", FDFCheckCharReverse2(thisField.FieldValue), FDFCheckCharReverse2(thisField.DisplayName))
                                     End If
-                                ElseIf Not General.DisplayValue Is Nothing And Not General.DisplayName Is Nothing Then
-                                    If General.DisplayName.Length = General.DisplayValue.Length Then
+                                ElseIf Not thisField.DisplayValue Is Nothing And Not thisField.DisplayName Is Nothing Then
+                                    If thisField.DisplayName.Length = thisField.DisplayValue.Length Then
                                         ' Option lists are rewritten only for list and combo
                                         ' fields, and only when the value, display value and
                                         ' display name counts all match.
-                                        If (form.GetFieldType(General.FieldName) = AcroFields.FIELD_TYPE_LIST Or form.GetFieldType(General.FieldName) = AcroFields.FIELD_TYPE_COMBO) And General.FieldValue.Length = General.DisplayName.Length And General.FieldValue.Length >= 1 Then
-                                            form.SetListOption(General.FieldName & "", FDFCheckCharReverse2(General.DisplayValue), FDFCheckCharReverse2(General.DisplayName))
+                                        If (form.GetFieldType(thisField.FieldName) = AcroFields.FIELD_TYPE_LIST Or form.GetFieldType(thisField.FieldName) = AcroFields.FIELD_TYPE_COMBO) And thisField.FieldValue.Length = thisField.DisplayName.Length And thisField.FieldValue.Length >= 1 Then
+                                            form.SetListOption(thisField.FieldName & "", FDFCheckCharReverse2(thisField.DisplayValue), FDFCheckCharReverse2(thisField.DisplayName))
                                         End If
                                         ' Only the first value is applied to the field, even when
                                         ' several values are stored.
-                                        form.SetField(General.FieldName & "", FDFCheckCharReverse(General.FieldValue(0)))
+                                        form.SetField(thisField.FieldName & "", FDFCheckCharReverse(thisField.FieldValue(0)))
                                     Else
-                                        If Not General.FieldValue Is Nothing Then
-                                            If General.FieldValue.Length = 1 Then
+                                        If Not thisField.FieldValue Is Nothing Then
+                                            If thisField.FieldValue.Length = 1 Then
                                                 ' Concatenating "" turns a Nothing entry into an
                                                 ' empty string before unescaping.
-                                                form.SetField(General.FieldName & "", FDFCheckCharReverse(General.FieldValue(0) & ""))
-                                            ElseIf General.FieldValue.Length > 0 Then
-                                                If (form.GetFieldType(General.FieldName) = AcroFields.FIELD_TYPE_LIST Or form.GetFieldType(General.FieldName) = AcroFields.FIELD_TYPE_COMBO) And General.FieldValue.Length = General.DisplayName.Length And General.FieldValue.Length >= 1 Then
-                                                    form.SetListOption(General.FieldName & "", FDFCheckCharReverse2(General.FieldValue), FDFCheckCharReverse2(General.DisplayName))
+                                                form.SetField(thisField.FieldName & "", FDFCheckCharReverse(thisField.FieldValue(0) & ""))
+                                            ElseIf thisField.FieldValue.Length > 0 Then
+                                                If (form.GetFieldType(thisField.FieldName) = AcroFields.FIELD_TYPE_LIST Or form.GetFieldType(thisField.FieldName) = AcroFields.FIELD_TYPE_COMBO) And thisField.FieldValue.Length = thisField.DisplayName.Length And thisField.FieldValue.Length >= 1 Then
+                                                    form.SetListOption(thisField.FieldName & "", FDFCheckCharReverse2(thisField.FieldValue), FDFCheckCharReverse2(thisField.DisplayName))
                                                 End If
-                                                form.SetField(General.FieldName & "", FDFCheckCharReverse(General.FieldValue(0)))
+                                                form.SetField(thisField.FieldName & "", FDFCheckCharReverse(thisField.FieldValue(0)))
                                             End If
                                         End If
                                     End If
                                 Else
-                                    If Not General.FieldValue Is Nothing And General.DisplayValue Is Nothing And Not General.DisplayName Is Nothing Then
-                                        If General.FieldValue.Length = General.DisplayValue.Length Then
-                                            If (form.GetFieldType(General.FieldName) = AcroFields.FIELD_TYPE_LIST Or form.GetFieldType(General.FieldName) = AcroFields.FIELD_TYPE_COMBO) And General.FieldValue.Length = General.DisplayName.Length And General.FieldValue.Length >= 1 Then
-                                                form.SetListOption(General.FieldName & "", FDFCheckCharReverse2(General.FieldValue), FDFCheckCharReverse2(General.DisplayName))
+                                    If Not thisField.FieldValue Is Nothing And thisField.DisplayValue Is Nothing And Not thisField.DisplayName Is Nothing Then
+                                        If thisField.FieldValue.Length = thisField.DisplayValue.Length Then
+                                            If (form.GetFieldType(thisField.FieldName) = AcroFields.FIELD_TYPE_LIST Or form.GetFieldType(thisField.FieldName) = AcroFields.FIELD_TYPE_COMBO) And thisField.FieldValue.Length = thisField.DisplayName.Length And thisField.FieldValue.Length >= 1 Then
+                                                form.SetListOption(thisField.FieldName & "", FDFCheckCharReverse2(thisField.FieldValue), FDFCheckCharReverse2(thisField.DisplayName))
                                             Else
-                                                form.SetField(General.FieldName & "", FDFCheckCharReverse(General.FieldValue(0)))
+                                                form.SetField(thisField.FieldName & "", FDFCheckCharReverse(thisField.FieldValue(0)))
                                             End If
                                         End If
                                     Else
-                                        If Not General.FieldValue Is Nothing Then
-                                            If General.FieldValue.Length = 1 Then
-                                                form.SetField(General.FieldName & "", FDFCheckCharReverse(General.FieldValue(0) & ""))
-                                            ElseIf General.FieldValue.Length > 0 Then
-                                                If (form.GetFieldType(General.FieldName) = AcroFields.FIELD_TYPE_LIST Or form.GetFieldType(General.FieldName) = AcroFields.FIELD_TYPE_COMBO) And General.FieldValue.Length = General.DisplayName.Length And General.FieldValue.Length >= 1 Then
-                                                    form.SetListOption(General.FieldName & "", FDFCheckCharReverse2(General.FieldValue), FDFCheckCharReverse2(General.DisplayName))
+                                        If Not thisField.FieldValue Is Nothing Then
+                                            If thisField.FieldValue.Length = 1 Then
+                                                form.SetField(thisField.FieldName & "", FDFCheckCharReverse(thisField.FieldValue(0) & ""))
+                                            ElseIf thisField.FieldValue.Length > 0 Then
+                                                If (form.GetFieldType(thisField.FieldName) = AcroFields.FIELD_TYPE_LIST Or form.GetFieldType(thisField.FieldName) = AcroFields.FIELD_TYPE_COMBO) And thisField.FieldValue.Length = thisField.DisplayName.Length And thisField.FieldValue.Length >= 1 Then
+                                                    form.SetListOption(thisField.FieldName & "", FDFCheckCharReverse2(thisField.FieldValue), FDFCheckCharReverse2(thisField.DisplayName))
                                                 End If
-                                                form.SetField(General.FieldName & "", FDFCheckCharReverse(General.FieldValue(0)))
+                                                form.SetField(thisField.FieldName & "", FDFCheckCharReverse(thisField.FieldValue(0)))
                                             End If
                                         End If
                                     End If
                                 End If
                             Else
-                                If Not General.DisplayValue Is Nothing And Not General.DisplayName Is Nothing Then
-                                    If General.DisplayName.Length = General.DisplayValue.Length Then
-                                        If (form.GetFieldType(General.FieldName) = AcroFields.FIELD_TYPE_LIST Or form.GetFieldType(General.FieldName) = AcroFields.FIELD_TYPE_COMBO) And General.FieldValue.Length = General.DisplayName.Length And General.FieldValue.Length >= 1 Then
-                                            form.SetListOption(General.FieldName & "", FDFCheckCharReverse2(General.DisplayValue), FDFCheckCharReverse2(General.DisplayName))
+                                If Not thisField.DisplayValue Is Nothing And Not thisField.DisplayName Is Nothing Then
+                                    If thisField.DisplayName.Length = thisField.DisplayValue.Length Then
+                                        If (form.GetFieldType(thisField.FieldName) = AcroFields.FIELD_TYPE_LIST Or form.GetFieldType(thisField.FieldName) = AcroFields.FIELD_TYPE_COMBO) And thisField.FieldValue.Length = thisField.DisplayName.Length And thisField.FieldValue.Length >= 1 Then
+                                            form.SetListOption(thisField.FieldName & "", FDFCheckCharReverse2(thisField.DisplayValue), FDFCheckCharReverse2(thisField.DisplayName))
                                         End If
-                                        form.SetField(General.FieldName & "", FDFCheckCharReverse(General.FieldValue(0)))
+                                        form.SetField(thisField.FieldName & "", FDFCheckCharReverse(thisField.FieldValue(0)))
                                     Else
-                                        If Not General.FieldValue Is Nothing Then
-                                            If General.FieldValue.Length = 1 Then
-                                                form.SetField(General.FieldName & "", FDFCheckCharReverse(General.FieldValue(0) & ""))
-                                            ElseIf General.FieldValue.Length > 0 Then
-                                                If (form.GetFieldType(General.FieldName) = AcroFields.FIELD_TYPE_LIST Or form.GetFieldType(General.FieldName) = AcroFields.FIELD_TYPE_COMBO) And General.FieldValue.Length = General.DisplayName.Length And General.FieldValue.Length >= 1 Then
-                                                    form.SetListOption(General.FieldName & "", FDFCheckCharReverse2(General.FieldValue), FDFCheckCharReverse2(General.DisplayName))
+                                        If Not thisField.FieldValue Is Nothing Then
+                                            If thisField.FieldValue.Length = 1 Then
+                                                form.SetField(thisField.FieldName & "", FDFCheckCharReverse(thisField.FieldValue(0) & ""))
+                                            ElseIf thisField.FieldValue.Length > 0 Then
+                                                If (form.GetFieldType(thisField.FieldName) = AcroFields.FIELD_TYPE_LIST Or form.GetFieldType(thisField.FieldName) = AcroFields.FIELD_TYPE_COMBO) And thisField.FieldValue.Length = thisField.DisplayName.Length And thisField.FieldValue.Length >= 1 Then
+                                                    form.SetListOption(thisField.FieldName & "", FDFCheckCharReverse2(thisField.FieldValue), FDFCheckCharReverse2(thisField.DisplayName))
                                                 End If
-                                                form.SetField(General.FieldName & "", FDFCheckCharReverse(General.FieldValue(0)))
+                                                form.SetField(thisField.FieldName & "", FDFCheckCharReverse(thisField.FieldValue(0)))
                                             End If
                                         End If
                                     End If
@@ -211,8 +211,7 @@ Partial Public Class FDFDoc_Class
             If Not ms Is Nothing Then
                 ' PDFData writes to the current document slot, while the form path came from
                 ' _FDF(0). The two differ once templates have been added.
-                Dim bPDFData As Byte() = Me.GetUsedBytesOnly(ms)
-                PDFData = bPDFData
+                PDFData = Me.GetUsedBytesOnly(ms)
 
                 ' The stream is left open, and the caller owns it and must dispose it.
                 Return ms

@@ -287,8 +287,8 @@ End Function
                 ' one from being added.
                 FoundField = False
 
-                tmpStr = CStr(Col.ColumnName & "")
-                tmpString = CStr(tmpStr)
+                tmpStr = Col.ColumnName & ""
+                tmpString = tmpStr
                 'Find the value of column CurRow in dataset:
                 If Not IsDBNull(Dr(tmpString)) Then
                     ' CStr formats numbers and dates with the current thread culture, so the same
@@ -298,7 +298,7 @@ End Function
                     Value = ""
                 End If
                 If Not Col.DataType Is Nothing Then
-                    tmpString2 = CStr(Col.DataType.ToString & "")
+                    tmpString2 = Col.DataType.ToString & ""
                     ' One line per column in the form name;value;type. For example, a column Age
                     ' holding 42 adds "Age;42;System.Int32" followed by CRLF.
                     aStr = aStr & tmpString & ";" & Value & ";" & tmpString2 & vbCrLf
@@ -449,7 +449,7 @@ End Function
     '**        end of fields in the current FDFDoc, or Nothing if there was an error.
     '-------------------------------------------------------------------------------
     Public Function FDFNextFieldName(ByVal bstrFieldName As String, Optional ByVal CaseSensitive As Boolean = False) As String
-        Dim iTmpFlag As Boolean = False 'set when found field.
+        Dim matchFound As Boolean = False 'set when found field.
         Dim iCurField As FDFField
         Try
             ' An empty name returns Nothing instead of the first field, so the first name has to
@@ -461,18 +461,18 @@ End Function
                     ' This is checked before the comparison, so the name returned is the entry
                     ' right after the first match. Names must be unique for stepping to end: with
                     ' A, B, A, C, asking for A always gives B, and C is never reached.
-                    If iTmpFlag Then
+                    If matchFound Then
                         Return CStr(iCurField.FieldName & "")
                     End If
                     If CaseSensitive Then
                         If iCurField.FieldName = bstrFieldName Then
                             'return next variable.
-                            iTmpFlag = True
+                            matchFound = True
                         End If
                     Else
                         'Not case sensitive.
                         If LCase(iCurField.FieldName) = LCase(bstrFieldName) Then
-                            iTmpFlag = True
+                            matchFound = True
                         End If
                     End If
                 Next
@@ -482,7 +482,7 @@ End Function
             End If
             'Reached the end of the list and no matching field found, so
             'return empty string:
-            If iTmpFlag = False Or _FDF(_CurFDFDoc).struc_FDFFields IsNot Nothing Then
+            If matchFound = False Or _FDF(_CurFDFDoc).struc_FDFFields IsNot Nothing Then
                 ' This is also reached when the matched field is the last one, so "" means both
                 ' end of list and name not found.
                 Return ""
