@@ -38,7 +38,7 @@ Public Class FDFApp_Class
         End Get
     End Property
 
-    ' FDFDoc_Class.21.vb imports this class and calls none of its members, so it holds none.
+    ' FDFDoc_Class.XmlFieldWriters.vb imports this class and calls none of its members, so it holds none.
     Public Class ConvertEncoding
     End Class
 

@@ -15,7 +15,7 @@ Partial Public Class FDFDoc_Class
 
 #Region " Local variables and classes"
 
-    ' _FDF, _CurFDFDoc and _FDFErrors are declared in FDFDoc_Class.30.vb.
+    ' _FDF, _CurFDFDoc and _FDFErrors are declared in FDFDoc_Class.CoreTypes.vb.
     ' _CurFDFDoc must be a valid index into _FDF when submit URLs are set, since the action list
     ' is read from that entry.
 
