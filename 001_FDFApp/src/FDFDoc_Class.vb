@@ -88,9 +88,9 @@ Partial Public Class FDFDoc_Class
                     ' removes at the ends but keeps in the middle. A DBNull in a name column makes
                     ' CStr throw here, outside the per-row Try, so the outer Catch ends the whole
                     ' batch. Rows already written stay on disk.
-                    For Each Str_FieldFldName In FileName_FieldNames
-                        FileNameStr &= "_" & CStr(oRow.Item(Str_FieldFldName))
-                    Next Str_FieldFldName
+                    For Each nameColumn In FileName_FieldNames
+                        FileNameStr &= "_" & CStr(oRow.Item(nameColumn))
+                    Next nameColumn
 
                     FileNameStr = FileNameStr.TrimStart("_").TrimEnd("_")
                     FileNameStr = FileNameCheck(FileNameStr)
@@ -108,19 +108,17 @@ Partial Public Class FDFDoc_Class
                         ' A new FDFDoc_Class is made for each row, so field values from an earlier
                         ' row cannot carry into this one.
                         Dim FDF_Class As FDFDoc_Class = New FDFDoc_Class
-                        Dim FDFApp_Obj As FDFApp_Class = New FDFApp_Class
 
                         FDF_Class.FDFSetValuesFromDataRow(oRow, Nothing)
                         ' First, Try to set the field's value based upon FDF data for the specified field name
                         Dim FDFFields() As FDFApp.FDFDoc_Class.FDFField = FDF_Class.FDFGetFields("")
 
-                        Dim dataFields As New AcroFields.Item
+                        Dim dataFields As AcroFields.Item
 
                         ' Only names that exist as fields in the template are set; other data
                         ' fields are ignored. Where a field has several values, only the first
                         ' one, FieldValue(0), becomes the field value.
                         For Each AcroFormField In FDFFields
-                            dataFields = New AcroFields.Item
                             dataFields = PDFAcroFields_Class.GetFieldItem(AcroFormField.FieldName)
                             If dataFields Is Nothing = False Then
                                 If AcroFormField.FieldName Is Nothing = False Then
@@ -244,9 +242,9 @@ Partial Public Class FDFDoc_Class
                     End If
 
                     FileNameStr = ""
-                    For Each Str_FieldFldName In FileName_FieldNames
-                        FileNameStr &= "_" & CStr(oRow.Item(Str_FieldFldName))
-                    Next Str_FieldFldName
+                    For Each nameColumn In FileName_FieldNames
+                        FileNameStr &= "_" & CStr(oRow.Item(nameColumn))
+                    Next nameColumn
 
                     FileNameStr = FileNameStr.TrimStart("_").TrimEnd("_")
                     FileNameStr = FileNameCheck(FileNameStr)
@@ -259,16 +257,14 @@ Partial Public Class FDFDoc_Class
                         Dim Stamper_Class As PdfStamper = New PdfStamper(reader, newPDFMemoryStream)
                         Dim PDFAcroFields_Class As AcroFields = Stamper_Class.AcroFields
                         Dim FDF_Class As FDFDoc_Class = New FDFDoc_Class
-                        Dim FDFApp_Obj As FDFApp_Class = New FDFApp_Class
 
                         FDF_Class.FDFSetValuesFromDataRow(oRow, Nothing)
                         ' First, Try to set the field's value based upon FDF data for the specified field name
                         Dim FDFFields() As FDFApp.FDFDoc_Class.FDFField = FDF_Class.FDFGetFields("")
 
-                        Dim dataFields As New AcroFields.Item
+                        Dim dataFields As AcroFields.Item
 
                         For Each AcroFormField In FDFFields
-                            dataFields = New AcroFields.Item
                             dataFields = PDFAcroFields_Class.GetFieldItem(AcroFormField.FieldName)
                             If dataFields Is Nothing = False Then
                                 If AcroFormField.FieldName Is Nothing = False Then
@@ -386,7 +382,6 @@ Partial Public Class FDFDoc_Class
         End If
 
         Dim tmpStreamPDF As MemoryStream
-        Dim tmpStreamPDFFileName As String = newPDFFile
 
         Dim reader As PdfReader
         ' An empty or Nothing password opens the template plainly. Any other password is turned
@@ -464,7 +459,6 @@ Partial Public Class FDFDoc_Class
         Dim BlankPDFFileLocation As String = ""
 
 
-        Dim FDFApp_Obj As FDFApp_Class = New FDFApp_Class
         If BlankPDFFileLocation = "" Then
             Dim reader As PdfReader = Nothing
             ' A supplied stream always takes priority. The template named by _FDF(0).FileName is

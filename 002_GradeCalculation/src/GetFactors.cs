@@ -28,14 +28,14 @@ namespace GradeCalculation
             // with no commodity never matches, even when c.CommodityId is itself null. Type is
             // compared case-sensitively with "Required".
             var returns = allDefinitions.cafTypes.Where(x => (x.ACCAbbreviation.CommodityId == c.CommodityId && x.ACCAbbreviation.CommodityId != null && x.Type == "Required"));
-            foreach (CommodityAnalyticalFactor index in returns)
+            foreach (CommodityAnalyticalFactor row in returns)
             {
                 // Keeps the first occurrence of each FactorId, in source order. Duplicates come
                 // from several rows sharing a factor, e.g. ids 5, 9, 5 give [5, 9]. List.Contains
                 // makes this quadratic in the number of matches.
-                if (!LongReturns.Contains(index.FactorId))
+                if (!LongReturns.Contains(row.FactorId))
                 {
-                    LongReturns.Add(index.FactorId);
+                    LongReturns.Add(row.FactorId);
                 }
             }
             // Returns an empty list, never null, when no row matches.
@@ -46,11 +46,11 @@ namespace GradeCalculation
         {
             List<long> LongReturns = new List<long>();
             var returns = allDefinitions.cafTypes.Where(x => (x.ACCAbbreviation.CommodityId == c.CommodityId && x.ACCAbbreviation.CommodityId != null && x.Type == "Optional"));
-            foreach (CommodityAnalyticalFactor index in returns)
+            foreach (CommodityAnalyticalFactor row in returns)
             {
-                if (!LongReturns.Contains(index.FactorId))
+                if (!LongReturns.Contains(row.FactorId))
                 {
-                    LongReturns.Add(index.FactorId);
+                    LongReturns.Add(row.FactorId);
                 }
             }
             return LongReturns;
@@ -60,11 +60,11 @@ namespace GradeCalculation
         {
             List<long> LongReturns = new List<long>();
             var returns = allDefinitions.cafTypes.Where(x => (x.ACCAbbreviation.CommodityId == c.CommodityId && x.ACCAbbreviation.CommodityId != null && x.Type == "Extra"));
-            foreach (CommodityAnalyticalFactor index in returns)
+            foreach (CommodityAnalyticalFactor row in returns)
             {
-                if (!LongReturns.Contains(index.FactorId))
+                if (!LongReturns.Contains(row.FactorId))
                 {
-                    LongReturns.Add(index.FactorId);
+                    LongReturns.Add(row.FactorId);
                 }
             }
             return LongReturns;
@@ -76,11 +76,11 @@ namespace GradeCalculation
             // Only the ClassId column is compared, so a row that matches by commodity or subclass
             // but has no ClassId is not returned here.
             var returns = allDefinitions.cafTypes.Where(x => (x.ACCAbbreviation.ClassId == c.ClassId && x.ACCAbbreviation.ClassId != null && x.Type == "Required"));
-            foreach (CommodityAnalyticalFactor index in returns)
+            foreach (CommodityAnalyticalFactor row in returns)
             {
-                if (!LongReturns.Contains(index.FactorId))
+                if (!LongReturns.Contains(row.FactorId))
                 {
-                    LongReturns.Add(index.FactorId);
+                    LongReturns.Add(row.FactorId);
                 }
             }
             return LongReturns;
@@ -90,11 +90,11 @@ namespace GradeCalculation
         {
             List<long> LongReturns = new List<long>();
             var returns = allDefinitions.cafTypes.Where(x => (x.ACCAbbreviation.ClassId == c.ClassId && x.ACCAbbreviation.ClassId != null && x.Type == "Optional"));
-            foreach (CommodityAnalyticalFactor index in returns)
+            foreach (CommodityAnalyticalFactor row in returns)
             {
-                if (!LongReturns.Contains(index.FactorId))
+                if (!LongReturns.Contains(row.FactorId))
                 {
-                    LongReturns.Add(index.FactorId);
+                    LongReturns.Add(row.FactorId);
                 }
             }
             return LongReturns;
@@ -104,11 +104,11 @@ namespace GradeCalculation
         {
             List<long> LongReturns = new List<long>();
             var returns = allDefinitions.cafTypes.Where(x => (x.ACCAbbreviation.ClassId == c.ClassId && x.ACCAbbreviation.ClassId != null && x.Type == "Extra"));
-            foreach (CommodityAnalyticalFactor index in returns)
+            foreach (CommodityAnalyticalFactor row in returns)
             {
-                if (!LongReturns.Contains(index.FactorId))
+                if (!LongReturns.Contains(row.FactorId))
                 {
-                    LongReturns.Add(index.FactorId);
+                    LongReturns.Add(row.FactorId);
                 }
             }
             return LongReturns;
@@ -121,11 +121,11 @@ namespace GradeCalculation
             // merged in, so a caller that wants every level must call each overload and combine
             // the results.
             var returns = allDefinitions.cafTypes.Where(x => (x.ACCAbbreviation.SubclassId == s.SubclassId && x.ACCAbbreviation.SubclassId != null && x.Type == "Required"));
-            foreach (CommodityAnalyticalFactor index in returns)
+            foreach (CommodityAnalyticalFactor row in returns)
             {
-                if (!LongReturns.Contains(index.FactorId))
+                if (!LongReturns.Contains(row.FactorId))
                 {
-                    LongReturns.Add(index.FactorId);
+                    LongReturns.Add(row.FactorId);
                 }
             }
             return LongReturns;
@@ -135,11 +135,11 @@ namespace GradeCalculation
         {
             List<long> LongReturns = new List<long>();
             var returns = allDefinitions.cafTypes.Where(x => (x.ACCAbbreviation.SubclassId == s.SubclassId && x.ACCAbbreviation.SubclassId != null && x.Type == "Optional"));
-            foreach (CommodityAnalyticalFactor index in returns)
+            foreach (CommodityAnalyticalFactor row in returns)
             {
-                if (!LongReturns.Contains(index.FactorId))
+                if (!LongReturns.Contains(row.FactorId))
                 {
-                    LongReturns.Add(index.FactorId);
+                    LongReturns.Add(row.FactorId);
                 }
             }
             return LongReturns;
@@ -149,11 +149,11 @@ namespace GradeCalculation
         {
             List<long> LongReturns = new List<long>();
             var returns = allDefinitions.cafTypes.Where(x => (x.ACCAbbreviation.SubclassId == s.SubclassId && x.ACCAbbreviation.SubclassId != null && x.Type == "Extra"));
-            foreach (CommodityAnalyticalFactor index in returns)
+            foreach (CommodityAnalyticalFactor row in returns)
             {
-                if (!LongReturns.Contains(index.FactorId))
+                if (!LongReturns.Contains(row.FactorId))
                 {
-                    LongReturns.Add(index.FactorId);
+                    LongReturns.Add(row.FactorId);
                 }
             }
             return LongReturns;

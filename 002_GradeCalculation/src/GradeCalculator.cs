@@ -332,8 +332,7 @@ namespace GradeCalculation
                         maxGradeValue = kvp.Value;
                     }
                 }
-                long gradeValue = maxGradeValue;
-                gradeData.Grade = gradeValue.ToString();
+                gradeData.Grade = maxGradeValue.ToString();
             }
 
             // Missing required factors replace even "Sample Grade" with the type name, marking the
@@ -390,7 +389,7 @@ namespace GradeCalculation
             {
                 if (factorValues.ContainsKey(240))
                  {
-                    bool isZero = true;
+                    bool glutenNotExceeded = true;
                     double glutenValue = factorValues[240];
                     List<double> foreignMaterials = new List<double>();
                     if(factorValues.ContainsKey(67))
@@ -429,16 +428,16 @@ namespace GradeCalculation
                     {
                         foreignMaterials.Add(factorValues[567]);                            
                     }
-                    // With none of the listed factors present, isZero stays true and the custom
+                    // With none of the listed factors present, glutenNotExceeded stays true and the custom
                     // limits apply.
                     foreach (double item in foreignMaterials)
                     {
                         if (item > glutenValue)
                         {
-                            isZero = false;
+                            glutenNotExceeded = false;
                         }
                     }
-                    if(isZero)
+                    if(glutenNotExceeded)
                     {
                         factorLimitList = factorLimitList.Where(x => x.IsCustom == true).ToList();
                     }
@@ -1292,23 +1291,19 @@ namespace GradeCalculation
                 {
                     if ((factor.FactorId == 350) || (factor.FactorId == 390) || (factor.FactorId == 522))
                     {
-                        string certText = factor.CertificateText;
-                        data.CertificateText.Add(certText);
+                        data.CertificateText.Add(factor.CertificateText);
                     }
                     if (factor.FactorId == 159)
                     {
-                        string certText = factor.Abbreviation;
-                        data.CertificateText.Add(certText);
+                        data.CertificateText.Add(factor.Abbreviation);
                     }
                     if (factor.FactorId == 216)
                     {
-                        string certText = factor.Abbreviation;
-                        data.CertificateText.Add(certText);
+                        data.CertificateText.Add(factor.Abbreviation);
                     }
                     if (factor.FactorId == 614)
                     {
-                        string certText = factor.Abbreviation;
-                        data.CertificateText.Add(certText);
+                        data.CertificateText.Add(factor.Abbreviation);
                     }
                     // Factor 146 also has "XX" handling below, so its text can be added twice when
                     // it holds "XX".
@@ -1330,49 +1325,49 @@ namespace GradeCalculation
                             // Convert.ToInt32 needs a whole number string, so plumpness must use a
                             // precision with no decimal point (e.g. WHOLE). "62" gives "Plump 61
                             // to 65 percent."; a value over 100 gives an empty string.
-                            int val = Convert.ToInt32(ifd.DisplayValue);
+                            int plumpPercent = Convert.ToInt32(ifd.DisplayValue);
                             string plump = "";
-                            if (val < 50)
+                            if (plumpPercent < 50)
                             {
                                 plump = "Plump Below 50 percent.";
                             }
-                            else if (val <= 55)
+                            else if (plumpPercent <= 55)
                             {
                                 plump = "Plump 50 to 55 percent.";                                
                             }
-                            else if (val <= 60)
+                            else if (plumpPercent <= 60)
                             {
                                 plump = "Plump 56 to 60 percent.";                                
                             }
-                            else if (val <= 65)
+                            else if (plumpPercent <= 65)
                             {
                                 plump = "Plump 61 to 65 percent.";                                
                             }
-                            else if (val <= 70)
+                            else if (plumpPercent <= 70)
                             {
                                 plump = "Plump 66 to 70 percent.";                                
                             }
-                            else if (val <= 75)
+                            else if (plumpPercent <= 75)
                             {
                                 plump = "Plump 71 to 75 percent.";                                
                             }
-                            else if (val <= 80)
+                            else if (plumpPercent <= 80)
                             {
                                 plump = "Plump 76 to 80 percent.";                                
                             }
-                            else if (val <= 85)
+                            else if (plumpPercent <= 85)
                             {
                                 plump = "Plump 81 to 85 percent.";                                
                             }
-                            else if (val <= 90)
+                            else if (plumpPercent <= 90)
                             {
                                 plump = "Plump 86 to 90 percent.";
                             }
-                            else if (val <= 95)
+                            else if (plumpPercent <= 95)
                             {
                                 plump = "Plump 91 to 95 percent.";
                             }
-                            else if (val <= 100)
+                            else if (plumpPercent <= 100)
                             {
                                 plump = "Plump 96 to 100 percent.";
                             }
@@ -1409,8 +1404,7 @@ namespace GradeCalculation
                     }
                     else if (factor.CertificateText == "IDK")
                     {
-                        string certText = factor.Abbreviation;
-                        data.CertificateText.Add(certText);
+                        data.CertificateText.Add(factor.Abbreviation);
                     }
                 }
 
@@ -1867,32 +1861,32 @@ namespace GradeCalculation
             {
                 data.Grade = "Sample Grade";
             }
-            InspectionFactorData ifd = new InspectionFactorData();
-            ifd.FactorId = 521;
-            ifd.Value = Convert.ToDouble(StonesValues["ct"]);
-            ifd.Units = "ct";
-            ifd.Precision = ctLimit.Precision;
-            ifd.DisplayValue = FormatData(ifd);
-            if (string.IsNullOrWhiteSpace(ifd.DisplayValue))
+            InspectionFactorData countData = new InspectionFactorData();
+            countData.FactorId = 521;
+            countData.Value = Convert.ToDouble(StonesValues["ct"]);
+            countData.Units = "ct";
+            countData.Precision = ctLimit.Precision;
+            countData.DisplayValue = FormatData(countData);
+            if (string.IsNullOrWhiteSpace(countData.DisplayValue))
             {
-                ifd.DisplayValue = ifd.Value.ToString();
+                countData.DisplayValue = countData.Value.ToString();
             }
-            ifd.CertificateText = StonesCertText(ifd);
-            data.CertificateText.Add(ifd.CertificateText);
-            this.FactorDataList.Add(ifd);
-            InspectionFactorData ifd1 = new InspectionFactorData();
-            ifd1.FactorId = 521;
-            ifd1.Value = Convert.ToDouble(StonesValues["%"]);
-            ifd1.Units = "%";
-            ifd1.Precision = percentLimit.Precision;
-            ifd1.DisplayValue = FormatData(ifd1);
-            if (string.IsNullOrWhiteSpace(ifd1.DisplayValue))
+            countData.CertificateText = StonesCertText(countData);
+            data.CertificateText.Add(countData.CertificateText);
+            this.FactorDataList.Add(countData);
+            InspectionFactorData percentData = new InspectionFactorData();
+            percentData.FactorId = 521;
+            percentData.Value = Convert.ToDouble(StonesValues["%"]);
+            percentData.Units = "%";
+            percentData.Precision = percentLimit.Precision;
+            percentData.DisplayValue = FormatData(percentData);
+            if (string.IsNullOrWhiteSpace(percentData.DisplayValue))
             {
-                ifd1.DisplayValue = ifd1.Value.ToString();
+                percentData.DisplayValue = percentData.Value.ToString();
             }
-            ifd1.CertificateText = StonesCertText(ifd1);
-            data.CertificateText.Add(ifd1.CertificateText);
-            this.FactorDataList.Add(ifd1);
+            percentData.CertificateText = StonesCertText(percentData);
+            data.CertificateText.Add(percentData.CertificateText);
+            this.FactorDataList.Add(percentData);
         }
 
         /// <summary>

@@ -133,52 +133,52 @@ namespace FeeCalculation
             // This counts all Extra and UserDefined factors. The factors counted below are then
             // taken off, so the result counts only extra factors that are not on that list.
             Int64 extraFactorCount = insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Count + insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Count;
-            Int64 extraAflatCount = insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "PROT").ToList().Count;
+            Int64 excludedExtraFactorCount = insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "PROT").ToList().Count;
             
-            extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "PROT").ToList().Count;
-            extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "DON").ToList().Count;
-            extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "DON").ToList().Count;
-            extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "OIL").ToList().Count;
-            extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "OIL").ToList().Count;
-            extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "IDK").ToList().Count;
-            extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "DHV").ToList().Count;
-            extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "AFLA").ToList().Count;
-            extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "AFLA").ToList().Count;
+            excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "PROT").ToList().Count;
+            excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "DON").ToList().Count;
+            excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "DON").ToList().Count;
+            excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "OIL").ToList().Count;
+            excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "OIL").ToList().Count;
+            excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "IDK").ToList().Count;
+            excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "DHV").ToList().Count;
+            excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "AFLA").ToList().Count;
+            excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "AFLA").ToList().Count;
             // For this ACC only, a further set of abbreviations is also kept out of the
             // extra-factor count.
             if (insp.ACCAbbreviationId == 8)
             {
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "BLY").ToList().Count;
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "K").ToList().Count;
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "C").ToList().Count;
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "FLAX").ToList().Count;
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "O").ToList().Count;
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "RYE").ToList().Count;
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "S").ToList().Count;
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "SB").ToList().Count;
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "SF").ToList().Count;
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "TRIT").ToList().Count;
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "WHT").ToList().Count;
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "OG").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "BLY").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "K").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "C").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "FLAX").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "O").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "RYE").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "S").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "SB").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "SF").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "TRIT").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "WHT").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "Extra").ToList().Where(x => x.Factor.Abbreviation == "OG").ToList().Count;
 
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "BLY").ToList().Count;
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "K").ToList().Count;
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "C").ToList().Count;
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "FLAX").ToList().Count;
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "O").ToList().Count;
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "RYE").ToList().Count;
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "S").ToList().Count;
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "SB").ToList().Count;
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "SF").ToList().Count;
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "TRIT").ToList().Count;
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "WHT").ToList().Count;
-                extraAflatCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "OG").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "BLY").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "K").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "C").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "FLAX").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "O").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "RYE").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "S").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "SB").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "SF").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "TRIT").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "WHT").ToList().Count;
+                excludedExtraFactorCount += insp.InspectionFactorDatas.Where(x => x.DisplayType == "UserDefined").ToList().Where(x => x.Factor.Abbreviation == "OG").ToList().Count;
 
             }
             
             // Example: with 3 Extra factors, one of them PROT, and 1 UserDefined factor, the
             // result is 4 - 1 = 3.
-            extraFactorCount = extraFactorCount - extraAflatCount;
+            extraFactorCount = extraFactorCount - excludedExtraFactorCount;
 
             // factorExtra is fixed here and is used only by the "f2factor#" condition. Actions
             // never change it.
@@ -311,16 +311,16 @@ namespace FeeCalculation
                             }
 
                             char[] testNumbers2 = { '1', '2', '3', '4', '5', '6' };
-                            Boolean testBest = false;
+                            Boolean hasNumericGrade = false;
                             foreach (char num in testNumbers2)
                             {
                                 if (insp.GrainGrade.Contains(num))
                                 {
-                                    testBest = true;
+                                    hasNumericGrade = true;
                                 }
                             }
 
-                            if (testBest)
+                            if (hasNumericGrade)
                             {
                                 continue;
                             }
@@ -334,19 +334,19 @@ namespace FeeCalculation
                                 continue;
                             }
 
-                            Boolean testIf = false;
+                            Boolean hasReinspectedRequiredFactor = false;
                             foreach (InspectionFactorData factor in insp.InspectionFactorDatas)
                             {
                                 // Only required factors that were reinspected count toward a grade
                                 // reinspection.
                                 if (factor.IsReinspected && factor.DisplayType == "Required" && factor.IsReinspected)
                                 {
-                                    testIf = true;
+                                    hasReinspectedRequiredFactor = true;
                                     break;
                                 }
                             }
                             
-                            if (!testIf)
+                            if (!hasReinspectedRequiredFactor)
                             {
                                 continue;
                             }
@@ -435,7 +435,7 @@ namespace FeeCalculation
                             continue;
 
                         case "acc":
-                            string[] accId = condition.Value.Split(',');
+                            string[] accIds = condition.Value.Split(',');
 
                             if (insp.ACCAbbreviation == null)
                             {
@@ -445,12 +445,12 @@ namespace FeeCalculation
                             // Each comma-separated id is tried first as an ACC id, then as a
                             // commodity id through the subclass and then the class. The first
                             // match ends the loop, so one condition adds at most one true.
-                            foreach (string _accId in accId)
+                            foreach (string accId in accIds)
                             {
                                 if (insp.ACCAbbreviation.ClassId != null)
                                 {
                                     Class tempClass = classList.Where(x => x.ClassId == insp.ACCAbbreviation.ClassId).FirstOrDefault();
-                                    if (tempClass.Abbreviation == insp.ACCAbbreviation.Abbreviation && insp.ACCAbbreviationId == Convert.ToInt64(_accId))
+                                    if (tempClass.Abbreviation == insp.ACCAbbreviation.Abbreviation && insp.ACCAbbreviationId == Convert.ToInt64(accId))
                                     {
                                         trueCount.Add(true);
                                         break;
@@ -460,14 +460,14 @@ namespace FeeCalculation
                                 if (insp.ACCAbbreviation.SubclassId != null)
                                 {
                                     Subclass tempSubclass = subclassList.Where(x => x.SubclassId == insp.ACCAbbreviation.SubclassId).FirstOrDefault();
-                                    if (tempSubclass.Abbreviation == insp.ACCAbbreviation.Abbreviation && insp.ACCAbbreviationId == Convert.ToInt64(_accId))
+                                    if (tempSubclass.Abbreviation == insp.ACCAbbreviation.Abbreviation && insp.ACCAbbreviationId == Convert.ToInt64(accId))
                                     {
                                         trueCount.Add(true);
                                         break;
                                     }
                                 }
 
-                                if (insp.ACCAbbreviationId == Convert.ToInt64(_accId))
+                                if (insp.ACCAbbreviationId == Convert.ToInt64(accId))
                                 {
                                     trueCount.Add(true);
                                     break;
@@ -485,7 +485,7 @@ namespace FeeCalculation
                                         insp.ACCAbbreviation.Subclass = tempSubclass;
 
                                     }
-                                    if (insp.ACCAbbreviation.Subclass.Class.Commodity.CommodityId == Convert.ToInt64(_accId))
+                                    if (insp.ACCAbbreviation.Subclass.Class.Commodity.CommodityId == Convert.ToInt64(accId))
                                     {
                                         trueCount.Add(true);
                                         break;
@@ -501,7 +501,7 @@ namespace FeeCalculation
                                         Class tempClass = classList.Where(x => x.ClassId == insp.ACCAbbreviation.ClassId).FirstOrDefault();
                                         insp.ACCAbbreviation.Class = tempClass;
                                     }
-                                    if (insp.ACCAbbreviation.Class.Commodity.CommodityId == Convert.ToInt64(_accId))
+                                    if (insp.ACCAbbreviation.Class.Commodity.CommodityId == Convert.ToInt64(accId))
                                     {
                                         trueCount.Add(true);
                                         break;
@@ -531,7 +531,7 @@ namespace FeeCalculation
 
                             // The value is compared as the count of UserDefined factors, taken
                             // before the rule loop.
-                            if (((int)factorExtra) != Convert.ToInt64(condition.Value))
+                            if (factorExtra != Convert.ToInt64(condition.Value))
                             {
                                 continue;
                             }
@@ -778,7 +778,7 @@ namespace FeeCalculation
                 // fees apart from delivery.
                 if (insp.IsImported != null)
                 {
-                    if ((Boolean)insp.IsImported == true)
+                    if (insp.IsImported == true)
                     {
                         importedCheck = false;
                     }
@@ -903,7 +903,6 @@ namespace FeeCalculation
 
             decimal subTotal = 0;
 
-            //04/30/2014 SCR#2052
             bool first = true;
 
             //Convert the list into an invoice
@@ -921,7 +920,6 @@ namespace FeeCalculation
                     lineItem.Invoice = invoice;
                     lineItem.Name = fee.FeeName;
 
-                    //#4219 
                     decimal feeAmount = (decimal)fee.Amount;
                     // Barge per-bushel fees are charged per started thousand bushels. Example:
                     // 2,500 bu becomes 3 units at fee.Amount, plus the rounded barge user-fee
@@ -930,26 +928,23 @@ namespace FeeCalculation
                     {                    
                         if (insp.Bushels != null && (double)insp.Bushels > 0 && insp.Bushels.HasValue && !isSampleOnly)
                         {
-                            double countBu = (double)insp.Bushels / 1000;
-                            int incbushels = (int)countBu;
+                            int thousandBushelUnits = (int)((double)insp.Bushels / 1000);
 
                             // Any remainder left after whole thousands counts as one more unit.
-                            double? rdbu = insp.Bushels % 1000;
-                            if (rdbu > 0)
+                            double? bushelRemainder = insp.Bushels % 1000;
+                            if (bushelRemainder > 0)
                             {
-                                incbushels += 1;
+                                thousandBushelUnits += 1;
                             }
 
-                            feeAmount = (decimal)fee.Amount * incbushels;
+                            feeAmount = (decimal)fee.Amount * thousandBushelUnits;
                             feeAmount += Math.Round((decimal)1654.70, 0, MidpointRounding.AwayFromZero) * 0.011M;
 
-                            //#5247
                             lineItem.Identification = "(" + insp.Bushels + ") " + lineItem.Identification;                      
                         }
 
                     }
 
-                    //#5247
                     if (isSampleOnly && fee.Units == "BU" && fee.FeeName.Contains("Barge"))
                     {
                         feeAmount += Math.Round((decimal)1654.70, 0, MidpointRounding.AwayFromZero) * 0.011M;
@@ -976,7 +971,7 @@ namespace FeeCalculation
                     lineItem.TotalAmount = lineItem.Price * lineItem.Quantity;
                     lineItem.Units = fee.Units;
 
-                    subTotal = subTotal + (decimal)lineItem.TotalAmount;
+                    subTotal = subTotal + lineItem.TotalAmount;
 
 
                     // The user fee goes only on the first non-null line item, so the order of the
@@ -988,12 +983,12 @@ namespace FeeCalculation
                         {
 
                             char[] testNumbers = { '1', '2', '3', '4', '5', '6' };
-                            Boolean testBest = false;
+                            Boolean isGraded = false;
                             foreach (char num in testNumbers)
                             {
                                 if (insp.GrainGrade.Contains(num))
                                 {
-                                    testBest = true;
+                                    isGraded = true;
                                 }
                             }
 
@@ -1001,7 +996,7 @@ namespace FeeCalculation
                             // This decides whether composites scale the fee by quantity.
                             if (insp.GrainGrade == "Sample Grade")
                             {
-                                testBest = true;
+                                isGraded = true;
                             }
 
                             if (insp.CompanyCarrierSampleMethod == null)
@@ -1031,25 +1026,25 @@ namespace FeeCalculation
                                         break;
 
                                     case "bins":
-                                        Double bckmk1 = 0;
+                                        Double tonnesPerBushel = 0;
                                         // The factor depends on the commodity named in the grade
                                         // text, so barley is checked before wheat and soybeans.
                                         if (insp.GradeText.ToLower().Contains("barley"))
                                         {
-                                            bckmk1 = 0.021772;
+                                            tonnesPerBushel = 0.021772;
                                         }
                                         else if (insp.GradeText.ToLower().Contains("wheat") || insp.GradeText.ToLower().Contains("soybeans"))
                                         {
-                                            bckmk1 = 0.0272155;
+                                            tonnesPerBushel = 0.0272155;
                                         }
                                         else
                                         {
-                                            bckmk1 = .0254;
+                                            tonnesPerBushel = .0254;
                                         }
 
                                         if (insp.Bushels != null)
                                         {
-                                            lineItem.UserFeeAmount = (decimal)((insp.Bushels * bckmk1) * 0.011);
+                                            lineItem.UserFeeAmount = (decimal)((insp.Bushels * tonnesPerBushel) * 0.011);
                                         }
 
                                         if (lineItem.UserFeeAmount == null)
@@ -1096,7 +1091,7 @@ namespace FeeCalculation
 
                             // The fee is multiplied by quantity for graded composites, and for
                             // non-composite inspections with more than one unit.
-                            if ((testBest && (bool)insp.BoolComposite) || (insp.Quantity > 1 && (bool)insp.BoolComposite != true))
+                            if ((isGraded && (bool)insp.BoolComposite) || (insp.Quantity > 1 && (bool)insp.BoolComposite != true))
                             {
                                 lineItem.UserFeeAmount = lineItem.UserFeeAmount * insp.Quantity;
                             }
@@ -1115,7 +1110,7 @@ namespace FeeCalculation
                             // Each rate is rounded to cents on its own before summing. Only the
                             // result's sign is used: it sets the 0/1 flag, and the amount is not
                             // stored.
-                            taxAmount = taxAmount + (Decimal.Round(tax * (((decimal)lineItem.Price) * (decimal)lineItem.Quantity), 2));
+                            taxAmount = taxAmount + (Decimal.Round(tax * (lineItem.Price * lineItem.Quantity), 2));
                         }
 
                         if (taxAmount > 0)

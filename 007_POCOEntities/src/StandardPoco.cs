@@ -530,25 +530,25 @@ namespace POCO_Entities
         /// </summary>
         public InspectionCompanyConfig Clone()
         {
-            InspectionCompanyConfig _InspectionCompanyConfig = new InspectionCompanyConfig();
+            InspectionCompanyConfig newEntity = new InspectionCompanyConfig();
 
-            _InspectionCompanyConfig.BoolObsolete = this.BoolObsolete;
-            _InspectionCompanyConfig.BoolShowLogo = this.BoolShowLogo;
-            _InspectionCompanyConfig.CertPrefix = this.CertPrefix;
-            _InspectionCompanyConfig.DateOfObsolete = this.DateOfObsolete;
-            _InspectionCompanyConfig.FullAddress = this.FullAddress;
+            newEntity.BoolObsolete = this.BoolObsolete;
+            newEntity.BoolShowLogo = this.BoolShowLogo;
+            newEntity.CertPrefix = this.CertPrefix;
+            newEntity.DateOfObsolete = this.DateOfObsolete;
+            newEntity.FullAddress = this.FullAddress;
             // Assigned before InspectionCompanyId, so the fixup has already copied the company's
             // key. The next line then finds it equal and changes nothing.
-            _InspectionCompanyConfig.InspectionCompany = this.InspectionCompany;
-            _InspectionCompanyConfig.InspectionCompanyConfigId = this.InspectionCompanyConfigId;
-            _InspectionCompanyConfig.InspectionCompanyId = this.InspectionCompanyId;
-            _InspectionCompanyConfig.Logo = this.Logo;
-            _InspectionCompanyConfig.Name = this.Name;
-            _InspectionCompanyConfig.TopMarginBottom = this.TopMarginBottom;
-            _InspectionCompanyConfig.TopMarginTop = this.TopMarginTop;
-            _InspectionCompanyConfig.Watermark = this.Watermark;
+            newEntity.InspectionCompany = this.InspectionCompany;
+            newEntity.InspectionCompanyConfigId = this.InspectionCompanyConfigId;
+            newEntity.InspectionCompanyId = this.InspectionCompanyId;
+            newEntity.Logo = this.Logo;
+            newEntity.Name = this.Name;
+            newEntity.TopMarginBottom = this.TopMarginBottom;
+            newEntity.TopMarginTop = this.TopMarginTop;
+            newEntity.Watermark = this.Watermark;
             
-            return _InspectionCompanyConfig;
+            return newEntity;
 		}
                 
         #endregion        

@@ -1080,15 +1080,15 @@ namespace PDFCreation
             string lastChar = "";
             if (inspection.ACCAbbreviation.Abbreviation.ToUpper() == "BLY" || inspection.ACCAbbreviation.Abbreviation.ToUpper() == "XC" || inspection.ACCAbbreviation.Abbreviation.ToUpper() == "XGR" || inspection.ACCAbbreviation.Abbreviation.ToUpper() == "XWHT")
             {
-                foreach (var HazComments in inspection.InspectionRemarksSpecialGrades.Where(r => r.Remarks != null).ToList().OrderByDescending(x => x.Value))
+                foreach (var comments in inspection.InspectionRemarksSpecialGrades.Where(r => r.Remarks != null).ToList().OrderByDescending(x => x.Value))
                 {
-                    if (HazComments.FactorId != 614 && HazComments.FactorId != 216 && HazComments.FactorId != 159
-                   && HazComments.FactorId != 10 && HazComments.FactorId != 348)
+                    if (comments.FactorId != 614 && comments.FactorId != 216 && comments.FactorId != 159
+                   && comments.FactorId != 10 && comments.FactorId != 348)
                     {
 
-                        if (!string.IsNullOrWhiteSpace(HazComments.Remarks))
+                        if (!string.IsNullOrWhiteSpace(comments.Remarks))
                         {
-                            remarks += HazComments.Remarks.Trim();
+                            remarks += comments.Remarks.Trim();
                         }
                         if (!string.IsNullOrWhiteSpace(remarks))
                         {
