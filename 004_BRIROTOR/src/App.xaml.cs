@@ -185,7 +185,6 @@ namespace BRIROTOR
                     // Refreshing makes later ConfigurationManager.AppSettings reads see the saved
                     // number.
                     ConfigurationManager.RefreshSection("appSettings");
-                    string newLastLogFileNumber1 = config.AppSettings.Settings["LastLogFileNumber"].Value;
                     break;
                 }
                 else

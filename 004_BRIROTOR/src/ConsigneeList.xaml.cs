@@ -137,8 +137,7 @@ namespace BRIROTOR
                         double fnum;
                         // TryParse is only a digits check here; a value with dashes or spaces such
                         // as "555-123-4567" fails it and is shown exactly as stored.
-                        Boolean faxcheck = double.TryParse(fax, out fnum);
-                        if (faxcheck)
+                        if (double.TryParse(fax, out fnum))
                         {
                             String fnum2 = fax;
                             // A fax number longer than 10 digits has its first character dropped
@@ -202,7 +201,7 @@ namespace BRIROTOR
             }
             // On a write failure the catch below lets execution reach the restore; an exception
             // elsewhere in the loop skips it and leaves the grid showing every row on one page.
-            int a = consigneeRadGridView.Items.PageSize;
+            int pageSize = consigneeRadGridView.Items.PageSize;
             // The pager only exposes the current page through Items, so the page size is widened
             // to the total count so the loop below sees every row, and it is put back at the end.
             consigneeRadGridView.Items.PageSize = consigneeRadGridView.Items.TotalItemCount;
@@ -242,7 +241,7 @@ namespace BRIROTOR
                 });
             }
 
-            consigneeRadGridView.Items.PageSize = a;
+            consigneeRadGridView.Items.PageSize = pageSize;
         }
         private void Button_Print(object sender, RoutedEventArgs e)
         {
@@ -254,7 +253,7 @@ namespace BRIROTOR
             // Display the dialog. This returns true if the user presses the Print button.
             Nullable<System.Boolean> print = printDialog.ShowDialog();
 
-            int a = consigneeRadGridView.Items.PageSize;
+            int pageSize = consigneeRadGridView.Items.PageSize;
             consigneeRadGridView.Items.PageSize = consigneeRadGridView.Items.TotalItemCount;
 
             String directory = System.Environment.GetFolderPath(System.Environment.SpecialFolder.Personal) + "\\CSVFiles\\";
@@ -317,7 +316,7 @@ namespace BRIROTOR
                 fileToPrint.Close();
 
             }
-            consigneeRadGridView.Items.PageSize = a;
+            consigneeRadGridView.Items.PageSize = pageSize;
         }
         /// <summary>
         /// Called once per page; each call keeps reading from where the last page stopped, so pages

@@ -130,15 +130,15 @@ namespace BRIROTOR
                     else
                     {
                         // add new config
-                        var conQoH = new ConsigneeConfig();
-                        conQoH.ConsigneeId = App.myGlobals.currentConsignee.ConsigneeId;
-                        conQoH.InspectionCompanyId = App.myGlobals.currentCompanyConfig.InspectionCompanyId;
-                        conQoH.ResultsFaxNumber = resultsFax.Text;
+                        var newConfig = new ConsigneeConfig();
+                        newConfig.ConsigneeId = App.myGlobals.currentConsignee.ConsigneeId;
+                        newConfig.InspectionCompanyId = App.myGlobals.currentCompanyConfig.InspectionCompanyId;
+                        newConfig.ResultsFaxNumber = resultsFax.Text;
                         // The id returned by the service is stored so a later save of this config
                         // updates it instead of adding another.
                         try
                         {
-                            conQoH.ConsigneeConfigId = App.WCFClient.SaveConsigneeConfig(conQoH, App.myGlobals.session.ActiveSessionId);
+                            newConfig.ConsigneeConfigId = App.WCFClient.SaveConsigneeConfig(newConfig, App.myGlobals.session.ActiveSessionId);
                         }
                         catch
                         {
@@ -150,7 +150,7 @@ namespace BRIROTOR
                             });
                             return;
                         }
-                        App.myGlobals.consigneeConfigList.Add(conQoH);
+                        App.myGlobals.consigneeConfigList.Add(newConfig);
                         // The global consignee joins the local list, so it no longer appears in
                         // the global picker.
                         App.myGlobals.consigneeList.Add(App.myGlobals.currentConsignee);
@@ -238,14 +238,14 @@ namespace BRIROTOR
                     else
                     {
                         // add new config
-                        var conQoH = new ConsigneeConfig();
-                        conQoH.ConsigneeId = App.myGlobals.currentConsignee.ConsigneeId;
-                        conQoH.InspectionCompanyId = App.myGlobals.currentCompanyConfig.InspectionCompanyId;
-                        conQoH.ResultsFaxNumber = resultsFax.Text;
+                        var newConfig = new ConsigneeConfig();
+                        newConfig.ConsigneeId = App.myGlobals.currentConsignee.ConsigneeId;
+                        newConfig.InspectionCompanyId = App.myGlobals.currentCompanyConfig.InspectionCompanyId;
+                        newConfig.ResultsFaxNumber = resultsFax.Text;
 
                         try
                         {
-                            conQoH.ConsigneeConfigId = App.WCFClient.SaveConsigneeConfig(conQoH, App.myGlobals.session.ActiveSessionId);
+                            newConfig.ConsigneeConfigId = App.WCFClient.SaveConsigneeConfig(newConfig, App.myGlobals.session.ActiveSessionId);
                         }
                         catch
                         {
@@ -258,7 +258,7 @@ namespace BRIROTOR
                             return;
                         }
 
-                        App.myGlobals.consigneeConfigList.Add(conQoH);
+                        App.myGlobals.consigneeConfigList.Add(newConfig);
                     }
 
                     App.myGlobals.BRIROTORMainWindow.ContentFrame.Source = new Uri("/ContentPages/ConsigneeList.xaml", UriKind.Relative);
@@ -271,11 +271,11 @@ namespace BRIROTOR
         //It also checks that the list of certificate email addresses is valid
         private Boolean Valid()
         {
-            double fax;
+            double parsedFax;
             // Blank fax fields are allowed. Otherwise the text only has to parse as a double.
             if (!String.IsNullOrWhiteSpace(this.fax.Text))
             {
-                var check = Double.TryParse(this.fax.Text, out fax);
+                var check = Double.TryParse(this.fax.Text, out parsedFax);
                 if (!check)
                 {
                     RadWindow.Alert(new DialogParameters
@@ -290,7 +290,7 @@ namespace BRIROTOR
 
             if (!String.IsNullOrWhiteSpace(this.resultsFax.Text))
             {
-                var check = Double.TryParse(this.resultsFax.Text, out fax);
+                var check = Double.TryParse(this.resultsFax.Text, out parsedFax);
                 if (!check)
                 {
                     RadWindow.Alert(new DialogParameters

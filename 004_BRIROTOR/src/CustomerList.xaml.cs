@@ -536,7 +536,7 @@ namespace BRIROTOR
             catch (Exception ex)
             {
                 // Any failure while opening, choosing a printer, printing or deleting ends here
-                // without a message. A failure before line 526 leaves the PDF in place.
+                // without a message. A failure before File.Delete leaves the PDF in place.
                 ex.ToString();
             }
         }
@@ -566,7 +566,7 @@ namespace BRIROTOR
             string text;
             text = "Number,Name,Location" + Environment.NewLine; 
                             
-            // After line 543 the grid holds every item on one page, so this loop sees all rows
+            // With the page size widened above, the grid holds every item on one page, so this loop sees all rows
             // rather than only the visible page.
             foreach (CustomerSimpleDisplay customerConfig in custRadGridView.Items)
             {

@@ -241,7 +241,7 @@ namespace BRIROTOR
                        }));
 
                         var newStart = endMonth.FinalBalance;
-                        decimal? idReturned = null;
+                        decimal? returnedBalance = null;
                         int tryCount = 0;
                         // Retries without limit until the service echoes back the saved balance. A
                         // customer that never saves blocks the whole run.
@@ -257,7 +257,7 @@ namespace BRIROTOR
                                             eom.UpdateProgress2("Updating Customer - Attempt " + tryCount.ToString());
                                         }));
                                 }
-                                idReturned = App.WCFClient.saveCustomerByInt(endMonth.CustId, newStart, eomThreadData.statementStartMonth, eomThreadData.statementEndMonth, App.myGlobals.session.ActiveSessionId);
+                                returnedBalance = App.WCFClient.saveCustomerByInt(endMonth.CustId, newStart, eomThreadData.statementStartMonth, eomThreadData.statementEndMonth, App.myGlobals.session.ActiveSessionId);
                             }
                             catch (Exception ex1)
                             {
@@ -270,7 +270,7 @@ namespace BRIROTOR
 
                             // A returned value that differs from newStart counts as a failed save
                             // and is retried.
-                            if (idReturned != null && idReturned == newStart)
+                            if (returnedBalance != null && returnedBalance == newStart)
                                 break;
                         }
 

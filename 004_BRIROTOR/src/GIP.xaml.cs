@@ -380,12 +380,12 @@ namespace BRIROTOR
                         if (possibleInspection.IsImported == true && possibleInspection.IsReProcessed == false)
                         {
                             this.importedInspection = possibleInspection;
-                            DialogParameters analysis = new DialogParameters();
-                            analysis.Content = "This ticket has been imported from GIP1. " + "\r\n" + " To ensure the integrity of the cert it will need to be edited and saved in proofing. " + "\r\n" + " Click OK to go to the proofing screen.";
-                            analysis.Owner = App.myGlobals.BRIROTORMainWindow;
-                            analysis.DialogStartupLocation = WindowStartupLocation.CenterOwner;
-                            analysis.Closed += new EventHandler<WindowClosedEventArgs>(importClosed);
-                            RadWindow.Confirm(analysis);
+                            DialogParameters importConfirm = new DialogParameters();
+                            importConfirm.Content = "This ticket has been imported from GIP1. " + "\r\n" + " To ensure the integrity of the cert it will need to be edited and saved in proofing. " + "\r\n" + " Click OK to go to the proofing screen.";
+                            importConfirm.Owner = App.myGlobals.BRIROTORMainWindow;
+                            importConfirm.DialogStartupLocation = WindowStartupLocation.CenterOwner;
+                            importConfirm.Closed += new EventHandler<WindowClosedEventArgs>(importClosed);
+                            RadWindow.Confirm(importConfirm);
                             return;
                         }
                         // Kept so the duplicate popup's handlers can reach the matching inspection

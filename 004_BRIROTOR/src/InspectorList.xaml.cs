@@ -139,7 +139,7 @@ namespace BRIROTOR
             }
             //Do export of radgrid - first save the current page size.
 
-            int temp = inspRadGridView.Items.PageSize;
+            int pageSize = inspRadGridView.Items.PageSize;
             // Setting the page size to the total item count makes Items hold every filtered
             // inspector, not just the current page. The old size is saved first and restored at
             // the end, after the write succeeds or fails.
@@ -168,7 +168,7 @@ namespace BRIROTOR
                 RadWindow.Alert(alert);
             }
             //Restore the page size to what it was before the print.
-            inspRadGridView.Items.PageSize = temp;
+            inspRadGridView.Items.PageSize = pageSize;
         }
 
         private void PrintBtn_Click(object sender, RoutedEventArgs e)
@@ -195,7 +195,7 @@ namespace BRIROTOR
             bool? result = printDlg.ShowDialog();
 
             //Create a txt file we can print from - first save the current page size.
-            int temp = inspRadGridView.Items.PageSize;
+            int pageSize = inspRadGridView.Items.PageSize;
             // This is the same widening as in export, so the text file covers all rows rather than
             // only the visible page.
             inspRadGridView.Items.PageSize = inspRadGridView.Items.TotalItemCount;
@@ -251,7 +251,7 @@ namespace BRIROTOR
 
             }
             //Restore the page size to what it was before the print.
-            inspRadGridView.Items.PageSize = temp;
+            inspRadGridView.Items.PageSize = pageSize;
 
         }
 

@@ -122,8 +122,8 @@ namespace BRIROTOR
 
             if (i.InspectionRemarksSpecialGrades.Count == 0)
             {
-                List<InspectionRemarksSpecialGrades> rsgr = App.WCFClient.GetInspectionRemarksSpecialGrades(i.InspectionId, App.myGlobals.session.ActiveSessionId);
-                foreach (InspectionRemarksSpecialGrades x in rsgr)
+                List<InspectionRemarksSpecialGrades> specialGrades = App.WCFClient.GetInspectionRemarksSpecialGrades(i.InspectionId, App.myGlobals.session.ActiveSessionId);
+                foreach (InspectionRemarksSpecialGrades x in specialGrades)
                 {
                     i.InspectionRemarksSpecialGrades.Add(x);
                 }
@@ -149,14 +149,14 @@ namespace BRIROTOR
             InitializeComponent();
             // The template and image folders resolve against the executable's base directory, not
             // the working directory; the output folder is the user's Documents "certs" subfolder.
-            PDFCreation.PDFCreator myC = new PDFCreation.PDFCreator(System.IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, @".\Templates\"), System.IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, @".\images\"), System.Environment.GetFolderPath(Environment.SpecialFolder.Personal) + "\\certs\\");
+            PDFCreation.PDFCreator pdfCreator = new PDFCreation.PDFCreator(System.IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, @".\Templates\"), System.IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, @".\images\"), System.Environment.GetFolderPath(Environment.SpecialFolder.Personal) + "\\certs\\");
             try
             {
 
                 // Create writes the PDF to disk and exposes its path through filename, which the
                 // renderer reopens on the next line.
-                myC.Create(myInspect, App.myGlobals.logger);
-                PDFFile file = PDFFile.Open(myC.filename);
+                pdfCreator.Create(myInspect, App.myGlobals.logger);
+                PDFFile file = PDFFile.Open(pdfCreator.filename);
                 file.SerialNumber = "PDFRENDER4NET-SERIAL-NUMBER";
 
                 var fileNames = new List<string>();
@@ -192,7 +192,7 @@ namespace BRIROTOR
                 // temporary files in place.
                 try
                 {
-                    File.Delete(myC.filename);
+                    File.Delete(pdfCreator.filename);
                 }
                 catch (Exception ee) { ee.ToString(); }
 
@@ -248,7 +248,7 @@ namespace BRIROTOR
             myInspect.BoolProofed = false;
             myInspect.ResultSentLog = null;
             myInspect.ResultSentLogId = null;
-            SaveInspectionClass saveMySampleClass = new SaveInspectionClass(myInspect);
+            new SaveInspectionClass(myInspect);
             if (myInspect.CertificateTypeServiceType.SelectedCertificate.Contains("Weight") || myInspect.CertificateTypeServiceType.SelectedCertificate.Contains("Stowage"))
             {
                 mainWindow.ContentFrame.Navigate(new WeightCertificate(myInspect, "view", mainWindow));

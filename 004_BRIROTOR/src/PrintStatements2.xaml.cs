@@ -154,17 +154,17 @@ namespace BRIROTOR
                             header1.Text = Environment.NewLine + "Statement Printed " + DateTime.Now.ToString("d") + Environment.NewLine + "Account " + App.myGlobals.customerList.Where(x => x.BoolObsolete != true && x.CustomerId == data.statement.CustomerId).FirstOrDefault().Number + Environment.NewLine;
                             HeaderStackPanel.Children.Add(header1);
 
-                            TextBlock header2it = new TextBlock();
-                            header2it.Text = App.myGlobals.customerList.Where(x => x.BoolObsolete != true && x.CustomerId == data.statement.CustomerId).FirstOrDefault().Name + Environment.NewLine +
+                            TextBlock addressText = new TextBlock();
+                            addressText.Text = App.myGlobals.customerList.Where(x => x.BoolObsolete != true && x.CustomerId == data.statement.CustomerId).FirstOrDefault().Name + Environment.NewLine +
                             App.myGlobals.customerList.Where(x => x.BoolObsolete != true && x.CustomerId == data.statement.CustomerId).FirstOrDefault().FullAddress.Address + Environment.NewLine;
                             // Address2 gets its own line only when it has text, so an empty value
                             // leaves no blank line.
                             if (App.myGlobals.customerList.Where(x => x.BoolObsolete != true && x.CustomerId == data.statement.CustomerId).FirstOrDefault().FullAddress.Address2 != null && App.myGlobals.customerList.Where(x => x.BoolObsolete != true && x.CustomerId == data.statement.CustomerId).FirstOrDefault().FullAddress.Address2 != "")
-                                header2it.Text += App.myGlobals.customerList.Where(x => x.BoolObsolete != true && x.CustomerId == data.statement.CustomerId).FirstOrDefault().FullAddress.Address2 + Environment.NewLine;
-                            header2it.Text += App.myGlobals.customerList.Where(x => x.BoolObsolete != true && x.CustomerId == data.statement.CustomerId).FirstOrDefault().FullAddress.City + ", " +
+                                addressText.Text += App.myGlobals.customerList.Where(x => x.BoolObsolete != true && x.CustomerId == data.statement.CustomerId).FirstOrDefault().FullAddress.Address2 + Environment.NewLine;
+                            addressText.Text += App.myGlobals.customerList.Where(x => x.BoolObsolete != true && x.CustomerId == data.statement.CustomerId).FirstOrDefault().FullAddress.City + ", " +
                             App.myGlobals.customerList.Where(x => x.BoolObsolete != true && x.CustomerId == data.statement.CustomerId).FirstOrDefault().FullAddress.State + " " + App.myGlobals.customerList.Where(x => x.BoolObsolete != true && x.CustomerId == data.statement.CustomerId).FirstOrDefault().FullAddress.Zip + Environment.NewLine;
-                            header2it.TextAlignment = System.Windows.TextAlignment.Left;
-                            HeaderStackPanel.Children.Add(header2it);
+                            addressText.TextAlignment = System.Windows.TextAlignment.Left;
+                            HeaderStackPanel.Children.Add(addressText);
 
                             TextBlock header3 = new TextBlock();
                             header3.FontSize = 9;
@@ -353,8 +353,8 @@ namespace BRIROTOR
                                     // Amount is stored as a string with "G" and parsed back with
                                     // Convert.ToDecimal for the per-grain subtotals, so both steps
                                     // depend on the same culture.
-                                    if (!hasBu) { subTotal = subTotal + (lineItem.Price*lineItem.Quantity); s.Amount = ((decimal)(lineItem.Price*lineItem.Quantity)).ToString("G");}
-                                    else { subTotal = subTotal + lineItem.TotalAmount; s.Amount = ((decimal)lineItem.TotalAmount).ToString("G"); }
+                                    if (!hasBu) { subTotal = subTotal + (lineItem.Price*lineItem.Quantity); s.Amount = (lineItem.Price*lineItem.Quantity).ToString("G");}
+                                    else { subTotal = subTotal + lineItem.TotalAmount; s.Amount = lineItem.TotalAmount.ToString("G"); }
 
                                     // Only non-null user fees are added. A null UserFeeAmount
                                     // passes the first test but not the inner one.
@@ -387,8 +387,8 @@ namespace BRIROTOR
                                 services2.Text += f.FeeName + Environment.NewLine;
                                 quantity2.Text += serviceList[myInt] + Environment.NewLine;
                                     units2.Text += f.Units+ Environment.NewLine;
-                                rate2.Text += ((decimal)myInt.Value).ToString("C") + Environment.NewLine;
-                                    total2.Text += ((decimal)serviceTotalList[myInt]).ToString("C") + Environment.NewLine;
+                                rate2.Text += myInt.Value.ToString("C") + Environment.NewLine;
+                                    total2.Text += serviceTotalList[myInt].ToString("C") + Environment.NewLine;
                             }
                             foreach (int myInt in Bu.Keys)
                             {
@@ -400,7 +400,7 @@ namespace BRIROTOR
                                 // total is the sum of the stored line totals. The two are not
                                 // computed from each other.
                                 rate2.Text += ((decimal)f.Amount).ToString("C") + Environment.NewLine;
-                                    total2.Text += ((decimal)BuCost[myInt]).ToString("C") + Environment.NewLine;
+                                    total2.Text += BuCost[myInt].ToString("C") + Environment.NewLine;
                             }
 
                             StackPanel servicesHeaderSP = new StackPanel();

@@ -86,10 +86,10 @@ namespace BRIROTOR
             {
                 inspection.CustomerConfig.Customer = App.WCFClient.getCustomer(inspection.CustomerConfig.CustomerId, App.myGlobals.session.ActiveSessionId);
             }
-            InspectionCompanyConfig c = App.WCFClient.getInspectionCompanyConfig(inspection.CustomerConfig.Customer.InspectionCompanyId, App.myGlobals.session.ActiveSessionId);
+            InspectionCompanyConfig companyConfig = App.WCFClient.getInspectionCompanyConfig(inspection.CustomerConfig.Customer.InspectionCompanyId, App.myGlobals.session.ActiveSessionId);
             if (inspection.InspectionCompanyConfig != null)
             {
-                inspection.InspectionCompanyConfig.InspectionCompany = c.InspectionCompany;
+                inspection.InspectionCompanyConfig.InspectionCompany = companyConfig.InspectionCompany;
             }
 
             if (!String.IsNullOrWhiteSpace(App.myGlobals.currentUser.OfficeLocation))
@@ -102,8 +102,8 @@ namespace BRIROTOR
             // every 2 seconds for at most 5 minutes, after which 0 is used as is.
             long certNumber = App.WCFClient.GetCertificateNumber(inspection.InspectionId);
 
-            DateTime tooLong = DateTime.Now;
-            TimeSpan timex = new TimeSpan(0, 5, 0);
+            DateTime pollStart = DateTime.Now;
+            TimeSpan pollLimit = new TimeSpan(0, 5, 0);
 
             if (certNumber == 0)
             {
@@ -112,13 +112,13 @@ namespace BRIROTOR
                     Thread.Sleep(2000);
                     certNumber = App.WCFClient.GetCertificateNumber(inspection.InspectionId);
                 }
-                while (!(DateTime.Now - tooLong > timex) && (certNumber == 0));
+                while (!(DateTime.Now - pollStart > pollLimit) && (certNumber == 0));
 
             }
 
             // The prefix is joined to the number as text, so prefix "GI" and number 1234 give
             // "GI1234", and a timed-out lookup gives "GI0".
-            inspection.CertificateNumber = c.CertPrefix + certNumber.ToString();
+            inspection.CertificateNumber = companyConfig.CertPrefix + certNumber.ToString();
 
             // Factor data is fetched from the server only when none came with the inspection, so
             // existing rows are never replaced or duplicated.
@@ -142,7 +142,7 @@ namespace BRIROTOR
             App.myGlobals.configSource = new IniConfigSource(App.myGlobals.configFile);
 
             //Attempt to print first need to create a file
-            PDFCreation.PDFCreator myTemplate = new PDFCreation.PDFCreator(Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, ".\\Templates\\"),
+            PDFCreation.PDFCreator pdfCreator = new PDFCreation.PDFCreator(Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, ".\\Templates\\"),
                                                                         Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, ".\\images\\"),
                                                                         Environment.GetFolderPath(Environment.SpecialFolder.Personal) + "\\certs\\");
             try
@@ -206,7 +206,7 @@ namespace BRIROTOR
 
                 if (inspection.InspectionCompanyConfig != null)
                 {
-                    inspection.InspectionCompanyConfig.InspectionCompany = c.InspectionCompany;
+                    inspection.InspectionCompanyConfig.InspectionCompany = companyConfig.InspectionCompany;
                 }
 
                 inspection.ServicePoint = App.myGlobals.servicePointList.Where(x => x.ServicePointId == inspection.ServicePointId).FirstOrDefault();
@@ -236,11 +236,11 @@ namespace BRIROTOR
             try
             {
                 log.LogInfo("Create PDF");
-                myTemplate.Create(inspection, App.myGlobals.logger);
-                log.LogInfo("File Created: " + myTemplate.filename);
+                pdfCreator.Create(inspection, App.myGlobals.logger);
+                log.LogInfo("File Created: " + pdfCreator.filename);
                 
 
-                pdfFileBatch.Add(myTemplate.filename);
+                pdfFileBatch.Add(pdfCreator.filename);
             }
             catch (Exception e)
             {
@@ -335,7 +335,6 @@ namespace BRIROTOR
         public void TryToPrintErrorData()
         {
             log.LogStatus("Attempt To Print Data That Errored");
-            int count = printData.errorQueue.Count();
             printData.isError = false;
 
             // Unlike Print, no data is looked up again; the inspection is printed with whatever
@@ -346,17 +345,17 @@ namespace BRIROTOR
             App.myGlobals.configSource = new IniConfigSource(App.myGlobals.configFile);
 
             //Attempt to print first need to create a file
-            PDFCreation.PDFCreator myTemplate = new PDFCreation.PDFCreator(Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, ".\\Templates\\"),
+            PDFCreation.PDFCreator pdfCreator = new PDFCreation.PDFCreator(Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, ".\\Templates\\"),
                                                                         Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, ".\\images\\"),
                                                                         Environment.GetFolderPath(Environment.SpecialFolder.Personal) + "\\certs\\");
 
             try
             {
                 log.LogInfo("Create PDF");
-                myTemplate.Create(inspection, App.myGlobals.logger);
-                log.LogInfo("File: " + myTemplate.filename);
+                pdfCreator.Create(inspection, App.myGlobals.logger);
+                log.LogInfo("File: " + pdfCreator.filename);
 
-                O2S.Components.PDFRender4NET.PDFFile pdf = O2S.Components.PDFRender4NET.PDFFile.Open(myTemplate.filename);
+                O2S.Components.PDFRender4NET.PDFFile pdf = O2S.Components.PDFRender4NET.PDFFile.Open(pdfCreator.filename);
                 pdf.SerialNumber = "YOUR-PDFRENDER4NET-SERIAL-NUMBER";
 
                 PrinterSettings pSetting = new PrinterSettings();
@@ -384,9 +383,9 @@ namespace BRIROTOR
 
                 log.LogError("Error while printing inspection with certificate number: " + inspection.CertificateNumber + "\r\n" + e.ToString());
                 
-                if (File.Exists(myTemplate.filename))
+                if (File.Exists(pdfCreator.filename))
                 {
-                    File.Delete(myTemplate.filename);
+                    File.Delete(pdfCreator.filename);
                 }
             }
         }

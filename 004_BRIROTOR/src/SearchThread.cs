@@ -92,11 +92,11 @@ namespace BRIROTOR
                 // Customers missing from the cache are fetched from the service. The cast throws
                 // if the id is null.
                 if (item.CustomerConfig == null)
-                    item.CustomerConfig = App.WCFClient.getCustomerConfig((int)item.CustomerConfigId, App.myGlobals.session.ActiveSessionId);
+                    item.CustomerConfig = App.WCFClient.getCustomerConfig(item.CustomerConfigId, App.myGlobals.session.ActiveSessionId);
 
                 item.CustomerConfigLocation = App.myGlobals.customerList.Where(x => x.CustomerConfigId == item.CustomerConfigLocationId).FirstOrDefault();
                 if (item.CustomerConfigLocation == null)
-                    item.CustomerConfigLocation = App.WCFClient.getCustomerConfig((int)item.CustomerConfigLocationId, App.myGlobals.session.ActiveSessionId);
+                    item.CustomerConfigLocation = App.WCFClient.getCustomerConfig(item.CustomerConfigLocationId, App.myGlobals.session.ActiveSessionId);
 
                 item.CompanyCarrierSampleMethod = App.myGlobals.companyCarrierSampleMethodList.Where(x => x.CompanyCarrierSampleMethodId == item.CompanyCarrierSampleMethodId).FirstOrDefault();
 

@@ -55,18 +55,18 @@ namespace BRIROTOR
                 {
                     do
                     {
-                        Dictionary<string,Dictionary<int, List<int>>> newDow;
-                        newDow = uploadData.notificationQueue.Dequeue();
+                        Dictionary<string,Dictionary<int, List<int>>> notification;
+                        notification = uploadData.notificationQueue.Dequeue();
                         // A failed CreateCertificateNotification is logged and the dictionary is
                         // queued again for a later pass.
                         try
                         {
-                            App.WCFClient.CreateCertificateNotification(newDow, App.myGlobals.session.ActiveSessionId);
+                            App.WCFClient.CreateCertificateNotification(notification, App.myGlobals.session.ActiveSessionId);
                         }
                         catch (Exception e)
                         {
                             App.myGlobals.logger.LogError("Error while sending certificate notification: \r\n" + e.ToString());
-                            uploadData.notificationQueue.Enqueue(newDow);//If error - save the data for later
+                            uploadData.notificationQueue.Enqueue(notification);//If error - save the data for later
                             break;
                         }
                     } while (uploadData.notificationQueue.Count > 0);
@@ -247,12 +247,12 @@ namespace BRIROTOR
                     if (index < 0)//New Inspection was added but does not exist on the list yet
                     {
                         //Search for it by id because the instance on the list may be a different one.
-                        POCO_Entities.Inspection demInsp = App.myGlobals.inspectionList.Where(x => x.InspectionId == inspection.InspectionId).FirstOrDefault();
-                        if (demInsp == null)
+                        POCO_Entities.Inspection listedInspection = App.myGlobals.inspectionList.Where(x => x.InspectionId == inspection.InspectionId).FirstOrDefault();
+                        if (listedInspection == null)
                             App.myGlobals.inspectionList.Add(inspection);
                         else
                         {
-                            index = App.myGlobals.inspectionList.IndexOf(demInsp);
+                            index = App.myGlobals.inspectionList.IndexOf(listedInspection);
                             App.myGlobals.inspectionList[index] = inspection;
                         }
                     }
@@ -497,12 +497,12 @@ namespace BRIROTOR
                             int index = App.myGlobals.inspectionList.IndexOf(inspection);
                             if (index < 0)//New Inspection was added but does not exist on the list yet
                             {
-                                POCO_Entities.Inspection demInsp = App.myGlobals.inspectionList.Where(x => x.InspectionId == inspection.InspectionId).FirstOrDefault();
-                                if (demInsp == null)
+                                POCO_Entities.Inspection listedInspection = App.myGlobals.inspectionList.Where(x => x.InspectionId == inspection.InspectionId).FirstOrDefault();
+                                if (listedInspection == null)
                                     App.myGlobals.inspectionList.Add(inspection);
                                 else
                                 {
-                                    index = App.myGlobals.inspectionList.IndexOf(demInsp);
+                                    index = App.myGlobals.inspectionList.IndexOf(listedInspection);
                                     App.myGlobals.inspectionList[index] = inspection;
                                 }
                             }
@@ -595,12 +595,12 @@ namespace BRIROTOR
                             int index = App.myGlobals.inspectionList.IndexOf(inspection);
                             if (index < 0)//New Inspection was added but does not exist on the list yet
                             {
-                                POCO_Entities.Inspection demInsp = App.myGlobals.inspectionList.Where(x => x.InspectionId == inspection.InspectionId).FirstOrDefault();
-                                if (demInsp == null)
+                                POCO_Entities.Inspection listedInspection = App.myGlobals.inspectionList.Where(x => x.InspectionId == inspection.InspectionId).FirstOrDefault();
+                                if (listedInspection == null)
                                     App.myGlobals.inspectionList.Add(inspection);
                                 else
                                 {
-                                    index = App.myGlobals.inspectionList.IndexOf(demInsp);
+                                    index = App.myGlobals.inspectionList.IndexOf(listedInspection);
                                     App.myGlobals.inspectionList[index] = inspection;
                                 }
                             }
@@ -706,12 +706,12 @@ namespace BRIROTOR
                         int index = App.myGlobals.inspectionList.IndexOf(inspection);
                         if (index < 0)//New Inspection was added but does not exist on the list yet
                         {
-                            POCO_Entities.Inspection demInsp = App.myGlobals.inspectionList.Where(x => x.InspectionId == inspection.InspectionId).FirstOrDefault();
-                            if (demInsp == null)
+                            POCO_Entities.Inspection listedInspection = App.myGlobals.inspectionList.Where(x => x.InspectionId == inspection.InspectionId).FirstOrDefault();
+                            if (listedInspection == null)
                                 App.myGlobals.inspectionList.Add(inspection);
                             else
                             {
-                                index = App.myGlobals.inspectionList.IndexOf(demInsp);
+                                index = App.myGlobals.inspectionList.IndexOf(listedInspection);
                                 App.myGlobals.inspectionList[index] = inspection;
                             }
                         }

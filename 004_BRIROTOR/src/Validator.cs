@@ -121,7 +121,6 @@ namespace BRIROTOR
                 return;
             }
 
-            Type dependencyPropertyType = element.GetType();
             // Null for unbound properties and for bindings that are not a plain Binding.
             Binding binding = BindingOperations.GetBinding(element, dependencyProperty);
 

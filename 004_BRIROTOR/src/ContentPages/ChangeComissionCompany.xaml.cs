@@ -181,9 +181,9 @@ namespace BRIROTOR.ContentPages {
         }
 
         private void radGridView_MouseDoubleClick(object sender, MouseButtonEventArgs e) {
-            var ur = e.OriginalSource as UIElement;
-            if (ur != null) {
-                var row = ur.ParentOfType<GridViewRow>();
+            var element = e.OriginalSource as UIElement;
+            if (element != null) {
+                var row = element.ParentOfType<GridViewRow>();
                 if (row != null && row.Item != null) {
                     App.myGlobals.currentInspection = (Inspection)row.Item;
                     // The change panel is shown again only for a proofed and printed certificate.

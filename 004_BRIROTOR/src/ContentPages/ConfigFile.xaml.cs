@@ -21,8 +21,7 @@ namespace BRIROTOR.ContentPages
             InitializeComponent();
      
        
-            PrinterSettings.StringCollection currPrinter = PrinterSettings.InstalledPrinters;
-            foreach (String printer in currPrinter) {
+            foreach (String printer in PrinterSettings.InstalledPrinters) {
                 RadComboBoxItem comboItem = new RadComboBoxItem();
                 comboItem.Content = printer;
                 PrinterComboBox.Items.Add(comboItem);

@@ -136,9 +136,9 @@ namespace BRIROTOR.ContentPages
                     decimal totalFee = 0;
                     decimal totalUFee = 0;
                     // For Summary
-                    var queryList = new Dictionary<KeyValuePair<int, decimal>, decimal>();
-                    var queryList2 = new Dictionary<int, double>();
-                    var queryList3 = new Dictionary<int, decimal>();
+                    var quantityByFeeAndPrice = new Dictionary<KeyValuePair<int, decimal>, decimal>();
+                    var bargesByFee = new Dictionary<int, double>();
+                    var bargeAmountByFee = new Dictionary<int, decimal>();
 
                     foreach (var currentInv in tempList)
                     {
@@ -160,33 +160,33 @@ namespace BRIROTOR.ContentPages
                             // approximating # of barges
                             if (currentInv.Inspection != null && lineItem.Units == "BU" && currentInv.Inspection.Bushels != null && feeItem.FeeName.Contains("Barge") && currentInv.Inspection.Bushels > 0)
                             {
-                                if (queryList2.ContainsKey(lineItem.FeeDefinitionId))
+                                if (bargesByFee.ContainsKey(lineItem.FeeDefinitionId))
                                 {
                                     // The estimate is one barge per started 1000 bushels. For
                                     // example, 2500 bushels gives 2 + 1 = 3 and 3000 bushels gives
                                     // 3.
                                     int barges = (int)((double)currentInv.Inspection.Bushels / 1000);
                                     if (((double)currentInv.Inspection.Bushels % 1000) > 0) barges += 1;
-                                    queryList2[lineItem.FeeDefinitionId] += barges;
+                                    bargesByFee[lineItem.FeeDefinitionId] += barges;
                                     isSet = true;
                                 }
                                 else
                                 {
                                     int barges = (int)((double)currentInv.Inspection.Bushels / 1000);
                                     if (((double)currentInv.Inspection.Bushels % 1000) > 0) barges += 1;
-                                    queryList2.Add(lineItem.FeeDefinitionId, barges);
+                                    bargesByFee.Add(lineItem.FeeDefinitionId, barges);
                                     isSet = true;
                                 }
 
                                 // add amount to amount dictionary
-                                if (queryList3.ContainsKey(lineItem.FeeDefinitionId))
+                                if (bargeAmountByFee.ContainsKey(lineItem.FeeDefinitionId))
                                 {
-                                    queryList3[lineItem.FeeDefinitionId] += lineItem.TotalAmount;
+                                    bargeAmountByFee[lineItem.FeeDefinitionId] += lineItem.TotalAmount;
                                     isSet = true;
                                 }
                                 else
                                 {
-                                    queryList3.Add(lineItem.FeeDefinitionId, lineItem.TotalAmount);
+                                    bargeAmountByFee.Add(lineItem.FeeDefinitionId, lineItem.TotalAmount);
                                     isSet = true;
                                 }
                             }
@@ -194,10 +194,10 @@ namespace BRIROTOR.ContentPages
                             // increase count
                             if (!isSet)
                             {
-                                if (queryList.ContainsKey(keyPair))
-                                    queryList[keyPair] += lineItem.Quantity;
+                                if (quantityByFeeAndPrice.ContainsKey(keyPair))
+                                    quantityByFeeAndPrice[keyPair] += lineItem.Quantity;
                                 else
-                                    queryList.Add(keyPair, lineItem.Quantity);
+                                    quantityByFeeAndPrice.Add(keyPair, lineItem.Quantity);
                             }
 
                             // Build actual report grid
@@ -315,7 +315,7 @@ namespace BRIROTOR.ContentPages
 
                     // Each key is (fee id, unit price). The row amount is price × summed quantity,
                     // so 3 units @ $2.50 gives $7.50.
-                    foreach (var myInt in queryList.Keys)
+                    foreach (var myInt in quantityByFeeAndPrice.Keys)
                     {
                         // SingleOrDefault throws if two fee definitions share an id. A missing
                         // definition throws when its fields are read. Either case ends in the
@@ -323,28 +323,28 @@ namespace BRIROTOR.ContentPages
                         var feeItem = App.myGlobals.feeList.Where(f => f.FeeDefinitionId == myInt.Key).SingleOrDefault();
                         item = new DailyActivitySummaryData();
                         item.transCode = feeItem.RuleNumber;
-                        item.qty = queryList[myInt].ToString();
+                        item.qty = quantityByFeeAndPrice[myInt].ToString();
                         item.feeDescription = feeItem.FeeName;
                         item.feeUnits = feeItem.Units + " @";
                         item.price = myInt.Value.ToString("C");
-                        item.Amount = myInt.Value * queryList[myInt];
+                        item.Amount = myInt.Value * quantityByFeeAndPrice[myInt];
                         sumTotalFee += item.Amount;
 
                         summaryGrid.Add(item);
                     }
 
-                    foreach (var myInt in queryList2.Keys)
+                    foreach (var myInt in bargesByFee.Keys)
                     {
                         var feeItem = App.myGlobals.feeList.Where(f => f.FeeDefinitionId == myInt).SingleOrDefault();
                         item = new DailyActivitySummaryData();
                         item.transCode = feeItem.RuleNumber;
-                        item.qty = queryList2[myInt].ToString();
+                        item.qty = bargesByFee[myInt].ToString();
                         item.feeDescription = feeItem.FeeName;
                         item.feeUnits = feeItem.Units + " @";
                         // For barge rows the price shown is the fee's current amount, while the
                         // total is the sum of the billed line totals.
                         item.price = feeItem.Amount.Value.ToString("C");
-                        item.Amount = queryList3[myInt];
+                        item.Amount = bargeAmountByFee[myInt];
                         sumTotalFee += item.Amount;
 
                         summaryGrid.Add(item);

@@ -222,23 +222,23 @@ namespace BRIROTOR.ContentPages
 
                                     if (insp.Bushels > 0 && insp.Bushels != null)
                                     {
-                                        double qty = ((double)insp.Bushels / (double)1000);
+                                        double qty = ((double)insp.Bushels / 1000);
                                         int goodQty = (int)qty;
                                         // if there was a remainder, need to bump qty up 
-                                        if (((double)insp.Bushels % (double)1000) > 0)
+                                        if (((double)insp.Bushels % 1000) > 0)
                                         {
                                             goodQty += 1;
                                         }
 
-                                        inv.TotalAmount = ((decimal)fee.Amount * (decimal)goodQty);
+                                        inv.TotalAmount = ((decimal)fee.Amount * goodQty);
                                         if (UserFeeCheckBox.IsChecked.Value)
                                         {
                                             // The user fee is bushels rounded to a whole number
                                             // times 0.011, added to the total and also stored on
                                             // its own in UserFeeAmount. For example, 2,500 bushels
                                             // adds 27.50.
-                                            inv.TotalAmount += (Math.Round((decimal)insp.Bushels, 0, MidpointRounding.AwayFromZero) * (decimal)0.011);
-                                            inv.UserFeeAmount = (Math.Round((decimal)insp.Bushels, 0, MidpointRounding.AwayFromZero) * (decimal)0.011);
+                                            inv.TotalAmount += (Math.Round((decimal)insp.Bushels, 0, MidpointRounding.AwayFromZero) * 0.011m);
+                                            inv.UserFeeAmount = (Math.Round((decimal)insp.Bushels, 0, MidpointRounding.AwayFromZero) * 0.011m);
                                             inv.BoolUserFee = true;
                                         }
                                         // This value goes on the line's Invoice object, and that

@@ -403,15 +403,15 @@ namespace BRIROTOR.ContentPages
                     // totals.
                     var invoices = App.WCFClient.getAllInvoicesbyCustomerandDateRange(App.myGlobals.currentCustomerConfig.CustomerId, startDate, endDate,
                         App.myGlobals.session.ActiveSessionId);
-                    decimal currentTotalUnits = 0;
+                    decimal currentTotalCharges = 0;
                     foreach (var i in invoices)
                     {
                         foreach (var li in i.InvoiceLineItems)
                         {
-                            currentTotalUnits += (li.Quantity * li.Price);
+                            currentTotalCharges += (li.Quantity * li.Price);
                         }
                     }
-                    ChargesBlock.Content = currentTotalUnits.ToString("C");
+                    ChargesBlock.Content = currentTotalCharges.ToString("C");
 
                     var payments = App.WCFClient.getAllPaymentsbyCustomerandDateRange(App.myGlobals.currentCustomerConfig.CustomerId, startDate, endDate,
                         App.myGlobals.session.ActiveSessionId); ;
@@ -436,7 +436,7 @@ namespace BRIROTOR.ContentPages
                     // Example: an opening balance of 100.00, charges of 250.00 and payments of
                     // 75.00 give a current balance of 275.00. Customer.Balance is taken as the
                     // balance at the last statement.
-                    CurrentBalanceBlock.Content = ((App.myGlobals.currentCustomerConfig.Customer.Balance ?? 0) + currentTotalUnits - currentTotalPayments).ToString("C");
+                    CurrentBalanceBlock.Content = ((App.myGlobals.currentCustomerConfig.Customer.Balance ?? 0) + currentTotalCharges - currentTotalPayments).ToString("C");
 
                     DateTime sdate = DateTime.Now;
                     // The grid shows the calendar month of today's date. Example: on the 14th of

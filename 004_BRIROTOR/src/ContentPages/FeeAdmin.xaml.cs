@@ -176,7 +176,7 @@ namespace BRIROTOR.ContentPages
                 f.SerialNumber = "YOUR-PDFRENDER4NET-SERIAL-NUMBER";
 
 
-                System.Drawing.Printing.PrinterSettings defaultPr2 = new System.Drawing.Printing.PrinterSettings();
+                System.Drawing.Printing.PrinterSettings printerSettings = new System.Drawing.Printing.PrinterSettings();
 
                 printerSelectPopup newPopup = new printerSelectPopup();
 
@@ -188,9 +188,9 @@ namespace BRIROTOR.ContentPages
                 // leaves PrinterSettings on the system default printer.
                 if (!string.IsNullOrWhiteSpace(newPopup.PrinterName))
                 {
-                    defaultPr2.PrinterName = newPopup.PrinterName;
+                    printerSettings.PrinterName = newPopup.PrinterName;
                 }
-                var printerSetting = new O2S.Components.PDFRender4NET.Printing.PDFPrintSettings(defaultPr2);
+                var printerSetting = new O2S.Components.PDFRender4NET.Printing.PDFPrintSettings(printerSettings);
 
                 f.Print(printerSetting);
 
@@ -280,23 +280,23 @@ namespace BRIROTOR.ContentPages
             }
             else //new fee
             {
-                FeeDefinition fd = new FeeDefinition();
-                fd.InspectionCompanyId = App.myGlobals.currentCompanyConfig.InspectionCompany.InspectionCompanyId;
+                FeeDefinition newFee = new FeeDefinition();
+                newFee.InspectionCompanyId = App.myGlobals.currentCompanyConfig.InspectionCompany.InspectionCompanyId;
                 // A new RuleNumber is one above the highest in the whole cached list, retired fees
                 // included, so a retired fee's number is never handed out again. Example: rules
                 // 1..40 with 40 retired gives 41. An empty feeList gives 1.
-                fd.RuleNumber = App.myGlobals.feeList.Select(x => x.RuleNumber).DefaultIfEmpty().Max() + 1;
-                fd.FeeName = FeeNameTxt.Text;
-                fd.Amount = Convert.ToDecimal(FeeAmountTxt.Text);
-                fd.Units = ((RadComboBoxItem)UnitsCombobox.SelectedItem).Content.ToString();
-                fd.BoolActive = true;
+                newFee.RuleNumber = App.myGlobals.feeList.Select(x => x.RuleNumber).DefaultIfEmpty().Max() + 1;
+                newFee.FeeName = FeeNameTxt.Text;
+                newFee.Amount = Convert.ToDecimal(FeeAmountTxt.Text);
+                newFee.Units = ((RadComboBoxItem)UnitsCombobox.SelectedItem).Content.ToString();
+                newFee.BoolActive = true;
                 if (UnofficialRadioBtn.IsChecked == true)
                 {
-                    fd.Type = "Unofficial";
+                    newFee.Type = "Unofficial";
                 }
                 else if (InvoiceRadioBtn.IsChecked == true)
                 {
-                    fd.Type = "Invoice";
+                    newFee.Type = "Invoice";
                 }
                 else
                 {
@@ -307,7 +307,7 @@ namespace BRIROTOR.ContentPages
                 }
                 try
                 {
-                    App.WCFClient.SaveFeeDefinition(fd, App.myGlobals.session.ActiveSessionId);
+                    App.WCFClient.SaveFeeDefinition(newFee, App.myGlobals.session.ActiveSessionId);
                 }
                 catch
                 {

@@ -403,9 +403,9 @@ namespace BRIROTOR.ContentPages
 
                 // This path must stay equal to tempChangeColor, because the size check and the
                 // byte conversion both read the recolored file from it.
-                string setupDir = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, @"SignaturePad\Temp\new1.jpg");
+                string signatureFile = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, @"SignaturePad\Temp\new1.jpg");
 
-                var fi = new System.IO.FileInfo(setupDir);
+                var fi = new System.IO.FileInfo(signatureFile);
                 // The same 100,000 byte cap as an uploaded image applies, so a signature from the
                 // pad and an uploaded one obey the same limit before they are stored.
                 if (fi.Length > 100000)
@@ -418,7 +418,7 @@ namespace BRIROTOR.ContentPages
                     RadWindow.Alert(p);
                     return;
                 }
-                var imagePath = setupDir;
+                var imagePath = signatureFile;
                 try
                 {
                     Uri u = new Uri(imagePath);

@@ -119,9 +119,9 @@ namespace BRIROTOR.ContentPages
                 // Jan 1 through Jan 31.
                 List<Invoice> invoices = App.WCFClient.getAllInvoicesbyCustomerandDateRange(myStatement.CustomerId, new DateTime(myStatement.Date.Value.Year, myStatement.Date.Value.Month, 1), myStatement.Date.Value, App.myGlobals.session.ActiveSessionId);
 
-                foreach (var il in invoices)
+                foreach (var invoice in invoices)
                 {
-                    foreach (var lineItem in il.InvoiceLineItems)
+                    foreach (var lineItem in invoice.InvoiceLineItems)
                     {
                         // This counts line items per fee definition. The count becomes the
                         // Quantity column on the summary.
@@ -158,15 +158,15 @@ namespace BRIROTOR.ContentPages
                 }
                 // Each distinct fee definition gets one row, with all five columns kept aligned
                 // line by line through their Environment.NewLine separators.
-                foreach (var myInt in uniqueFeeCounter.Keys)
+                foreach (var feeDefinitionId in uniqueFeeCounter.Keys)
                 {
-                    var fee = App.myGlobals.feeList.Where(f => f.FeeDefinitionId == myInt).SingleOrDefault();
+                    var fee = App.myGlobals.feeList.Where(f => f.FeeDefinitionId == feeDefinitionId).SingleOrDefault();
                     serviceText.Text = serviceText.Text + fee.FeeName + Environment.NewLine;
-                    quantityText.Text = quantityText.Text + uniqueFeeCounter[myInt].ToString() + Environment.NewLine;
+                    quantityText.Text = quantityText.Text + uniqueFeeCounter[feeDefinitionId].ToString() + Environment.NewLine;
                     unitsText.Text = unitsText.Text + fee.Units + Environment.NewLine;
                     rateText.Text = rateText.Text + fee.Amount.Value.ToString("C") + Environment.NewLine;
                     // Example: a fee rate of $2.50 counted 4 times shows $10.00.
-                    totalsText.Text = totalsText.Text + (fee.Amount.Value * uniqueFeeCounter[myInt]).ToString("C") + Environment.NewLine;
+                    totalsText.Text = totalsText.Text + (fee.Amount.Value * uniqueFeeCounter[feeDefinitionId]).ToString("C") + Environment.NewLine;
                 }
                 grid.Children.Add(serviceText);
                 grid.Children.Add(quantityText);

@@ -108,11 +108,11 @@ namespace BRIROTOR.ContentPages {
         {
             Dictionary<long, EmailData> list = new Dictionary<long, EmailData>();
 
-            List<Inspection> serverList =
+            List<Inspection> localInspections =
                 App.myGlobals.inspectionList.Where(
                  x => x.BoolProofed == true && x.BoolPrinted == false && !x.ResultSentLogId.HasValue && x.CertificateTypeServiceType.SelectedCertificate != "Class X Weights (Official)" && x.CertificateTypeServiceType.SelectedCertificate != "Class Y Weights (Official)" && x.CertificateTypeServiceType.SelectedCertificate != "Stowage Exam (Official)" && x.CertificateTypeServiceType.SelectedCertificate != "Classified Weights 1 and 2 (Unofficial)" && x.CertificateTypeServiceType.SelectedCertificate != "Commodity Weights (AMA Official)" && x.CertificateTypeServiceType.SelectedCertificate != "Unofficial Stowage Exam"
                 ).ToList();
-            foreach (Inspection inspection in serverList)
+            foreach (Inspection inspection in localInspections)
             {
                 if (inspection.CertificateTypeServiceType.SelectedCertificate != "Class X Weights (Official)" && inspection.CertificateTypeServiceType.SelectedCertificate != "Class Y Weights (Official)" && inspection.CertificateTypeServiceType.SelectedCertificate != "Stowage Exam (Official)" && inspection.CertificateTypeServiceType.SelectedCertificate != "Classified Weights 1 and 2 (Unofficial)" && inspection.CertificateTypeServiceType.SelectedCertificate != "Commodity Weights (AMA Official)" && inspection.CertificateTypeServiceType.SelectedCertificate != "Unofficial Stowage Exam")
                 {
@@ -716,11 +716,11 @@ namespace BRIROTOR.ContentPages {
         {
             Dictionary<int, ConsigneeEmailData> list = new Dictionary<int, ConsigneeEmailData>();
 
-            List<Inspection> serverList = App.myGlobals.inspectionList.Where(
+            List<Inspection> localInspections = App.myGlobals.inspectionList.Where(
                                         x => x.ConsigneeId != null && x.BoolProofed == true && x.BoolPrinted == false && !x.ConsigneeResultSentLogId.HasValue && x.CertificateTypeServiceType.SelectedCertificate != "Class X Weights (Official)" && x.CertificateTypeServiceType.SelectedCertificate != "Class Y Weights (Official)" && x.CertificateTypeServiceType.SelectedCertificate != "Stowage Exam (Official)" && x.CertificateTypeServiceType.SelectedCertificate != "Classified Weights 1 and 2 (Unofficial)" && x.CertificateTypeServiceType.SelectedCertificate != "Commodity Weights (AMA Official)" && x.CertificateTypeServiceType.SelectedCertificate != "Unofficial Stowage Exam"
                 ).ToList();
 
-            foreach (Inspection inspection in serverList)
+            foreach (Inspection inspection in localInspections)
             {
                 if (inspection.CertificateTypeServiceType.SelectedCertificate != "Class X Weights (Official)" || inspection.CertificateTypeServiceType.SelectedCertificate != "Class Y Weights (Official)" || inspection.CertificateTypeServiceType.SelectedCertificate != "Stowage Exam (Official)" || inspection.CertificateTypeServiceType.SelectedCertificate != "Classified Weights 1 and 2 (Unofficial)" || inspection.CertificateTypeServiceType.SelectedCertificate != "Commodity Weights (AMA Official)" && inspection.CertificateTypeServiceType.SelectedCertificate != "Unofficial Stowage Exam")
                 {

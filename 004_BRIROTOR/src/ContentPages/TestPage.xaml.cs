@@ -277,10 +277,10 @@ namespace BRIROTOR.ContentPages
                     //To avoid editing with the new row.
                     if (!(row is GridViewNewRow))
                     {
-                        var emailCheckBox = (CheckBox)row.Cells[1].Content;
-                        if (emailCheckBox != null)
+                        var faxCheckBox = (CheckBox)row.Cells[1].Content;
+                        if (faxCheckBox != null)
                         {
-                            emailCheckBox.IsChecked = faxSelectAll.IsChecked == true;
+                            faxCheckBox.IsChecked = faxSelectAll.IsChecked == true;
                         }
                     }
                 }

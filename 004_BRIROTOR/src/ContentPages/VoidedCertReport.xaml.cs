@@ -153,7 +153,7 @@ namespace BRIROTOR.ContentPages
                     settings.PrinterName = printerSelect.PrinterName;
                 }
 
-                PDFPrintSettings st = new PDFPrintSettings((PrinterSettings)settings);
+                PDFPrintSettings st = new PDFPrintSettings(settings);
 
                 //Prints pdf to the selected printer, or the default printer if none was chosen.
                 pdfDoc.Print(st);

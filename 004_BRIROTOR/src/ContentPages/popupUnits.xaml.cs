@@ -41,8 +41,8 @@ namespace BRIROTOR.ContentPages
         {
             // Only factors matching both the abbreviation and the factor ID are offered; an empty
             // list gives an empty grid.
-            List<CommodityAnalyticalFactor> accList = App.myGlobals.cafList.Where(x => x.ACCAbbreviationId == acc.ACCAbbreviationId && x.FactorId == factorID).ToList();
-            this.radGridView.ItemsSource = accList;
+            List<CommodityAnalyticalFactor> unitFactors = App.myGlobals.cafList.Where(x => x.ACCAbbreviationId == acc.ACCAbbreviationId && x.FactorId == factorID).ToList();
+            this.radGridView.ItemsSource = unitFactors;
         }
 
         private void radGridView_MouseDoubleClick(object sender, MouseButtonEventArgs e)

@@ -53,11 +53,11 @@ namespace BRIROTOR.ContentPages
 
 		private void radGridView_MouseDoubleClick(object sender, MouseButtonEventArgs e)
 		{
-			var dependencyObject = e.OriginalSource as UIElement;
+			var element = e.OriginalSource as UIElement;
 
-			if (dependencyObject != null)
+			if (element != null)
 			{
-				var row = dependencyObject.ParentOfType<GridViewRow>();
+				var row = element.ParentOfType<GridViewRow>();
 
 				// Double-clicks outside a data row leave PrinterName unset and the dialog open.
 				if (row != null && row.Item != null)
