@@ -342,8 +342,8 @@ Partial Public Class FDFDoc_Class
             Return ""
         Catch ex As Exception
             _FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcInternalError, "Error: " & ex.Message, "FDFDoc.HasDocJavaScripts", 1)
-            ' On failure the result is the text "False", not an empty string.
-            Return CStr(False)
+            ' On failure the result is an empty string.
+            Return ""
         End Try
     End Function
 
