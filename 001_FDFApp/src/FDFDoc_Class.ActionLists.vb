@@ -101,7 +101,7 @@ Partial Public Class FDFDoc_Class
           If _FDF(_CurFDFDoc).struc_FDFActions IsNot Nothing Then
               Dim z As Integer = 0
               For Each CurrentAction In _FDF(_CurFDFDoc).struc_FDFActions
-                  If (CurrentAction.Exported = True And IncludeExported = True) Or (CurrentAction.Exported = False And CurrentAction.ActionType = ActionTypes.Submit And (Trigger = CurrentAction.Trigger Or Trigger = FDFActionTrigger.FDFEnter)) Then
+                  If (CurrentAction.Exported = True And IncludeExported = True And CurrentAction.ActionType = ActionTypes.Submit) Or (CurrentAction.Exported = False And CurrentAction.ActionType = ActionTypes.Submit And (Trigger = CurrentAction.Trigger Or Trigger = FDFActionTrigger.FDFEnter)) Then
                       ReturnString = ReturnString & "<< /T (" & CurrentAction.FieldName & ") " & FDFGetSubmitAction(CurrentAction.FieldName, FDFActionTrigger.FDFEnter, True) & FDFGetSubmitAction(CurrentAction.FieldName, FDFActionTrigger.FDFEnter, True) & " >> "
                   End If
                   z = z + 1
@@ -116,7 +116,7 @@ Partial Public Class FDFDoc_Class
           If _FDF(_CurFDFDoc).struc_FDFActions IsNot Nothing Then
               Dim z As Integer = 0
               For Each CurrentAction In _FDF(_CurFDFDoc).struc_FDFActions
-                  If (CurrentAction.Exported = True And IncludeExported = True) Or (CurrentAction.Exported = False And CurrentAction.ActionType = ActionTypes.Reset And (Trigger = CurrentAction.Trigger Or Trigger = FDFActionTrigger.FDFEnter)) Then
+                  If (CurrentAction.Exported = True And IncludeExported = True And CurrentAction.ActionType = ActionTypes.Reset) Or (CurrentAction.Exported = False And CurrentAction.ActionType = ActionTypes.Reset And (Trigger = CurrentAction.Trigger Or Trigger = FDFActionTrigger.FDFEnter)) Then
                       ReturnString = ReturnString & "<< /T (" & CurrentAction.FieldName & ") " & FDFGetResetAction(CurrentAction.FieldName, FDFActionTrigger.FDFEnter, True) & FDFGetResetAction(CurrentAction.FieldName, FDFActionTrigger.FDFEnter, True) & " >> "
                   End If
                   z = z + 1
@@ -132,7 +132,7 @@ Partial Public Class FDFDoc_Class
           If _FDF(_CurFDFDoc).struc_FDFActions IsNot Nothing Then
               Dim z As Integer = 0
               For Each CurrentAction In _FDF(_CurFDFDoc).struc_FDFActions
-                  If (CurrentAction.Exported = True And IncludeExported = True) Or (CurrentAction.Exported = False And CurrentAction.ActionType = ActionTypes.JavaScript And (Trigger = CurrentAction.Trigger Or Trigger = FDFActionTrigger.FDFEnter)) Then
+                  If (CurrentAction.Exported = True And IncludeExported = True And CurrentAction.ActionType = ActionTypes.JavaScript) Or (CurrentAction.Exported = False And CurrentAction.ActionType = ActionTypes.JavaScript And (Trigger = CurrentAction.Trigger Or Trigger = FDFActionTrigger.FDFEnter)) Then
                       ' Each matching action adds one field entry, " << /T (name) ... >> ", for
                       ' the caller to collect into the form's field list.
                       ReturnString = ReturnString & " << /T (" & CurrentAction.FieldName & ") " & FDFGetJSAction(CurrentAction.FieldName, FDFActionTrigger.FDFEnter, True) & " " & FDFGetJSAction(CurrentAction.FieldName, FDFActionTrigger.FDFEnter, True) & " >> "
@@ -152,8 +152,8 @@ Partial Public Class FDFDoc_Class
           If _FDF(_CurFDFDoc).struc_FDFActions IsNot Nothing Then
               Dim z As Integer = 0
               For Each CurrentAction In _FDF(_CurFDFDoc).struc_FDFActions
-                  If (CurrentAction.Exported = True And IncludeExported = True) Or (CurrentAction.Exported = False And CurrentAction.ActionType = ActionTypes.URL And (Trigger = CurrentAction.Trigger Or Trigger = FDFActionTrigger.FDFEnter)) Then
-                      ReturnString = ReturnString & "<< /T (" & CurrentAction.FieldName & ") " & FDFGetJSAction(CurrentAction.FieldName, FDFActionTrigger.FDFEnter, True) & FDFGetURlAction(CurrentAction.FieldName, FDFActionTrigger.FDFEnter, True) & " >> "
+                  If (CurrentAction.Exported = True And IncludeExported = True And CurrentAction.ActionType = ActionTypes.URL) Or (CurrentAction.Exported = False And CurrentAction.ActionType = ActionTypes.URL And (Trigger = CurrentAction.Trigger Or Trigger = FDFActionTrigger.FDFEnter)) Then
+                      ReturnString = ReturnString & "<< /T (" & CurrentAction.FieldName & ") " & FDFGetURlAction(CurrentAction.FieldName, FDFActionTrigger.FDFEnter, True) & FDFGetURlAction(CurrentAction.FieldName, FDFActionTrigger.FDFEnter, True) & " >> "
                       _FDF(_CurFDFDoc).struc_FDFActions(z).Exported = True
                   End If
                   z = z + 1
@@ -183,10 +183,10 @@ Partial Public Class FDFDoc_Class
                                                   FDFActionTrigger.FDFValidate}
           Dim z As Integer = 0
           z = 0
-          ' Only fields whose name equals FieldName are processed. struc_FDFFields must be set
-          ' before this is called.
+          ' With no FieldName every field is processed; otherwise only fields whose name equals
+          ' FieldName. struc_FDFFields must be set before this is called.
           For Each CurField In _FDF(_CurFDFDoc).struc_FDFFields
-              If FieldName = CurField.FieldName Then
+              If FieldName = "" Or FieldName = CurField.FieldName Then
                   ' When no field name is given, each field's actions are wrapped in a << /T
                   ' (name) ... >> entry. When a name is given, only the action keys are
                   ' returned, for the caller to place inside that field's own dictionary.
