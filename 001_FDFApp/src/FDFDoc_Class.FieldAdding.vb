@@ -24,11 +24,10 @@ Partial Public Class FDFDoc_Class
             If Not _FDF(_CurFDFDoc).struc_FDFActions Is Nothing Then
                 For Each MyAction In _FDF(_CurFDFDoc).struc_FDFActions
                     ' Compare MyAction values if same, o.k. to add new WOBAction
-                    If MyAction.FieldName = FieldName Then
-                        ' The entry is overwritten when the trigger is anything but FDFUp, or when
-                        ' both the request and the entry are FDFUp. An FDFUp request that finds a
-                        ' non-FDFUp entry for the field appends instead, so one field can hold
-                        ' several actions.
+                    If MyAction.FieldName = FieldName And MyAction.Trigger = whichTrigger Then
+                        ' The entry is overwritten only when both the field and the trigger match.
+                        ' A request whose trigger differs from every entry for the field appends
+                        ' instead, so one field can hold several actions.
                         If (whichTrigger = FDFActionTrigger.FDFUp And MyAction.Trigger = FDFActionTrigger.FDFUp) Or whichTrigger <> FDFActionTrigger.FDFUp Then
                             replaceExisting = True
                             Exit For

@@ -84,7 +84,7 @@ Partial Public Class FDFDoc_Class
                         Me._FDF(_CurFDFDoc).struc_FDFActions(i).ActionType = ActionTypes.Submit
                         actionExists = True
                         Exit Sub
-                    ElseIf Me._FDF(_CurFDFDoc).struc_FDFActions(i).FieldName = FieldName And Not whichTrigger = FDFActionTrigger.FDFUp And Not Me._FDF(_CurFDFDoc).struc_FDFActions(i).Trigger = FDFActionTrigger.FDFUp Then
+                    ElseIf Me._FDF(_CurFDFDoc).struc_FDFActions(i).FieldName = FieldName And Not whichTrigger = FDFActionTrigger.FDFUp And Me._FDF(_CurFDFDoc).struc_FDFActions(i).Trigger = whichTrigger Then
                         Me._FDF(_CurFDFDoc).struc_FDFActions(i).Trigger = whichTrigger
                         Me._FDF(_CurFDFDoc).struc_FDFActions(i).JavaScript_URL = URL
                         Me._FDF(_CurFDFDoc).struc_FDFActions(i).ActionType = ActionTypes.Submit

@@ -31,4 +31,17 @@ Public Class Job02_ActionsTests
         Assert.False(doc.FDFHasErrors(), doc.FDFDocErrorsStr())
     End Sub
 
+    <Fact>
+    Public Sub AnActionOnAnotherTriggerIsAddedBesideTheFieldsEarlierOne()
+        Dim doc As New FDFDoc_Class()
+        doc.FDFSetValue("Name", "Ann", False, True)
+        doc.FDFSetJavaScriptAction("Name", FDFDoc_Class.FDFActionTrigger.FDFOnFocus, "app.alert(1);")
+        doc.FDFSetSubmitFormAction("Name", FDFDoc_Class.FDFActionTrigger.FDFExit, "http://localhost/submit")
+
+        Dim fdf = doc.FDFSavetoStr(FDFDoc_Class.FDFType.FDF, False)
+
+        Assert.Contains("/Fo << /S /JavaScript /JS (app.alert\(1\);) >>", fdf)
+        Assert.Contains("/X << /S /SubmitForm /F (http://localhost/submit) >>", fdf)
+    End Sub
+
 End Class
