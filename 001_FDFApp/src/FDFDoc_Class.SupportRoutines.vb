@@ -109,6 +109,8 @@ Partial Public Class FDFDoc_Class
 
                 ' this stream object holds the response data
                 txtVal = tmpReader.ReadToEnd
+                tmpReader.Close()
+                tmpResponse.Close()
                 Return True
             Else
                 Return False
@@ -157,11 +159,11 @@ Partial Public Class FDFDoc_Class
             _PDF = Nothing
             _FDF(0) = Nothing
 
-            ' Any exception in this method is swallowed, and the caller gets no error entry.
+            ' Any exception in this method is recorded as an error entry.
             _FDF(0).FDFData = WriteHead(FDFType.FDF, False) & WriteEnd(FDFType.FDF, False)
 
         Catch ex As Exception
-
+            _FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcInternalError, "Error: " & ex.Message, "FDFApp.Initialize", 1)
         End Try
 
     End Sub
@@ -271,6 +273,8 @@ Partial Public Class FDFDoc_Class
 
             ' this stream object holds the response data
             txtVal = strmReader.ReadToEnd
+            strmReader.Close()
+            tmpResponse.Close()
 
             Return txtVal
 
@@ -331,6 +335,8 @@ Partial Public Class FDFDoc_Class
             strmReader = New StreamReader(tmpResponse.GetResponseStream)
             ' this stream object holds the response data
             txtVal = strmReader.ReadToEnd
+            strmReader.Close()
+            tmpResponse.Close()
 
             Return ExportBuffer(txtVal)
         ElseIf System.IO.File.Exists(PDFPath) Then
@@ -351,7 +357,6 @@ Partial Public Class FDFDoc_Class
     '****************************************************************************
     Private Function PDFExportByte(ByVal PDFPath As String) As Byte()
 
-        Dim strmReader As StreamReader
         Dim tmpResponse As System.Net.WebResponse
         Dim tmpRequest As System.Net.WebRequest
         Dim txtVal As String
@@ -361,11 +366,12 @@ Partial Public Class FDFDoc_Class
 
             ' get a reference to the returned response object's stream
             tmpResponse = tmpRequest.GetResponse()
-            strmReader = New StreamReader(tmpResponse.GetResponseStream)
-            ' this stream object holds the response data
-            txtVal = strmReader.ReadToEnd
+            ' this stream object holds the response data, copied as bytes
+            Dim pdfBytes As New MemoryStream()
+            tmpResponse.GetResponseStream.CopyTo(pdfBytes)
+            tmpResponse.Close()
 
-            Return ExportByte(txtVal)
+            Return pdfBytes.ToArray()
         ElseIf System.IO.File.Exists(PDFPath) Then
             txtVal = OpenFile(PDFPath)
 
