@@ -181,9 +181,9 @@ Partial Public Class FDFDoc_Class
 
                 OutResponse.Write(x)
             Case ExportFormat.CUSTOM
-                ' The caller's delimiters are ignored here and replaced by a newline and a tab.
-                strRowDelim = System.Environment.NewLine
-                strColDelim = vbTab
+                ' A newline and a tab are used only where the caller gives no delimiter.
+                If String.IsNullOrEmpty(strRowDelim) Then strRowDelim = System.Environment.NewLine
+                If String.IsNullOrEmpty(strColDelim) Then strColDelim = vbTab
                 OutResponse.ContentType = "text/txt"
 
                 Dim oSw As New System.IO.StringWriter
@@ -204,6 +204,7 @@ Partial Public Class FDFDoc_Class
                 dgExp.RenderControl(oHtmlTxtWr2)
                 OutResponse.Write(oStrWr2.ToString)
         End Select
+        Return True
 
     End Function
 
@@ -266,7 +267,7 @@ Partial Public Class FDFDoc_Class
     Public Function ConvertString_UTF8_ISO88591(ByVal str As String) As String
         Dim strBytes() As Byte = System.Text.Encoding.UTF8.GetBytes(str)
         Dim utfBytes() As Byte = System.Text.Encoding.Convert(System.Text.Encoding.UTF8, System.Text.Encoding.GetEncoding(1252), strBytes)
-        Return System.Text.Encoding.UTF8.GetString(utfBytes)
+        Return System.Text.Encoding.GetEncoding(1252).GetString(utfBytes)
     End Function
     Private Function ExportBuffer(ByVal str As String) As Char()
         ' Returns FDF data in a string array
@@ -371,7 +372,7 @@ Partial Public Class FDFDoc_Class
     Public Function XDPAddSubForm(ByVal SubFormName As String, ByVal PDFFilePath As String) As Integer
         ' This will add a subform to the hierarchy of subforms
 
-        If _FDF.Length > 1 Then
+        If _FDF.Length > 0 Then
             If _FDF(_CurFDFDoc).DocType = FDFDocType.None Then
                 Return 0
             ElseIf Not _FDF(_CurFDFDoc).DocType = FDFDocType.XDPForm Then
@@ -391,10 +392,11 @@ Partial Public Class FDFDoc_Class
                 formLevelString = SubFormName
             Else
                 'Redim then add subform
+                Dim parentDoc As Integer = _CurFDFDoc
                 ReDim Preserve _FDF(_FDF.Length)
                 _CurFDFDoc = _FDF.Length - 1
                 Try
-                    formLevelString = _FDF(_CurFDFDoc).FormLevel.TrimEnd("/"c) & "/" & SubFormName
+                    formLevelString = _FDF(parentDoc).FormLevel.TrimEnd("/"c) & "/" & SubFormName
                 Catch exErr As Exception
                     ' The FormLevel was not used or set by the user so form there's no form level data yet
                     formLevelString = SubFormName
@@ -553,6 +555,8 @@ Partial Public Class FDFDoc_Class
                     _FDF(_CurFDFDoc).FormName = Value
                 End If
             Else
+                ReDim _FDF(0)
+                _CurFDFDoc = 0
                 _FDF(_CurFDFDoc).FormName = Value
             End If
         End Set
@@ -573,6 +577,8 @@ Partial Public Class FDFDoc_Class
                     _FDF(_CurFDFDoc).FileName = Value
                 End If
             Else
+                ReDim _FDF(0)
+                _CurFDFDoc = 0
                 _FDF(_CurFDFDoc).FileName = Value
             End If
         End Set
@@ -590,9 +596,9 @@ Partial Public Class FDFDoc_Class
             If _FDF.Length > 0 Then
 
                 For Each temp As FDFDocument In _FDF
-                    ' Matches against FileName and ignores case. When nothing matches, the getter
+                    ' Matches against FormName and ignores case. When nothing matches, the getter
                     ' returns 0, the same as a match on the first entry.
-                    If temp.FileName.ToLower = FormName.ToLower Then
+                    If temp.FormName IsNot Nothing AndAlso temp.FormName.ToLower = FormName.ToLower Then
                         _CurFDFDoc = cou
                         Return _CurFDFDoc
                     End If

@@ -34,4 +34,15 @@ Public Class Job03_XDPTests
         Assert.False(doc.FDFHasErrors(), doc.FDFDocErrorsStr())
     End Sub
 
+    <Fact>
+    Public Sub SubformsAddedByNameNestUnderTheCurrentFormAndAreFoundByFormName()
+        Dim doc As New FDFDoc_Class()
+        doc.XDPAddForm("form1", "form.pdf")
+
+        Assert.Equal(1, doc.XDPAddSubForm("lot", "form.pdf"))
+        Assert.Equal(2, doc.XDPAddSubForm("bag", "form.pdf"))
+        Assert.Equal("lot/bag", doc.XDPForm(2).FormLevel)
+        Assert.Equal(1, doc.XDPFormNumber("LOT"))
+    End Sub
+
 End Class
