@@ -53,7 +53,7 @@ Partial Public Class FDFDoc_Class
                                             End If
                                         Else
                                             If fld.FieldType = FDFDoc_Class.FieldType.FldLiveCycleImage Then
-                                                If Not fld.ImageBase64 Is Nothing Then
+                                                If Not fld.ImageBase64 Is Nothing AndAlso Not fld.FieldName Is Nothing Then
                                                     XDPSubForm = XDPSubForm & "<" & fld.FieldName & " xfa:contentType=""" & IIf(String_IsNullOrEmpty(fld.FieldValue(0)), "image/jpg", fld.FieldValue(0)) & """ href="""">"
                                                     XDPSubForm = XDPSubForm & fld.ImageBase64
                                                     XDPSubForm = XDPSubForm & "</" & fld.FieldName & ">"
@@ -77,10 +77,10 @@ Partial Public Class FDFDoc_Class
                 Else
                     If (Not String_IsNullOrEmpty(page.FormLevel & "") And page.FormLevel <> "" And page.WrittenXDP = False) Then
                         Dim values() As String = formLevel.Split("/")
-                        ' This accepts any page whose level contains formLevel as a substring,
-                        ' case-sensitively, at the same depth or deeper. For formLevel
+                        ' This accepts any page whose level equals formLevel or starts with it
+                        ' followed by "/", case-sensitively, at the same depth or deeper. For formLevel
                         ' "root/form1", both "root/form1" and "root/form1/sub1/inner" pass.
-                        If page.FormLevel.IndexOf(formLevel) >= 0 And page.FormLevel.Split("/").Length >= formLevel.Split("/").Length Then
+                        If (page.FormLevel = formLevel Or page.FormLevel.StartsWith(formLevel & "/", StringComparison.Ordinal)) And page.FormLevel.Split("/").Length >= formLevel.Split("/").Length Then
                             If Not page.struc_FDFFields Is Nothing Then
                                 If String_IsNullOrEmpty(page.FormName & "") Then page.FormName = "subform" & PageIndex + 1
                                 If String_IsNullOrEmpty(page.FormLevel & "") Then page.FormLevel = page.FormName & ""
@@ -126,7 +126,7 @@ Partial Public Class FDFDoc_Class
                                                 End If
                                             Else
                                                 If fld.FieldType = FDFDoc_Class.FieldType.FldLiveCycleImage Then
-                                                    If Not fld.ImageBase64 Is Nothing Then
+                                                    If Not fld.ImageBase64 Is Nothing AndAlso Not fld.FieldName Is Nothing Then
                                                         XDPSubForm = XDPSubForm & "<" & fld.FieldName & " xfa:contentType=""" & IIf(String_IsNullOrEmpty(fld.FieldValue(0)), "image/jpg", fld.FieldValue(0)) & """ href="""">"
                                                         XDPSubForm = XDPSubForm & fld.ImageBase64
                                                         XDPSubForm = XDPSubForm & "</" & fld.FieldName & ">"
@@ -190,11 +190,11 @@ Partial Public Class FDFDoc_Class
                 ' Pages with no level, pages at the literal level "root" (matched
                 ' case-sensitively) and pages already written are skipped.
                 If (Not String_IsNullOrEmpty(page.FormLevel & "") And (page.FormLevel & "") <> "root" And page.WrittenXDP = False) Then
-                    ' Only direct children pass: the page level must contain formLevel and have
+                    ' Only direct children pass: the page level must start with formLevel and "/" and have
                     ' exactly one more "/" segment. For formLevel "root/form1" (2 segments),
                     ' "root/form1/sub1" (3) matches, while "root/form1/sub1/inner" (4) is left for
                     ' the nested call at that page's level.
-                    If page.FormLevel.IndexOf(formLevel) >= 0 And page.FormLevel.Split("/").Length = formLevel.Split("/").Length + 1 Then
+                    If page.FormLevel.StartsWith(formLevel & "/", StringComparison.Ordinal) And page.FormLevel.Split("/").Length = formLevel.Split("/").Length + 1 Then
                         If Not page.struc_FDFFields Is Nothing Then
 
                             If String_IsNullOrEmpty(page.FormName & "") Then page.FormName = "subform" & PageIndex + 1
@@ -225,7 +225,7 @@ Partial Public Class FDFDoc_Class
                                             End If
                                         Else
                                             If fld.FieldType = FDFDoc_Class.FieldType.FldLiveCycleImage Then
-                                                If Not fld.ImageBase64 Is Nothing Then
+                                                If Not fld.ImageBase64 Is Nothing AndAlso Not fld.FieldName Is Nothing Then
                                                     XDPSubForm = XDPSubForm & "<" & fld.FieldName & " xfa:contentType=""" & IIf(String_IsNullOrEmpty(fld.FieldValue(0)), "image/jpg", fld.FieldValue(0)) & """ href="""">"
                                                     XDPSubForm = XDPSubForm & fld.ImageBase64
                                                     XDPSubForm = XDPSubForm & "</" & fld.FieldName & ">"
