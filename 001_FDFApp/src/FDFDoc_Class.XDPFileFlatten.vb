@@ -83,6 +83,7 @@ Partial Public Class FDFDoc_Class : Implements IDisposable
             If outputStream IsNot Nothing Then
                 ' PDFData also holds the result on this instance, next to the returned stream.
                 PDFData = Me.GetUsedBytesOnly(outputStream)
+                outputStream.Position = 0
                 Return outputStream
             End If
 
@@ -183,6 +184,7 @@ Partial Public Class FDFDoc_Class : Implements IDisposable
                     ' Write failures are recorded under "FileWrite"; the Finally block still
                     ' closes the file.
                     Me._FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcFileSysErr, "Error: " & ex.Message, "FileWrite", 1)
+                    Return False
                 Finally
                     If fileStream IsNot Nothing Then
                         fileStream.Close()
@@ -395,7 +397,6 @@ Partial Public Class FDFDoc_Class : Implements IDisposable
         End If
 
         Dim pdfFormRead As iTextSharp.text.pdf.PdfReader
-        pdfFormRead = New iTextSharp.text.pdf.PdfReader(PDFForm)
 
         If String_IsNullOrEmpty(ownerPassword) Then
             pdfFormRead = New iTextSharp.text.pdf.PdfReader(PDFForm)
@@ -700,7 +701,6 @@ Partial Public Class FDFDoc_Class : Implements IDisposable
         End If
 
         Dim pdfFormRead As iTextSharp.text.pdf.PdfReader
-        pdfFormRead = New iTextSharp.text.pdf.PdfReader(PDFForm)
 
         If String_IsNullOrEmpty(ownerPassword) Then
             pdfFormRead = New iTextSharp.text.pdf.PdfReader(PDFForm)
