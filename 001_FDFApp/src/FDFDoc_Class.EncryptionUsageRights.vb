@@ -243,7 +243,7 @@ Partial Public Class FDFDoc_Class
             fs.Read(l_RetBytes, 0, CInt(fs.Length))
         Catch e As Exception
             fs.Close()
-            Return l_RetBytes
+            Throw
         Finally
             fs.Close()
         End Try
@@ -263,7 +263,7 @@ Partial Public Class FDFDoc_Class
             fs.Read(l_RetBytes, 0, CInt(fs.Length))
         Catch e As Exception
             fs.Close()
-            Return l_RetBytes
+            Throw
         Finally
             fs.Close()
         End Try
@@ -471,6 +471,7 @@ Partial Public Class FDFDoc_Class
                         End If
                     End If
                 Next
+                If fdoc >= _FDF.Length Then fdoc = _FDF.Length - 1
             Else
                 ' With no documents loaded the call returns without recording an error.
                 Exit Sub
@@ -597,6 +598,7 @@ Partial Public Class FDFDoc_Class
                         End If
                     End If
                 Next
+                If fdoc >= _FDF.Length Then fdoc = _FDF.Length - 1
             Else
                 Exit Sub
             End If
