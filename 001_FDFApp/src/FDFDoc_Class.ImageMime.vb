@@ -44,7 +44,7 @@ Partial Public Class FDFDoc_Class
         objForm = XDPForm(xdpFormName)
         Try
             If Not objForm.struc_FDFFields Is Nothing Then
-                If objForm.struc_FDFFields.Length > 1 Then
+                If objForm.struc_FDFFields.Length > 0 Then
                     For Each fld As FDFField In objForm.struc_FDFFields
                         If Not String_IsNullOrEmpty(fld.FieldName) Then
                             If CaseSensitive Then
@@ -79,7 +79,7 @@ Partial Public Class FDFDoc_Class
         objForm = XDPForm(xdpFormName)
         Try
             If Not objForm.struc_FDFFields Is Nothing Then
-                If objForm.struc_FDFFields.Length > 1 Then
+                If objForm.struc_FDFFields.Length > 0 Then
                     For Each fld As FDFField In objForm.struc_FDFFields
                         If Not String_IsNullOrEmpty(fld.FieldName) Then
                             If CaseSensitive Then
@@ -119,7 +119,7 @@ Partial Public Class FDFDoc_Class
         objForm = XDPForm(xdpFormNumber)
         Try
             If Not objForm.struc_FDFFields Is Nothing Then
-                If objForm.struc_FDFFields.Length > 1 Then
+                If objForm.struc_FDFFields.Length > 0 Then
                     For Each fld As FDFField In objForm.struc_FDFFields
                         If Not String_IsNullOrEmpty(fld.FieldName) Then
                             If CaseSensitive Then
