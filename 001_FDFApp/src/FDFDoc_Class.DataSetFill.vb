@@ -43,32 +43,27 @@ Partial Public Class FDFDoc_Class
             If _FDF(_CurFDFDoc).struc_FDFActions Is Nothing And Not (_FDF(_CurFDFDoc).struc_FDFFields Is Nothing) Then
                 For i = 0 To _FDF(_CurFDFDoc).struc_FDFFields.Length - 1
                     If _FDF(_CurFDFDoc).struc_FDFFields(i).FieldName = FieldName Then
-                        ' Only a matching field that already holds choices is updated. A match
-                        ' with no choices is passed over, and unless a later match has choices, a
-                        ' new option field is added under the same name.
-                        If _FDF(_CurFDFDoc).struc_FDFFields(i).DisplayValue.Length > 0 Then
-                            ' Values and names must pair one to one. A length mismatch leaves the
-                            ' field unchanged and logs no error.
-                            If FieldValue.Length <> DisplayName.Length Then Exit Sub
-                            ReDim Preserve _FDF(_CurFDFDoc).struc_FDFFields(i).DisplayValue(DisplayName.Length - 1)
-                            ReDim Preserve _FDF(_CurFDFDoc).struc_FDFFields(i).DisplayName(DisplayName.Length - 1)
-                            ' Arrays are assigned by reference, so the field shares the caller's
-                            ' arrays. Later changes to them by the caller show up in the field.
-                            _FDF(_CurFDFDoc).struc_FDFFields(i).DisplayValue = FieldValue
-                            _FDF(_CurFDFDoc).struc_FDFFields(i).DisplayName = DisplayName
-                            _FDF(_CurFDFDoc).struc_FDFFields(i).FieldEnabled = FieldEnabled
-                            _FDF(_CurFDFDoc).struc_FDFFields(i).FieldType = FieldType.FldOption
-                            LV_FoundField = True
-                            Exit Sub
-                        Else
-                            LV_FoundField = False
-                        End If
+                        ' The first matching field is updated, whether or not it already holds
+                        ' choices.
+                        ' Values and names must pair one to one. A length mismatch leaves the
+                        ' field unchanged and logs no error.
+                        If FieldValue.Length <> DisplayName.Length Then Exit Sub
+                        ReDim Preserve _FDF(_CurFDFDoc).struc_FDFFields(i).DisplayValue(DisplayName.Length - 1)
+                        ReDim Preserve _FDF(_CurFDFDoc).struc_FDFFields(i).DisplayName(DisplayName.Length - 1)
+                        ' Arrays are assigned by reference, so the field shares the caller's
+                        ' arrays. Later changes to them by the caller show up in the field.
+                        _FDF(_CurFDFDoc).struc_FDFFields(i).DisplayValue = FieldValue
+                        _FDF(_CurFDFDoc).struc_FDFFields(i).DisplayName = DisplayName
+                        _FDF(_CurFDFDoc).struc_FDFFields(i).FieldEnabled = FieldEnabled
+                        _FDF(_CurFDFDoc).struc_FDFFields(i).FieldType = FieldType.FldOption
+                        LV_FoundField = True
+                        Exit Sub
                     End If
                 Next
             End If
             'Field is not found
             If LV_FoundField = False Then
-                ' This is reached when no match with choices was found or the search was skipped.
+                ' This is reached when no matching field was found or the search was skipped.
                 FDFAddOptField(FieldName, FieldValue, DisplayName, FieldEnabled)
             End If
         Catch ex As Exception
@@ -90,6 +85,7 @@ Partial Public Class FDFDoc_Class
             Dim LV_ColName As String
             Dim eColumn As DataColumn
             Dim LV_Fld() As FDFField
+            Dim LV_Bool As Boolean
 
             ' Only the first table is filled, and only the single row Row_Number is written.
             For Each eColumn In Ds.Tables(0).Columns
@@ -117,9 +113,9 @@ Partial Public Class FDFDoc_Class
                                 If FDFGetValue(LV_ColName, False) = "" Then
                                     Ds.Tables(0).Rows(Row_Number)(LV_ColName) = System.DBNull.Value
                                 Else
-                                    ' Non-numeric text stores 0, not null. Values outside 0 to 255
-                                    ' overflow CByte and end the loop through the Catch.
-                                    Ds.Tables(0).Rows(Row_Number)(LV_ColName) = CByte(IIf(IsNumeric(FDFGetValue(LV_ColName, False)), FDFGetValue(LV_ColName, False), 0) + 0)
+                                    ' Non-numeric text stores 0, not null. Values outside -128 to 127
+                                    ' overflow CSByte and end the loop through the Catch.
+                                    Ds.Tables(0).Rows(Row_Number)(LV_ColName) = CSByte(IIf(IsNumeric(FDFGetValue(LV_ColName, False)), FDFGetValue(LV_ColName, False), 0) + 0)
                                 End If
                             ElseIf LV_Type = "system.empty" Then
                                 Ds.Tables(0).Rows(Row_Number)(LV_ColName) = FDFGetValue(LV_ColName, False) & ""
@@ -132,12 +128,18 @@ Partial Public Class FDFDoc_Class
                             ElseIf LV_Type = "system.character" Then
                                 Ds.Tables(0).Rows(Row_Number)(LV_ColName) = FDFGetValue(LV_ColName, False) & ""
                             ElseIf LV_Type = "system.boolean" Then
-                                ' There is no empty check here. Empty or non-Boolean text throws,
-                                ' ends the loop and leaves later columns unset. Adding 0 turns
-                                ' True into -1 and False into 0 before the cell stores it.
-                                Ds.Tables(0).Rows(Row_Number)(LV_ColName) = CBool(FDFGetValue(LV_ColName, False)) + 0
-                            ElseIf LV_Type = "system.datetime" Then
+                                ' Empty text stores null and other non-Boolean text stores False.
+                                ' Adding 0 turns True into -1 and False into 0 before the cell
+                                ' stores it.
                                 If FDFGetValue(LV_ColName, False) = "" Then
+                                    Ds.Tables(0).Rows(Row_Number)(LV_ColName) = System.DBNull.Value
+                                ElseIf Boolean.TryParse(FDFGetValue(LV_ColName, False), LV_Bool) Then
+                                    Ds.Tables(0).Rows(Row_Number)(LV_ColName) = LV_Bool + 0
+                                Else
+                                    Ds.Tables(0).Rows(Row_Number)(LV_ColName) = CBool(IIf(IsNumeric(FDFGetValue(LV_ColName, False)), FDFGetValue(LV_ColName, False), 0)) + 0
+                                End If
+                            ElseIf LV_Type = "system.datetime" Then
+                                If Not IsDate(FDFGetValue(LV_ColName, False)) Then
                                     Ds.Tables(0).Rows(Row_Number)(LV_ColName) = System.DBNull.Value
                                 Else
                                     Ds.Tables(0).Rows(Row_Number)(LV_ColName) = CDate(IIf(IsDate(FDFGetValue(LV_ColName, False)), FDFGetValue(LV_ColName, False), 0))
@@ -193,9 +195,9 @@ Partial Public Class FDFDoc_Class
                                 If FDFGetValue(LV_ColName, False) = "" Then
                                     Ds.Tables(0).Rows(Row_Number)(LV_ColName) = System.DBNull.Value
                                 Else
-                                    ' CInt limits this column to the Int32 range. Larger values
+                                    ' CLng limits this column to the Int64 range. Larger values
                                     ' overflow and end the loop through the Catch.
-                                    Ds.Tables(0).Rows(Row_Number)(LV_ColName) = CInt(IIf(IsNumeric(FDFGetValue(LV_ColName, False)), FDFGetValue(LV_ColName, False), 0) + 0)
+                                    Ds.Tables(0).Rows(Row_Number)(LV_ColName) = CLng(IIf(IsNumeric(FDFGetValue(LV_ColName, False)), FDFGetValue(LV_ColName, False), 0))
                                 End If
                             ElseIf LV_Type = "system.uint16" Then
                                 If FDFGetValue(LV_ColName, False) = "" Then
@@ -207,21 +209,21 @@ Partial Public Class FDFDoc_Class
                                 If FDFGetValue(LV_ColName, False) = "" Then
                                     Ds.Tables(0).Rows(Row_Number)(LV_ColName) = System.DBNull.Value
                                 Else
-                                    Ds.Tables(0).Rows(Row_Number)(LV_ColName) = CInt(IIf(IsNumeric(FDFGetValue(LV_ColName, False)), FDFGetValue(LV_ColName, False), 0) + 0)
+                                    Ds.Tables(0).Rows(Row_Number)(LV_ColName) = CUInt(IIf(IsNumeric(FDFGetValue(LV_ColName, False)), FDFGetValue(LV_ColName, False), 0))
                                 End If
                             ElseIf LV_Type = "system.uint64" Then
                                 If FDFGetValue(LV_ColName, False) = "" Then
                                     Ds.Tables(0).Rows(Row_Number)(LV_ColName) = System.DBNull.Value
                                 Else
-                                    Ds.Tables(0).Rows(Row_Number)(LV_ColName) = CInt(IIf(IsNumeric(FDFGetValue(LV_ColName, False)), FDFGetValue(LV_ColName, False), 0) + 0)
+                                    Ds.Tables(0).Rows(Row_Number)(LV_ColName) = CULng(IIf(IsNumeric(FDFGetValue(LV_ColName, False)), FDFGetValue(LV_ColName, False), 0))
                                 End If
                             ElseIf LV_Type = "system.decimal" Then
                                 If FDFGetValue(LV_ColName, False) = "" Then
                                     Ds.Tables(0).Rows(Row_Number)(LV_ColName) = System.DBNull.Value
                                 Else
-                                    ' The value is rounded to a whole number before storing, so
-                                    ' "12.75" stores 13.
-                                    Ds.Tables(0).Rows(Row_Number)(LV_ColName) = CInt(IIf(IsNumeric(FDFGetValue(LV_ColName, False)), FDFGetValue(LV_ColName, False), 0) + 0)
+                                    ' The value keeps its fractional part, so "12.75" stores
+                                    ' 12.75.
+                                    Ds.Tables(0).Rows(Row_Number)(LV_ColName) = CDec(IIf(IsNumeric(FDFGetValue(LV_ColName, False)), FDFGetValue(LV_ColName, False), 0))
                                 End If
                             End If
                         End If

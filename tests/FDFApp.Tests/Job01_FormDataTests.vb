@@ -47,4 +47,14 @@ Public Class Job01_FormDataTests
         Assert.Equal("x", doc.FDFFields(1).FieldValue(0))
     End Sub
 
+    <Fact>
+    Public Sub OptionsSetOnAFieldWithoutChoicesUpdateThatField()
+        Dim doc As New FDFDoc_Class()
+        doc.FDFAddField("Grade", "")
+        doc.FDFSetOpt("Grade", New String() {"1", "2"}, New String() {"One", "Two"})
+
+        Assert.Equal(1, doc.FDFGetFields("").Length)
+        Assert.Equal(New String() {"One", "Two"}, doc.FDFGetFields("Grade")(0).DisplayName)
+    End Sub
+
 End Class

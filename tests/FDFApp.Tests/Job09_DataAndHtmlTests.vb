@@ -39,6 +39,32 @@ Public Class Job09_DataAndHtmlTests
     End Sub
 
     <Fact>
+    Public Sub EachColumnTypeTakesItsFieldsValueAndTheLaterColumnsAreStillSet()
+        Dim table As New DataTable("Lots")
+        For Each column In {("Level", GetType(SByte)), ("Total", GetType(Long)), ("Fee", GetType(Decimal)),
+                            ("Paid", GetType(Boolean)), ("Shipped", GetType(Date)), ("Name", GetType(String))}
+            table.Columns.Add(column.Item1, column.Item2)
+        Next
+        table.Rows.Add(table.NewRow())
+        Dim ds As New DataSet()
+        ds.Tables.Add(table)
+        Dim doc As New FDFDoc_Class()
+        For Each field In {("Level", "-5"), ("Total", "5000000000"), ("Fee", "12.75"), ("Paid", ""), ("Shipped", "soon"), ("Name", "Ann")}
+            doc.FDFSetValue(field.Item1, field.Item2, False, True)
+        Next
+
+        doc.FDFSetDataSetFromValues(ds)
+
+        Dim row = ds.Tables(0).Rows(0)
+        Assert.Equal(CSByte(-5), row("Level"))
+        Assert.Equal(5000000000L, row("Total"))
+        Assert.Equal(12.75D, row("Fee"))
+        Assert.Equal(DBNull.Value, row("Paid"))
+        Assert.Equal(DBNull.Value, row("Shipped"))
+        Assert.Equal("Ann", row("Name"))
+    End Sub
+
+    <Fact>
     Public Sub WritesHtmlFormsAndReadsPostedForms()
         Dim doc As New FDFDoc_Class()
         doc.FDFSetValue("Name", "O'Brien & Bob (2)", False, True)
