@@ -164,9 +164,9 @@ Public Function FDFCreateXDPFromHTMLForm(ByVal Page As Page, Optional ByVal Opti
 
         'The Form doesn't exist, so add it:
 CheckExist:
-        ' A form is added only when the selected doc has no name yet. A named doc that did not
-        ' match is used as it is.
-        If String_IsNullOrEmpty(_FDF(_CurFDFDoc).FormName) Then
+        ' A form is added when the selected doc has no name yet or its name does not match;
+        ' XDPAddForm selects the added form.
+        If String_IsNullOrEmpty(_FDF(_CurFDFDoc).FormName) OrElse CStr(LCase(_FDF(_CurFDFDoc).FormName) & "") <> CStr(LCase(FormName) & "") Then
             Me.XDPAddForm(FormName, "")
         End If
 
@@ -617,7 +617,7 @@ End Function
         Try
             'first find field in FDFDoc file and return value
             If curForm.struc_FDFFields IsNot Nothing Then
-                If curForm.struc_FDFFields.Length > 1 Then
+                If curForm.struc_FDFFields.Length > 0 Then
                     For Each iCurField In curForm.struc_FDFFields
                         If CaseSensitive Then
                             If Not String_IsNullOrEmpty(iCurField.FieldName) Then
@@ -663,7 +663,7 @@ End Function
         Try
             'first find field in FDFDoc file and return value
             If curForm.struc_FDFFields IsNot Nothing Then
-                If curForm.struc_FDFFields.Length > 1 Then
+                If curForm.struc_FDFFields.Length > 0 Then
                     For Each iCurField In curForm.struc_FDFFields
                         If CaseSensitive Then
                             If Not String_IsNullOrEmpty(iCurField.FieldName) Then
@@ -711,7 +711,7 @@ End Function
         Try
             'first find field in FDFDoc file and return value
             If curForm.struc_FDFFields IsNot Nothing Then
-                If curForm.struc_FDFFields.Length > 1 Then
+                If curForm.struc_FDFFields.Length > 0 Then
                     For Each iCurField In curForm.struc_FDFFields
                         If CaseSensitive Then
                             If Not String_IsNullOrEmpty(iCurField.FieldName) Then
