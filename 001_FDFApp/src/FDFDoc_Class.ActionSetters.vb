@@ -15,12 +15,10 @@ Partial Public Class FDFDoc_Class
             Dim cnt As Integer
             If Not _FDF(_CurFDFDoc).struc_ImportDataAction Is Nothing Then
                 For Each Imp As FDFImportDataAction In _FDF(_CurFDFDoc).struc_ImportDataAction
-                    If Imp.FieldName = FieldName Then
-                        ' Only the first entry with the same FieldName is examined, and the name
-                        ' comparison is case-sensitive. With an FDFUp trigger that entry is
-                        ' replaced only if it is also FDFUp; otherwise a new entry is appended.
-                        ' Any other trigger replaces the first same-named entry whatever its
-                        ' trigger.
+                    If Imp.FieldName = FieldName And Imp.Trigger = whichTrigger Then
+                        ' Only the first entry with the same FieldName and trigger is replaced,
+                        ' and the name comparison is case-sensitive; otherwise a new entry is
+                        ' appended.
                         If (whichTrigger = FDFActionTrigger.FDFUp And Imp.Trigger = FDFActionTrigger.FDFUp) Or whichTrigger <> FDFActionTrigger.FDFUp Then
                             replaceExisting = True '' found item & replace
                         Else
@@ -66,7 +64,7 @@ Partial Public Class FDFDoc_Class
             Dim cnt As Integer
             If Not _FDF(_CurFDFDoc).struc_NamedActions Is Nothing Then
                 For Each act As FDFNamedAction In _FDF(_CurFDFDoc).struc_NamedActions
-                    If act.FieldName = FieldName Then
+                    If act.FieldName = FieldName And act.Trigger = whichTrigger Then
                         If (whichTrigger = FDFActionTrigger.FDFUp And act.Trigger = FDFActionTrigger.FDFUp) Or whichTrigger <> FDFActionTrigger.FDFUp Then
                             replaceExisting = True '' found item & replace
                         Else
@@ -107,7 +105,7 @@ Partial Public Class FDFDoc_Class
             ' and the new ActionType is written over it.
             If Not _FDF(_CurFDFDoc).struc_FDFActions Is Nothing Then
                 For Each act As FDFActions In _FDF(_CurFDFDoc).struc_FDFActions
-                    If act.FieldName = FieldName Then
+                    If act.FieldName = FieldName And act.Trigger = whichTrigger Then
                         If (whichTrigger = FDFActionTrigger.FDFUp And act.Trigger = FDFActionTrigger.FDFUp) Or whichTrigger <> FDFActionTrigger.FDFUp Then
                             replaceExisting = True '' found item & replace
                         Else
@@ -150,7 +148,7 @@ Partial Public Class FDFDoc_Class
             Dim cnt As Integer
             If Not _FDF(_CurFDFDoc).struc_FDFActions Is Nothing Then
                 For Each act As FDFActions In _FDF(_CurFDFDoc).struc_FDFActions
-                    If act.FieldName = FieldName Then
+                    If act.FieldName = FieldName And act.Trigger = whichTrigger Then
                         If (whichTrigger = FDFActionTrigger.FDFUp And act.Trigger = FDFActionTrigger.FDFUp) Or whichTrigger <> FDFActionTrigger.FDFUp Then
                             replaceExisting = True '' found item & replace
                         Else
@@ -190,7 +188,7 @@ Partial Public Class FDFDoc_Class
             Dim cnt As Integer
             If Not _FDF(_CurFDFDoc).struc_FDFActions Is Nothing Then
                 For Each act As FDFActions In _FDF(_CurFDFDoc).struc_FDFActions
-                    If act.FieldName = FieldName Then
+                    If act.FieldName = FieldName And act.Trigger = whichTrigger Then
                         If (whichTrigger = FDFActionTrigger.FDFUp And act.Trigger = FDFActionTrigger.FDFUp) Or whichTrigger <> FDFActionTrigger.FDFUp Then
                             replaceExisting = True '' found item & replace
                         Else

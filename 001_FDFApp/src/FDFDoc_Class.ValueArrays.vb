@@ -506,12 +506,12 @@ Partial Public Class FDFDoc_Class
 
         Dim aFDFHideAction As FDFHideAction
         Try
-            ' Looks for the first action on the same field name; with no actions stored yet, replaceExisting
+            ' Looks for the first action on the same field name and trigger; with no actions stored yet, replaceExisting
             ' stays False and the first action is created below.
             If Not (_FDF(_CurFDFDoc).struc_HideActions Is Nothing) Then
                 For Each aFDFHideAction In _FDF(_CurFDFDoc).struc_HideActions
 
-                    If aFDFHideAction.FieldName = FieldName Then
+                    If aFDFHideAction.FieldName = FieldName And aFDFHideAction.Trigger = whichTrigger Then
                         If whichTrigger = FDFActionTrigger.FDFUp And aFDFHideAction.Trigger = FDFActionTrigger.FDFUp _
                         Or whichTrigger <> FDFActionTrigger.FDFUp Then
                             replaceExisting = True
@@ -521,7 +521,7 @@ Partial Public Class FDFDoc_Class
                             Exit For
                         End If
                     End If
-                    ' lPos counts the entries passed before the first name match, so after Exit
+                    ' lPos counts the entries passed before the first match, so after Exit
                     ' For it indexes the matched action. The name comparison here is
                     ' case-sensitive, unlike the field lookups.
                     lPos = lPos + 1

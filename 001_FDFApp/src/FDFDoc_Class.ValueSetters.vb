@@ -31,17 +31,15 @@ Partial Public Class FDFDoc_Class
             Dim i As Integer
             If Not Me._FDF(_CurFDFDoc).struc_FDFActions Is Nothing Then
                 For i = 0 To Me._FDF(_CurFDFDoc).struc_FDFActions.Length - 1
-                    ' A stored action is replaced only when its field name matches and either
-                    ' both the new and the stored trigger are FDFUp, or neither is. So a
-                    ' non-FDFUp trigger overwrites the first non-FDFUp action of the field
-                    ' even when the two triggers differ.
+                    ' A stored action is replaced only when its field name and its trigger
+                    ' match, so one field holds one action per trigger.
                     If Me._FDF(_CurFDFDoc).struc_FDFActions(i).FieldName = FieldName And whichTrigger = FDFActionTrigger.FDFUp And Me._FDF(_CurFDFDoc).struc_FDFActions(i).Trigger = FDFActionTrigger.FDFUp Then
                         Me._FDF(_CurFDFDoc).struc_FDFActions(i).Trigger = whichTrigger
                         Me._FDF(_CurFDFDoc).struc_FDFActions(i).JavaScript_URL = theScript
                         Me._FDF(_CurFDFDoc).struc_FDFActions(i).ActionType = ActionTypes.JavaScript
                         actionExists = True
                         Exit Sub
-                    ElseIf Me._FDF(_CurFDFDoc).struc_FDFActions(i).FieldName = FieldName And Not whichTrigger = FDFActionTrigger.FDFUp And Not Me._FDF(_CurFDFDoc).struc_FDFActions(i).Trigger = FDFActionTrigger.FDFUp Then
+                    ElseIf Me._FDF(_CurFDFDoc).struc_FDFActions(i).FieldName = FieldName And Not whichTrigger = FDFActionTrigger.FDFUp And Me._FDF(_CurFDFDoc).struc_FDFActions(i).Trigger = whichTrigger Then
                         Me._FDF(_CurFDFDoc).struc_FDFActions(i).Trigger = whichTrigger
                         Me._FDF(_CurFDFDoc).struc_FDFActions(i).JavaScript_URL = theScript
                         Me._FDF(_CurFDFDoc).struc_FDFActions(i).ActionType = ActionTypes.JavaScript
