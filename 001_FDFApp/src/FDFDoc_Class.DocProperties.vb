@@ -212,6 +212,7 @@ Partial Public Class FDFDoc_Class
                 ' PDFData writes to the current document slot, while the form path came from
                 ' _FDF(0). The two differ once templates have been added.
                 PDFData = Me.GetUsedBytesOnly(ms)
+                ms.Position = 0
 
                 ' The stream is left open, and the caller owns it and must dispose it.
                 Return ms

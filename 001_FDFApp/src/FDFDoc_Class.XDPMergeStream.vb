@@ -593,6 +593,7 @@ Partial Public Class FDFDoc_Class
 
             If (Not outputStream Is Nothing) Then
                 Me.PDFData = GetUsedBytesOnly(outputStream)
+                outputStream.Position = 0
                 ' The stream is left open, and the caller owns it from here.
                 Return outputStream
             Else
@@ -664,6 +665,7 @@ Partial Public Class FDFDoc_Class
 
             If (Not outputStream Is Nothing) Then
                 Me.PDFData = GetUsedBytesOnly(outputStream)
+                outputStream.Position = 0
                 Return outputStream
             Else
                 Return Nothing
@@ -733,6 +735,7 @@ Partial Public Class FDFDoc_Class
 
             If (Not outputStream Is Nothing) Then
                 Me.PDFData = GetUsedBytesOnly(outputStream)
+                outputStream.Position = 0
                 Return outputStream
             Else
                 Return Nothing

@@ -510,6 +510,7 @@ Partial Public Class FDFDoc_Class
                 If Not tmpStreamPDF Is Nothing Then
 
                     PDFData = GetUsedBytesOnly(tmpStreamPDF)
+                    tmpStreamPDF.Position = 0
                     ' The returned MemoryStream is still open because CloseStream was off; the
                     ' caller owns it and must dispose it. The same bytes are also kept in PDFData.
                     Return tmpStreamPDF
@@ -570,6 +571,7 @@ Partial Public Class FDFDoc_Class
                 ' The returned MemoryStream is left open and belongs to the caller. PDFData keeps
                 ' a copy of the filled bytes as well.
                 PDFData = GetUsedBytesOnly(tmpStreamPDF)
+                tmpStreamPDF.Position = 0
                 Return tmpStreamPDF
             End If
             Return Nothing

@@ -16,7 +16,6 @@ Public Class Job05_MergeFDFTests
 
         Dim stream = doc.PDFMergeFDF2Stream(template, True)
         Dim flat = New MemoryStream()
-        stream.Position = 0
         stream.CopyTo(flat)
         Assert.Equal(0, TestForms.FieldCount(flat.ToArray()))
 

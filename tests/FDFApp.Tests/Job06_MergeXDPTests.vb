@@ -14,7 +14,6 @@ Public Class Job06_MergeXDPTests
         doc.XDPSetValue("Name", "Bob", "form1")
         Dim stream = doc.PDFMergeXDP2Stream(doc, template)
         Dim ms As New MemoryStream()
-        stream.Position = 0
         stream.CopyTo(ms)
         Assert.Equal("Bob", TestForms.XfaValue(ms.ToArray(), "form1/Name"))
 
