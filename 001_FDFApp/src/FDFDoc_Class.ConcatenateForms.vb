@@ -186,6 +186,7 @@ Partial Public Class FDFDoc_Class
                     End With
                 Catch ex As Exception
                     _FDFErrors.FDFAddError(FDFErc.FDFErcFileSysErr, "Error: " & ex.Message, "FileWrite", 1)
+                    Return False
                 Finally
                     ' The file stream is closed in Finally so that a failed write does not
                     ' leave newPDFFile locked.
@@ -196,8 +197,6 @@ Partial Public Class FDFDoc_Class
                         End With
                     End If
                 End Try
-                ' True here does not depend on the file write in the inner Try. A failed write
-                ' shows up only in _FDFErrors.
                 Return True
             Else
                 Return False
@@ -288,6 +287,7 @@ Partial Public Class FDFDoc_Class
                     End With
                 Catch ex As Exception
                     _FDFErrors.FDFAddError(FDFErc.FDFErcFileSysErr, "Error: " & ex.Message, "FileWrite", 1)
+                    Return False
                 Finally
                     If Not fs Is Nothing Then
                         With fs

@@ -133,9 +133,9 @@ Partial Public Class FDFDoc_Class
                         .Write(PDFData, 0, PDFData.Length)
                     End With
                 Catch ex As Exception
-                    ' A write failure is only logged here under "FileWrite"; the method's
-                    ' result is still set from the stamping step below.
+                    ' A write failure is logged here under "FileWrite" and returns False.
                     _FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcFileSysErr, "Error: " & ex.Message, "FileWrite", 1)
+                    Return False
                 Finally
                     If Not fls1 Is Nothing Then
                         With fls1
@@ -145,8 +145,7 @@ Partial Public Class FDFDoc_Class
                     End If
                 End Try
 
-                ' True means the PDF was stamped; a failed write shows up only in the error
-                ' list.
+                ' True means the PDF was stamped and written.
                 PDFFlatten = True 'Flatten suceeded
             Else
                 PDFFlatten = False 'Flatten failed
@@ -215,6 +214,7 @@ Partial Public Class FDFDoc_Class
                     End With
                 Catch ex As Exception
                     _FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcFileSysErr, "Error: " & ex.Message, "FileWrite", 1)
+                    Return False
                 Finally
                     If Not fls1 Is Nothing Then
                         With fls1

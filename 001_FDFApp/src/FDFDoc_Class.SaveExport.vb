@@ -766,6 +766,7 @@ Partial Public Class FDFDoc_Class
                         End With
                     Catch ex As Exception
                         _FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcFileSysErr, "Error: " & ex.Message, "FileWrite", 1)
+                        Return False
                     Finally
                         If (Not fs Is Nothing) Then
                             With fs

@@ -276,6 +276,7 @@ Partial Public Class FDFDoc_Class : Implements IDisposable
 
                 Catch ex As Exception
                     Me._FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcFileSysErr, "Error: " & ex.Message, "FileWrite", 1)
+                    Return False
                 Finally
                     If fileStream IsNot Nothing Then
                         fileStream.Close()
@@ -366,6 +367,7 @@ Partial Public Class FDFDoc_Class : Implements IDisposable
 
                 Catch ex As Exception
                     Me._FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcFileSysErr, "Error: " & ex.Message, "FileWrite", 1)
+                    Return False
                 Finally
                     If fileStream IsNot Nothing Then
                         fileStream.Close()
@@ -518,6 +520,7 @@ Partial Public Class FDFDoc_Class : Implements IDisposable
 
                 Catch ex As Exception
                     Me._FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcFileSysErr, "Error: " & ex.Message, "FileWrite", 1)
+                    Return False
                 Finally
                     If fileStream IsNot Nothing Then
                         fileStream.Close()
@@ -581,6 +584,7 @@ Partial Public Class FDFDoc_Class : Implements IDisposable
 
                 Catch ex As Exception
                     Me._FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcFileSysErr, "Error: " & ex.Message, "FileWrite", 1)
+                    Return False
                 Finally
                     If fileStream IsNot Nothing Then
                         fileStream.Close()

@@ -432,6 +432,7 @@ Partial Public Class FDFDoc_Class
                     End With
                 Catch ex As Exception
                     _FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcFileSysErr, "Error: " & ex.Message, "FileWrite", FDFErrorSeverity.Alert)
+                    Return False
                 Finally
                     ' The file stream is closed in Finally, so the output file is released even
                     ' when the write fails.
