@@ -472,7 +472,7 @@ Partial Public Class FDFDoc_Class
         objPointer = Me.XDPForm(xdpFormName)
         Try
             If objPointer.struc_FDFFields Is Nothing = False Then
-                If objPointer.struc_FDFFields.Length > 1 Then
+                If objPointer.struc_FDFFields.Length > 0 Then
                     For Each xField In objPointer.struc_FDFFields
                         If (String_IsNullOrEmpty(xField.FieldName) = False) And (xField.FieldType = FieldType.FldLiveCycleImage) Then
                             If CaseSensitive = True Then
@@ -522,7 +522,7 @@ Partial Public Class FDFDoc_Class
         objPointer = Me.XDPForm(xdpFormName)
         Try
             If objPointer.struc_FDFFields Is Nothing = False Then
-                If objPointer.struc_FDFFields.Length > 1 Then
+                If objPointer.struc_FDFFields.Length > 0 Then
                     For Each xField In objPointer.struc_FDFFields
                         If (String_IsNullOrEmpty(xField.FieldName) = False) And (xField.FieldType = FieldType.FldLiveCycleImage) Then
                             If CaseSensitive = True Then
@@ -572,7 +572,7 @@ Partial Public Class FDFDoc_Class
         objPointer = Me.XDPForm(xdpFormNumber)
         Try
             If objPointer.struc_FDFFields Is Nothing = False Then
-                If objPointer.struc_FDFFields.Length > 1 Then
+                If objPointer.struc_FDFFields.Length > 0 Then
                     For Each xField In objPointer.struc_FDFFields
                         If (String_IsNullOrEmpty(xField.FieldName) = False) And (xField.FieldType = FieldType.FldLiveCycleImage) Then
                             If CaseSensitive = True Then
@@ -616,7 +616,7 @@ Partial Public Class FDFDoc_Class
             ' Forms are searched in array order, and the first matching field in any form wins.
             For Each objPointer In _FDF
                 If objPointer.struc_FDFFields Is Nothing = False Then
-                    If objPointer.struc_FDFFields.Length > 1 Then
+                    If objPointer.struc_FDFFields.Length > 0 Then
                         For Each xField In objPointer.struc_FDFFields
                             If (String_IsNullOrEmpty(xField.FieldName) = False) And (xField.FieldType = FieldType.FldLiveCycleImage) Then
                                 If CaseSensitive = True Then

@@ -755,7 +755,7 @@ End Function
             For Each curForm In _FDF
                 'first find field in FDFDoc file and return value
                 If curForm.struc_FDFFields IsNot Nothing Then
-                    If curForm.struc_FDFFields.Length > 1 Then
+                    If curForm.struc_FDFFields.Length > 0 Then
                         For Each iCurField In curForm.struc_FDFFields
                             If CaseSensitive Then
                                 If Not String_IsNullOrEmpty(iCurField.FieldName) Then

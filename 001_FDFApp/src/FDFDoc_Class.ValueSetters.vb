@@ -201,11 +201,11 @@ Partial Public Class FDFDoc_Class
             Dim XDPForm As FDFDocument = New FDFDocument
             XDPForm = Me.XDPForm(FormName)
             ' When the form has no FormName or no fields, nothing is changed and no error is
-            ' recorded. A missing field, or a form with only one field, goes to XDPAddField
-            ' under the FormName of _FDF(_CurFDFDoc), which may differ from FormName.
+            ' recorded. A missing field goes to XDPAddField under the FormName of
+            ' _FDF(_CurFDFDoc), which may differ from FormName.
             If Not XDPForm.FormName Is Nothing And Not XDPForm.struc_FDFFields Is Nothing Then
                 'Set Xml XDP Field Value by XDP Form Name
-                If XDPForm.struc_FDFFields.Length > 1 Then
+                If XDPForm.struc_FDFFields.Length > 0 Then
                     For i = 0 To XDPForm.struc_FDFFields.Length - 1
                         If XDPForm.struc_FDFFields(i).FieldName = FieldName Then
                             XDPForm.struc_FDFFields(i).FieldValue = New String(0) {}
@@ -255,9 +255,7 @@ Partial Public Class FDFDoc_Class
                 Else
                     For i = 0 To Me._FDF.Length - 1
                         If Not Me._FDF(i).struc_FDFFields Is Nothing Then
-                            ' Documents holding a single field are never searched, so on this
-                            ' path a field that is alone in its form is reported as not found.
-                            If Me._FDF(i).struc_FDFFields.Length > 1 Then
+                            If Me._FDF(i).struc_FDFFields.Length > 0 Then
                                 For Each ffield As FDFDoc_Class.FDFField In Me._FDF(i).struc_FDFFields
                                     If Not ffield.FieldName Is Nothing Then
                                         ' Lowercasing both sides makes form selection ignore
@@ -335,7 +333,7 @@ setValue:
                 Else
                     For i = 0 To Me._FDF.Length - 1
                         If Not Me._FDF(i).struc_FDFFields Is Nothing Then
-                            If Me._FDF(i).struc_FDFFields.Length > 1 Then
+                            If Me._FDF(i).struc_FDFFields.Length > 0 Then
                                 For Each ffield As FDFDoc_Class.FDFField In Me._FDF(i).struc_FDFFields
                                     If Not ffield.FieldName Is Nothing Then
                                         If ffield.FieldName.ToLower() = FieldName.ToLower() Then
@@ -407,13 +405,13 @@ setValue:
             Dim i As Integer
             Dim XDPForm As FDFDocument = New FDFDocument
             XDPForm = Me.XDPForm(FormNumber)
-            ' A form without a FormName ends the call with no error recorded. The single-field
-            ' and not-found cases go to XDPAddField under the current document's FormName,
-            ' whatever FormNumber was.
+            ' A form without a FormName ends the call with no error recorded. The not-found
+            ' case goes to XDPAddField under the current document's FormName, whatever
+            ' FormNumber was.
             If Not XDPForm.FormName Is Nothing Then
                 'Set Xml XDP Field Value by XDP Form Name
                 If Not XDPForm.struc_FDFFields Is Nothing Then
-                    If XDPForm.struc_FDFFields.Length > 1 Then
+                    If XDPForm.struc_FDFFields.Length > 0 Then
                         For i = 0 To XDPForm.struc_FDFFields.Length - 1
                             ' The index i comes from XDPForm but is written into
                             ' _FDF(FormNumber), so both must list the same fields in the same
