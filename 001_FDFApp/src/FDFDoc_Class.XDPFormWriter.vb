@@ -87,7 +87,7 @@ Partial Public Class FDFDoc_Class
                                             End If
                                         Else
                                             If fdffld.FieldType = FieldType.FldLiveCycleImage Then
-                                                If fdffld.ImageBase64 IsNot Nothing Then
+                                                If fdffld.ImageBase64 IsNot Nothing AndAlso fdffld.FieldName IsNot Nothing Then
                                                     outStr1 &= "<" & fdffld.FieldName + " xfa:contentType=""" & System.Security.SecurityElement.Escape(CStr(IIf(String_IsNullOrEmpty(fdffld.FieldValue(0)), "image/jpg", fdffld.FieldValue(0)))) & """ href="""">"
                                                     outStr1 &= fdffld.ImageBase64
                                                     outStr1 &= "</" & fdffld.FieldName & ">"
@@ -192,7 +192,7 @@ Partial Public Class FDFDoc_Class
                                             End If
                                         Else
                                             If fdffld.FieldType = FieldType.FldLiveCycleImage Then
-                                                If fdffld.ImageBase64 IsNot Nothing Then
+                                                If fdffld.ImageBase64 IsNot Nothing AndAlso fdffld.FieldName IsNot Nothing Then
                                                     outStr1 &= "<" & fdffld.FieldName + " xfa:contentType=""" & System.Security.SecurityElement.Escape(CStr(IIf(String_IsNullOrEmpty(fdffld.FieldValue(0)), "image/jpg", fdffld.FieldValue(0)))) & """ href="""">"
                                                     outStr1 &= fdffld.ImageBase64
                                                     outStr1 &= "</" & fdffld.FieldName & ">"
@@ -287,7 +287,7 @@ Partial Public Class FDFDoc_Class
                                             End If
                                         Else
                                             If fdffld.FieldType = FieldType.FldLiveCycleImage Then
-                                                If fdffld.ImageBase64 IsNot Nothing Then
+                                                If fdffld.ImageBase64 IsNot Nothing AndAlso fdffld.FieldName IsNot Nothing Then
                                                     outstr &= "<" & fdffld.FieldName + " xfa:contentType=""" & System.Security.SecurityElement.Escape(CStr(IIf(String_IsNullOrEmpty(fdffld.FieldValue(0)), "image/jpg", fdffld.FieldValue(0)))) & """ href="""">"
                                                     outstr &= fdffld.ImageBase64
                                                     outstr &= "</" & fdffld.FieldName & ">"
@@ -382,7 +382,7 @@ Partial Public Class FDFDoc_Class
                                                 End If
                                             Else
                                                 If fdffld.FieldType = FieldType.FldLiveCycleImage Then
-                                                    If fdffld.ImageBase64 IsNot Nothing Then
+                                                    If fdffld.ImageBase64 IsNot Nothing AndAlso fdffld.FieldName IsNot Nothing Then
                                                         outstr &= "<" & fdffld.FieldName + " xfa:contentType=""" & System.Security.SecurityElement.Escape(CStr(IIf(String_IsNullOrEmpty(fdffld.FieldValue(0)), "image/jpg", fdffld.FieldValue(0)))) & """ href="""">"
                                                         outstr &= fdffld.ImageBase64
                                                         outstr &= "</" & fdffld.FieldName & ">"

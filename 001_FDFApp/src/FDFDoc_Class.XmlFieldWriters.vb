@@ -198,10 +198,9 @@ Partial Public Class FDFDoc_Class
                                         End If
                                     End If
                                 Else
-                                    ' Fields without a name only produce output when they are
-                                    ' images.
+                                    ' Fields without a name produce no element.
                                     If fdfField.FieldType = FieldType.FldLiveCycleImage = True Then
-                                        If Not fdfField.ImageBase64 Is Nothing Then
+                                        If Not fdfField.ImageBase64 Is Nothing AndAlso Not fdfField.FieldName Is Nothing Then
                                             strXML &= "<" & fdfField.FieldName & " xfa:contentType=""" & IIf(String_IsNullOrEmpty(fdfField.FieldValue(0)), "image/jpg", fdfField.FieldValue(0)) & """ href="""">"
 
                                             strXML &= fdfField.ImageBase64
@@ -274,7 +273,7 @@ Partial Public Class FDFDoc_Class
                                     End If
                                 Else
                                     If fdfField.FieldType = FieldType.FldLiveCycleImage = True Then
-                                        If Not fdfField.ImageBase64 Is Nothing Then
+                                        If Not fdfField.ImageBase64 Is Nothing AndAlso Not fdfField.FieldName Is Nothing Then
                                             strXML &= "<" & fdfField.FieldName & " xfa:contentType=""" & IIf(String_IsNullOrEmpty(fdfField.FieldValue(0)), "image/jpg", fdfField.FieldValue(0)) & """ href="""">"
 
                                             strXML &= fdfField.ImageBase64
@@ -347,7 +346,7 @@ Partial Public Class FDFDoc_Class
                                     End If
                                 Else
                                     If fdfField.FieldType = FieldType.FldLiveCycleImage = True Then
-                                        If Not fdfField.ImageBase64 Is Nothing Then
+                                        If Not fdfField.ImageBase64 Is Nothing AndAlso Not fdfField.FieldName Is Nothing Then
                                             strXML &= "<" & fdfField.FieldName & " xfa:contentType=""" & IIf(String_IsNullOrEmpty(fdfField.FieldValue(0)), "image/jpg", fdfField.FieldValue(0)) & """ href="""">"
 
                                             strXML &= fdfField.ImageBase64
@@ -465,7 +464,7 @@ Partial Public Class FDFDoc_Class
                                             End If
                                         Else
                                             If fdfField.FieldType = FieldType.FldLiveCycleImage = True Then
-                                                If Not fdfField.ImageBase64 Is Nothing Then
+                                                If Not fdfField.ImageBase64 Is Nothing AndAlso Not fdfField.FieldName Is Nothing Then
                                                     strXML &= "<" & fdfField.FieldName & " xfa:contentType=""" & IIf(String_IsNullOrEmpty(fdfField.FieldValue(0)), "image/jpg", fdfField.FieldValue(0)) & """ href="""">"
 
                                                     strXML &= fdfField.ImageBase64
@@ -601,7 +600,7 @@ Partial Public Class FDFDoc_Class
                                             End If
                                         Else
                                             If fdfField.FieldType = FieldType.FldLiveCycleImage = True Then
-                                                If Not fdfField.ImageBase64 Is Nothing Then
+                                                If Not fdfField.ImageBase64 Is Nothing AndAlso Not fdfField.FieldName Is Nothing Then
                                                     strXML &= "<" & fdfField.FieldName & " xfa:contentType=""" & IIf(String_IsNullOrEmpty(fdfField.FieldValue(0)), "image/jpg", fdfField.FieldValue(0)) & """ href="""">"
 
                                                     strXML &= fdfField.ImageBase64
