@@ -432,6 +432,7 @@ Partial Public Class FDFDoc_Class
                     End With
                 Catch ex As Exception
                     _FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcFileSysErr, "Error: " & ex.Message, "FileWrite", FDFErrorSeverity.Alert)
+                    Return False
                 Finally
                     ' The file stream is closed in Finally, so the output file is released even
                     ' when the write fails.
@@ -510,6 +511,7 @@ Partial Public Class FDFDoc_Class
                 If Not tmpStreamPDF Is Nothing Then
 
                     PDFData = GetUsedBytesOnly(tmpStreamPDF)
+                    tmpStreamPDF.Position = 0
                     ' The returned MemoryStream is still open because CloseStream was off; the
                     ' caller owns it and must dispose it. The same bytes are also kept in PDFData.
                     Return tmpStreamPDF
@@ -570,6 +572,7 @@ Partial Public Class FDFDoc_Class
                 ' The returned MemoryStream is left open and belongs to the caller. PDFData keeps
                 ' a copy of the filled bytes as well.
                 PDFData = GetUsedBytesOnly(tmpStreamPDF)
+                tmpStreamPDF.Position = 0
                 Return tmpStreamPDF
             End If
             Return Nothing
