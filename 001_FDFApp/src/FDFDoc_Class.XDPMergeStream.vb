@@ -34,7 +34,7 @@ Partial Public Class FDFDoc_Class
                                     ByVal ModificationPassword As String, _
                            Optional ByVal Permissions As Integer = 0, _
                            Optional ByVal Flatten As Boolean = False, _
-                           Optional ByVal EncryptionStrength As EncryptionStrength = EncryptionStrength.STRENGTH40BITS, _
+                           Optional ByVal EncryptionStrength As EncryptionStrength = EncryptionStrength.STRENGTH128BITS, _
                            Optional ByVal ownerPassword As String = "") As Byte()
 
         Dim Reader As PdfReader

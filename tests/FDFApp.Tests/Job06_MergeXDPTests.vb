@@ -1,3 +1,5 @@
+Imports iTextSharp.text.pdf
+
 Public Class Job06_MergeXDPTests
 
     <Fact>
@@ -10,6 +12,9 @@ Public Class Job06_MergeXDPTests
         Dim buf = doc.PDFMergeXDP2Buf(template)
         Assert.True(buf IsNot Nothing, doc.FDFDocErrorsStr())
         Assert.Equal("Ann", TestForms.XfaValue(buf, "form1/Name"))
+        ' With passwords and no strength, the form is sealed with 128-bit keys.
+        Dim sealedPdf = doc.PDFMergeXDP2Buf(template, "open", "owner")
+        Assert.True(New PdfReader(sealedPdf, System.Text.Encoding.ASCII.GetBytes("owner")).Is128Key())
 
         doc.XDPSetValue("Name", "Bob", "form1")
         Dim stream = doc.PDFMergeXDP2Stream(doc, template)
