@@ -755,14 +755,13 @@ Partial Public Class FDFDoc_Class
                     ' readers until the stream is closed.
                     fs = New FileStream(FileName, FileMode.Create, FileAccess.ReadWrite, FileShare.None)
                     Try
-                        ' The encoded export also replaces PDFData, so after this call PDFData
-                        ' holds the bytes just written, not what was loaded.
-                        PDFData = _defaultEncoding.GetBytes(sFDF)
+                        ' The encoded export is written as it is; PDFData keeps what was loaded.
+                        Dim fileBytes As Byte() = _defaultEncoding.GetBytes(sFDF)
                         With fs
                             ' For PDF and XPDF the bytes come from PDFData through a string. The
                             ' file matches the original byte for byte only if _defaultEncoding
                             ' maps each of the 256 byte values to one char and back.
-                            .Write(PDFData, 0, PDFData.Length)
+                            .Write(fileBytes, 0, fileBytes.Length)
                         End With
                     Catch ex As Exception
                         _FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcFileSysErr, "Error: " & ex.Message, "FileWrite", 1)

@@ -13,6 +13,9 @@ Public Class Job05_MergeFDFTests
         Dim buf = doc.PDFMergeFDF2Buf(template)
         Assert.Equal("Ann (North)", TestForms.FieldValue(buf, "Name"))
         Assert.Equal(buf, doc.PDFData)
+        ' Saving the form data as FDF leaves the merged PDF in PDFData.
+        Assert.True(doc.FDFSavetoFile(TestForms.TempPath(".fdf")))
+        Assert.Equal(buf, doc.PDFData)
 
         Dim stream = doc.PDFMergeFDF2Stream(template, True)
         Dim flat = New MemoryStream()
