@@ -165,7 +165,7 @@ Partial Public Class FDFDoc_Class
                                             If thisField.FieldValue.Length = 1 Then
                                                 form.SetField(thisField.FieldName & "", FDFCheckCharReverse(thisField.FieldValue(0) & ""))
                                             ElseIf thisField.FieldValue.Length > 0 Then
-                                                If (form.GetFieldType(thisField.FieldName) = AcroFields.FIELD_TYPE_LIST Or form.GetFieldType(thisField.FieldName) = AcroFields.FIELD_TYPE_COMBO) And thisField.FieldValue.Length = thisField.DisplayName.Length And thisField.FieldValue.Length >= 1 Then
+                                                If (form.GetFieldType(thisField.FieldName) = AcroFields.FIELD_TYPE_LIST Or form.GetFieldType(thisField.FieldName) = AcroFields.FIELD_TYPE_COMBO) AndAlso Not thisField.DisplayName Is Nothing AndAlso thisField.FieldValue.Length = thisField.DisplayName.Length And thisField.FieldValue.Length >= 1 Then
                                                     form.SetListOption(thisField.FieldName & "", FDFCheckCharReverse2(thisField.FieldValue), FDFCheckCharReverse2(thisField.DisplayName))
                                                 End If
                                                 form.SetField(thisField.FieldName & "", FDFCheckCharReverse(thisField.FieldValue(0)))
@@ -175,7 +175,7 @@ Partial Public Class FDFDoc_Class
                                 End If
                             Else
                                 If Not thisField.DisplayValue Is Nothing And Not thisField.DisplayName Is Nothing Then
-                                    If thisField.DisplayName.Length = thisField.DisplayValue.Length Then
+                                    If Not thisField.FieldValue Is Nothing AndAlso thisField.DisplayName.Length = thisField.DisplayValue.Length Then
                                         If (form.GetFieldType(thisField.FieldName) = AcroFields.FIELD_TYPE_LIST Or form.GetFieldType(thisField.FieldName) = AcroFields.FIELD_TYPE_COMBO) And thisField.FieldValue.Length = thisField.DisplayName.Length And thisField.FieldValue.Length >= 1 Then
                                             form.SetListOption(thisField.FieldName & "", FDFCheckCharReverse2(thisField.DisplayValue), FDFCheckCharReverse2(thisField.DisplayName))
                                         End If

@@ -418,7 +418,7 @@ Partial Public Class FDFDoc_Class
                                             ElseIf thisField.FieldValue.Length > 0 Then
                                                 If ((fields.GetFieldType(thisField.FieldName) = AcroFields.FIELD_TYPE_COMBO _
                                   Or (fields.GetFieldType(thisField.FieldName) = AcroFields.FIELD_TYPE_LIST))) _
-                                    And (thisField.FieldValue.Length = thisField.DisplayName.Length) And (thisField.FieldValue.Length >= 1) Then
+                                    AndAlso Not thisField.DisplayName Is Nothing AndAlso (thisField.FieldValue.Length = thisField.DisplayName.Length) And (thisField.FieldValue.Length >= 1) Then
                                                     fields.SetListOption(thisField.FieldName & "", FDFCheckCharReverse2(thisField.FieldValue), FDFCheckCharReverse2(thisField.DisplayName))
                                                 End If
                                                 fields.SetField(thisField.FieldName & "", FDFCheckCharReverse(thisField.FieldValue(0)))
@@ -427,7 +427,7 @@ Partial Public Class FDFDoc_Class
                                     End If
                                 Else
                                     If Not thisField.DisplayValue Is Nothing And Not thisField.DisplayName Is Nothing Then
-                                        If (thisField.DisplayName.Length = thisField.DisplayValue.Length) Then
+                                        If Not thisField.FieldValue Is Nothing AndAlso (thisField.DisplayName.Length = thisField.DisplayValue.Length) Then
                                             If ((fields.GetFieldType(thisField.FieldName) = AcroFields.FIELD_TYPE_COMBO _
                                     Or (fields.GetFieldType(thisField.FieldName) = AcroFields.FIELD_TYPE_LIST))) _
                                 And (thisField.FieldValue.Length = thisField.DisplayName.Length) And (thisField.FieldValue.Length >= 1) Then

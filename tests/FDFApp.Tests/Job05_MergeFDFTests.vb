@@ -44,6 +44,23 @@ Public Class Job05_MergeFDFTests
     End Sub
 
     <Fact>
+    Public Sub FieldsWithSeveralValuesOrOnlyChoicesDoNotStopTheLaterFields()
+        Dim template = TestForms.FormFile("Name", "Grade", "City")
+        Dim doc As New FDFDoc_Class()
+        doc.FDFSetValues("Name", New String() {"Ann", "Bob"})
+        doc.FDFAddOptField("Grade", New String() {"1", "2"}, New String() {"One", "Two"})
+        doc.FDFSetValue("City", "Fargo", False, True)
+
+        Dim flat As New MemoryStream()
+        doc.PDFMergeFDF2Stream("", "", 0, template).CopyTo(flat)
+        For Each merged In {doc.PDFMergeFDF2Buf(template), flat.ToArray()}
+            Assert.Equal("Ann", TestForms.FieldValue(merged, "Name"))
+            Assert.Equal("Fargo", TestForms.FieldValue(merged, "City"))
+        Next
+        Assert.False(doc.FDFHasErrors(), doc.FDFDocErrorsStr())
+    End Sub
+
+    <Fact>
     Public Sub EncryptsWithOpenAndOwnerPasswords()
         Dim template = TestForms.FormFile("Name")
         Dim doc As New FDFDoc_Class()
