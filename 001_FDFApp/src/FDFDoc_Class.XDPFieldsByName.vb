@@ -111,11 +111,10 @@ Partial Public Class FDFDoc_Class
             End Try
 
 
-            ' Any exception in this block lands in the Catch below, for example a Nothing
-            ' FieldValue reaching Split, or a Nothing field array on an unnamed form. That Catch
-            ' uses ReDim without Preserve, so the field array of _CurFDFDoc is replaced by one
-            ' entry that holds only this field. _CurFDFDoc is the last form matched by name, and
-            ' it need not be FDFDoc after the fallback to the last document.
+            ' The Catch below takes only a form with no field array yet, such as an unnamed
+            ' form, and creates that array with this field. Any other exception, for example a
+            ' Nothing FieldValue reaching Split, is logged by the outer Catch and the form keeps
+            ' its fields.
             Try
                 If Not _FDF(FDFDoc).FormName Is Nothing Then
                     If Not _FDF(FDFDoc).struc_FDFFields Is Nothing Then
@@ -234,15 +233,15 @@ Partial Public Class FDFDoc_Class
                 End If
 
 
-            Catch ex As Exception
+            Catch ex As Exception When _FDF(FDFDoc).struc_FDFFields Is Nothing
                 'No forms
-                ReDim _FDF(_CurFDFDoc).struc_FDFFields(0)
-                ReDim _FDF(_CurFDFDoc).struc_FDFFields(0).FieldValue(0)
-                _FDF(_CurFDFDoc).struc_FDFFields(0).FieldName = FieldName
-                _FDF(_CurFDFDoc).struc_FDFFields(0).FieldNum = FieldNum
-                _FDF(_CurFDFDoc).struc_FDFFields(0).FieldValue(0) = XDPCheckChar(FieldValue)
-                _FDF(_CurFDFDoc).struc_FDFFields(0).FieldType = FieldType
-                _FDF(_CurFDFDoc).struc_FDFFields(0).FieldEnabled = FieldEnabled
+                ReDim _FDF(FDFDoc).struc_FDFFields(0)
+                ReDim _FDF(FDFDoc).struc_FDFFields(0).FieldValue(0)
+                _FDF(FDFDoc).struc_FDFFields(0).FieldName = FieldName
+                _FDF(FDFDoc).struc_FDFFields(0).FieldNum = FieldNum
+                _FDF(FDFDoc).struc_FDFFields(0).FieldValue(0) = XDPCheckChar(FieldValue)
+                _FDF(FDFDoc).struc_FDFFields(0).FieldType = FieldType
+                _FDF(FDFDoc).struc_FDFFields(0).FieldEnabled = FieldEnabled
                 Exit Try
 
             End Try
@@ -482,15 +481,15 @@ Partial Public Class FDFDoc_Class
                 End If
 
 
-            Catch ex As Exception
+            Catch ex As Exception When _FDF(FDFDoc).struc_FDFFields Is Nothing
                 'No forms
-                ReDim _FDF(_CurFDFDoc).struc_FDFFields(0)
-                ReDim _FDF(_CurFDFDoc).struc_FDFFields(0).FieldValue(0)
-                _FDF(_CurFDFDoc).struc_FDFFields(0).FieldName = FieldName
-                _FDF(_CurFDFDoc).struc_FDFFields(0).FieldNum = FieldNum
-                _FDF(_CurFDFDoc).struc_FDFFields(0).FieldValue(0) = XDPCheckChar(FieldValue)
-                _FDF(_CurFDFDoc).struc_FDFFields(0).FieldType = FieldType
-                _FDF(_CurFDFDoc).struc_FDFFields(0).FieldEnabled = FieldEnabled
+                ReDim _FDF(FDFDoc).struc_FDFFields(0)
+                ReDim _FDF(FDFDoc).struc_FDFFields(0).FieldValue(0)
+                _FDF(FDFDoc).struc_FDFFields(0).FieldName = FieldName
+                _FDF(FDFDoc).struc_FDFFields(0).FieldNum = FieldNum
+                _FDF(FDFDoc).struc_FDFFields(0).FieldValue(0) = XDPCheckChar(FieldValue)
+                _FDF(FDFDoc).struc_FDFFields(0).FieldType = FieldType
+                _FDF(FDFDoc).struc_FDFFields(0).FieldEnabled = FieldEnabled
                 Exit Try
 
             End Try

@@ -45,4 +45,20 @@ Public Class Job03_XDPTests
         Assert.Equal(1, doc.XDPFormNumber("LOT"))
     End Sub
 
+    <Fact>
+    Public Sub AFieldThatCannotBeAddedLeavesTheFormsOtherFields()
+        Dim doc As New FDFDoc_Class()
+        doc.XDPAddForm("form1", "form.pdf")
+        doc.XDPAddField("Name", "Ann", "form1")
+        Dim missing As String = Nothing
+        doc.XDPAddField("Grades", missing, "form1", FDFDoc_Class.FieldType.FldMultiSelect)
+        doc.XDPAddSubForm(New String() {"form1"}, "lot", "form.pdf")
+        doc.XDPAddField("Weight", "60", "lot")
+        doc.XDPAddField("Grades", missing, "lot", New String() {"form1"}, FDFDoc_Class.FieldType.FldMultiSelect)
+
+        Assert.Equal("Ann", doc.XDPGetValue("Name", "form1"))
+        Assert.Equal("60", doc.XDPGetValue("Weight", "lot"))
+        Assert.True(doc.FDFHasErrors())
+    End Sub
+
 End Class
