@@ -472,6 +472,9 @@ Partial Public Class FDFDoc_Class
                 AspxPage.Response.AppendHeader("Content-Disposition", "attachment; filename=""" & FileName & """")
                 AspxPage.Response.BinaryWrite(FileBytes)
                 AspxPage.Response.Flush()
+                ' Whatever the page writes after this is not sent, so the download holds only the
+                ' file.
+                AspxPage.Response.SuppressContent = True
                 Return (True)
             End If
         Catch ex_f_v4 As Exception
@@ -517,6 +520,9 @@ Partial Public Class FDFDoc_Class
                 AspxPage.Response.AppendHeader("Content-Disposition", "attachment; filename=""" & FileName & """")
                 AspxPage.Response.BinaryWrite(FileBytes)
                 AspxPage.Response.Flush()
+                ' Whatever the page writes after this is not sent, so the download holds only the
+                ' file.
+                AspxPage.Response.SuppressContent = True
                 Return (True)
             End If
         Catch ex_f_v5 As Exception

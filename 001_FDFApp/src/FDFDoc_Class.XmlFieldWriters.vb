@@ -63,9 +63,10 @@ Partial Public Class FDFDoc_Class
                 AspxPage.Response.AppendHeader("Content-Disposition", "attachment; filename=""" & FileName & """")
 
                 AspxPage.Response.BinaryWrite(FileBytes)
-                ' Flush sends the bytes but does not end the response, so anything the page
-                ' renders afterwards is sent after the file.
+                ' Flush sends the bytes. Whatever the page writes after this is not sent, so the
+                ' download holds only the file.
                 AspxPage.Response.Flush()
+                AspxPage.Response.SuppressContent = True
 
                 Return True
             End If
