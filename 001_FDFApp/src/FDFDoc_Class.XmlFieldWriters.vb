@@ -488,12 +488,13 @@ Partial Public Class FDFDoc_Class
                             Dim nFormDepth_Next As Integer = 0
                             Dim strFormLevel_Next_Split As String() = {}
                             ' Closing depends on the next entry's depth. The last entry compares
-                            ' with itself.
+                            ' with itself. A next entry whose FormLevel is not set yet counts as
+                            ' depth 1, the depth its default FormName gives it in its own turn.
                             If _FDF.Length - 1 > nCount Then
-                                strFormLevel_Next_Split = _FDF(nCount + 1).FormLevel.Split("/")
+                                strFormLevel_Next_Split = (_FDF(nCount + 1).FormLevel & "").Split("/")
                                 nFormDepth_Next = strFormLevel_Next_Split.Length
                             Else
-                                strFormLevel_Next_Split = _FDF(nCount).FormLevel.Split("/")
+                                strFormLevel_Next_Split = fdf.FormLevel.Split("/")
                                 nFormDepth_Next = strFormLevel_Next_Split.Length
                             End If
 
