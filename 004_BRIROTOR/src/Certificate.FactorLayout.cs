@@ -335,8 +335,6 @@ namespace BRIROTOR
                                     { asIsLabel.Content += name; }
                                     asIsCheckBoxGroup.Visibility = Visibility.Visible;
                                 }
-
-                                unit.MouseDown += new MouseButtonEventHandler(units_MouseDown);
                             }
                             else
                             {
@@ -504,8 +502,6 @@ namespace BRIROTOR
                                     { asIsLabel.Content += name; }
                                     asIsCheckBoxGroup.Visibility = Visibility.Visible;
                                 }
-
-                                unit.MouseDown += new MouseButtonEventHandler(units_MouseDown);
                             }
                             else
                             {
