@@ -911,10 +911,14 @@ namespace BRIROTOR
                         try
                         {
                             // The customer's file is the summary page followed by the merged
-                            // detail pages, named "Statement" + CustomerId in the certs folder.
+                            // detail pages, named "Statement" + CustomerId in the certs folder. A
+                            // customer without detail sheets gets the summary page alone, since
+                            // mergedstatement.pdf is then missing (DeleteTempFiles removed it) or
+                            // an earlier customer's.
                             singleMerge.DestinationFile = Environment.GetFolderPath(System.Environment.SpecialFolder.Personal) + "\\certs\\" + "Statement" + data.statement.CustomerId + ".pdf";
                             singleMerge.AddFile(localCreator.filename);
-                            singleMerge.AddFile(Environment.GetFolderPath(System.Environment.SpecialFolder.Personal) + "\\certs\\mergedstatement.pdf");
+                            if (detailPage > 1)
+                                singleMerge.AddFile(Environment.GetFolderPath(System.Environment.SpecialFolder.Personal) + "\\certs\\mergedstatement.pdf");
                             singleMerge.Execute();
                         }
                         catch (Exception e)
