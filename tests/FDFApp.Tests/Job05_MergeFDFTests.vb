@@ -13,6 +13,9 @@ Public Class Job05_MergeFDFTests
         Dim buf = doc.PDFMergeFDF2Buf(template)
         Assert.Equal("Ann (North)", TestForms.FieldValue(buf, "Name"))
         Assert.Equal(buf, doc.PDFData)
+        ' Saving the form data as FDF leaves the merged PDF in PDFData.
+        Assert.True(doc.FDFSavetoFile(TestForms.TempPath(".fdf")))
+        Assert.Equal(buf, doc.PDFData)
 
         Dim stream = doc.PDFMergeFDF2Stream(template, True)
         Dim flat = New MemoryStream()
@@ -37,6 +40,23 @@ Public Class Job05_MergeFDFTests
         Dim merged = doc.PDFMergeFDF2Buf(template)
         Assert.Equal("http://localhost/new", TestForms.SubmitUrl(merged, "Send"))
         Assert.Equal("Ann", TestForms.FieldValue(merged, "Name"))
+        Assert.False(doc.FDFHasErrors(), doc.FDFDocErrorsStr())
+    End Sub
+
+    <Fact>
+    Public Sub FieldsWithSeveralValuesOrOnlyChoicesDoNotStopTheLaterFields()
+        Dim template = TestForms.FormFile("Name", "Grade", "City")
+        Dim doc As New FDFDoc_Class()
+        doc.FDFSetValues("Name", New String() {"Ann", "Bob"})
+        doc.FDFAddOptField("Grade", New String() {"1", "2"}, New String() {"One", "Two"})
+        doc.FDFSetValue("City", "Fargo", False, True)
+
+        Dim flat As New MemoryStream()
+        doc.PDFMergeFDF2Stream("", "", 0, template).CopyTo(flat)
+        For Each merged In {doc.PDFMergeFDF2Buf(template), flat.ToArray()}
+            Assert.Equal("Ann", TestForms.FieldValue(merged, "Name"))
+            Assert.Equal("Fargo", TestForms.FieldValue(merged, "City"))
+        Next
         Assert.False(doc.FDFHasErrors(), doc.FDFDocErrorsStr())
     End Sub
 
