@@ -37,9 +37,14 @@ Public Class Job02_ActionsTests
         doc.FDFSetValue("Name", "Ann", False, True)
         doc.FDFSetJavaScriptAction("Name", FDFDoc_Class.FDFActionTrigger.FDFOnFocus, "app.alert(1);")
         doc.FDFSetSubmitFormAction("Name", FDFDoc_Class.FDFActionTrigger.FDFExit, "http://localhost/submit")
+        doc.FDFSetOnImportJavaScript("b1", True)
+        doc.FDFSetOnImportJavaScript("a1", False)
+        doc.FDFSetOnImportJavaScript("a2", False)
 
         Dim fdf = doc.FDFSavetoStr(FDFDoc_Class.FDFType.FDF, False)
 
+        ' A later script of the same timing replaces the earlier one.
+        Assert.Contains("/JavaScript <<  /Before(b1)  /After(a2)  >>", fdf)
         Assert.Contains("/Fo << /S /JavaScript /JS (app.alert\(1\);) >>", fdf)
         Assert.Contains("/X << /S /SubmitForm /F (http://localhost/submit) >>", fdf)
     End Sub

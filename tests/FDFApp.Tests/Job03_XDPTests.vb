@@ -61,4 +61,27 @@ Public Class Job03_XDPTests
         Assert.True(doc.FDFHasErrors())
     End Sub
 
+    <Fact>
+    Public Sub ALoneFieldAndASubformAddedBeforeItsParentAreWrittenInTheirPlace()
+        Dim one As New FDFDoc_Class()
+        one.XDPAddField("Name", "Ann & Bob", "")
+        Dim xml As New System.Xml.XmlDocument()
+        xml.LoadXml(one.FDFSavetoStr(FDFDoc_Class.FDFType.XDP, False))
+        Assert.Equal("Ann & Bob", xml.SelectSingleNode("//*[local-name()='data']/form1/Name").InnerText)
+        xml.LoadXml(one.FDFSavetoStr(FDFDoc_Class.FDFType.XML, False))
+        Assert.Equal("Ann & Bob", xml.SelectSingleNode("/fields/form1/Name").InnerText)
+
+        Dim doc As New FDFDoc_Class()
+        doc.XDPAddForm("form1", "form.pdf")
+        doc.XDPAddField("Name", "Ann", "form1")
+        doc.XDPAddSubForm(New String() {"form1", "lot", "bag"}, "form.pdf")
+        doc.XDPAddField("Weight", "60", "bag", New String() {"form1", "lot"})
+        doc.XDPAddSubForm(New String() {"form1", "lot"}, "form.pdf")
+        doc.XDPAddField("Lot", "7", "lot", New String() {"form1"})
+        xml.LoadXml(doc.FDFSavetoStr(FDFDoc_Class.FDFType.XDP, False))
+        Assert.Equal("60", xml.SelectSingleNode("//*[local-name()='data']/form1/lot/bag/Weight").InnerText)
+        ' Without a form name, fields are looked up in every form.
+        Assert.Equal("Ann", doc.XDPGetFields("", "Name")(0).FieldValue(0))
+    End Sub
+
 End Class

@@ -50,6 +50,15 @@ Public Class Job04_SaveTests
         Assert.Equal("Ann", saved.GetFieldValue("Name"))
         Assert.Equal("C:\x (y) 'z'" & vbCr & "b", saved.GetFieldValue("Path"))
         Assert.False(d.FDFHasErrors(), d.FDFDocErrorsStr())
+
+        ' Loaded PDF data is saved byte for byte in the document's encoding.
+        Dim p As New FDFDoc_Class()
+        p.DefaultEncoding = System.Text.Encoding.GetEncoding("iso-8859-1")
+        p.PDFData = TestForms.FormBytes("Name")
+        p.FDFData = TestForms.FormFile("Name")
+        Dim path3 = TestForms.TempPath(".pdf")
+        Assert.True(p.FDFSave(path3))
+        Assert.Equal(p.PDFData, File.ReadAllBytes(path3))
     End Sub
 
     <Fact>

@@ -9,9 +9,11 @@ Public Class Job05_MergeFDFTests
         doc.FDFSetFile(template)
         doc.FDFSetValue("Name", "Ann (North)", False, True)
         doc.FDFSetValue("City", "Fargo", False, True)
+        doc.FDFAddDocJavaScript("Init", "var x = 1;")
 
         Dim buf = doc.PDFMergeFDF2Buf(template)
         Assert.Equal("Ann (North)", TestForms.FieldValue(buf, "Name"))
+        Assert.Contains("var x = 1;", New PdfReader(buf).JavaScript)
         Assert.Equal(buf, doc.PDFData)
         ' Saving the form data as FDF leaves the merged PDF in PDFData.
         Assert.True(doc.FDFSavetoFile(TestForms.TempPath(".fdf")))
@@ -45,10 +47,12 @@ Public Class Job05_MergeFDFTests
 
     <Fact>
     Public Sub FieldsWithSeveralValuesOrOnlyChoicesDoNotStopTheLaterFields()
-        Dim template = TestForms.FormFile("Name", "Grade", "City")
+        Dim template = TestForms.FormFile("Name", "Grade", "Lot", "City")
         Dim doc As New FDFDoc_Class()
         doc.FDFSetValues("Name", New String() {"Ann", "Bob"})
         doc.FDFAddOptField("Grade", New String() {"1", "2"}, New String() {"One", "Two"})
+        Dim lot As New FDFDoc_Class.FDFField With {.FieldName = "Lot", .FieldValue = {"7"}, .DisplayName = {"Seven"}}
+        doc.FDFFields = doc.FDFFields.Concat({lot}).ToArray()
         doc.FDFSetValue("City", "Fargo", False, True)
 
         Dim flat As New MemoryStream()

@@ -45,6 +45,9 @@ Public Class Job07_BatchAndConcatenateTests
         Assert.True(doc.PDFConcatenateForms2File(New String() {first, second}, sealedFile, "open", "owner", PdfWriter.AllowPrinting), doc.FDFDocErrorsStr())
         Assert.Equal(2, New PdfReader(sealedFile, System.Text.Encoding.ASCII.GetBytes("owner")).NumberOfPages)
         Assert.Equal(File.ReadAllBytes(sealedFile), doc.PDFData)
+        Dim sealedReader As New PdfReader(doc.PDFConcatenateForms2Buf(New String() {first, second}, "open", "owner", PdfWriter.AllowPrinting), System.Text.Encoding.ASCII.GetBytes("owner"))
+        Assert.False(sealedReader.IsRebuilt())
+        Assert.Equal(2, sealedReader.NumberOfPages)
 
         ' Each document fills the template it names with its own data, not with the merging document's.
         Dim page1 As New FDFDoc_Class()
