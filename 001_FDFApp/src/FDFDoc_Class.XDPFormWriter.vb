@@ -58,7 +58,7 @@ Partial Public Class FDFDoc_Class
                                 End If
                                 formName = fdfsubform.FormName
 
-                                If fdfsubform.struc_FDFFields.Length > 1 Then
+                                If fdfsubform.struc_FDFFields.Length > 0 Then
                                     For Each fdffld In fdfsubform.struc_FDFFields
                                         If Not fdffld.FieldName Is Nothing Then
                                             If fdffld.FieldType = FieldType.FldLiveCycleImage Then

@@ -575,7 +575,7 @@ Partial Public Class FDFDoc_Class
                                 End If
 
                                 strFormLevel = fdf.FormName
-                                If fdf.struc_FDFFields.Length > 1 Then
+                                If fdf.struc_FDFFields.Length > 0 Then
                                     Dim fdfField As FDFField
                                     For Each fdfField In fdf.struc_FDFFields
                                         If Not fdfField.FieldName Is Nothing Then
