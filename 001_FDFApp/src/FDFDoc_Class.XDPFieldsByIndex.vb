@@ -155,8 +155,8 @@ Partial Public Class FDFDoc_Class
                         ReDim _FDF(FormNumber).struc_FDFFields(0)
                         ReDim _FDF(FormNumber).struc_FDFFields(0).FieldValue(0)
                         _FDF(FormNumber).struc_FDFFields(0).FieldName = FieldName
-                        ' Stored through XDPCheckChar here, unlike the append branch above.
-                        _FDF(FormNumber).struc_FDFFields(0).FieldValue(0) = XDPCheckChar(FieldValue)
+                        ' Stored as given, like the append branch above. The writers escape it.
+                        _FDF(FormNumber).struc_FDFFields(0).FieldValue(0) = FieldValue
                         _FDF(FormNumber).struc_FDFFields(0).FieldType = FieldType
                         _FDF(FormNumber).struc_FDFFields(0).FieldEnabled = FieldEnabled
                     End If
@@ -297,8 +297,7 @@ Partial Public Class FDFDoc_Class
                         ReDim _FDF(intFormNum).struc_FDFFields(0)
                         ReDim _FDF(intFormNum).struc_FDFFields(0).FieldValue(0)
                         _FDF(intFormNum).struc_FDFFields(0).FieldName = FieldName
-                        ' Stored without XDPCheckChar, unlike the same branch of the FormNumber
-                        ' overload.
+                        ' Stored as given, like the same branch of the FormNumber overload.
                         _FDF(intFormNum).struc_FDFFields(0).FieldValue(0) = FieldValue
                         _FDF(intFormNum).struc_FDFFields(0).FieldType = FieldType
                         _FDF(intFormNum).struc_FDFFields(0).FieldEnabled = FieldEnabled

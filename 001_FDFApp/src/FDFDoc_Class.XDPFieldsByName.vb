@@ -163,7 +163,7 @@ Partial Public Class FDFDoc_Class
                         Dim ValueArray As String()
                         Dim FieldValueList As String = ""
                         Dim FieldValueListStr As String = ""
-                        ' Values appended here are stored as given, without XDPCheckChar. A
+                        ' Values appended here are stored as given; the writers escape them. A
                         ' FieldType other than these three leaves FieldValue(0) as Nothing and
                         ' FieldEnabled unset.
                         Select Case FieldType
@@ -204,7 +204,7 @@ Partial Public Class FDFDoc_Class
                             ReDim _FDF(FDFDoc).struc_FDFFields(0).FieldValue(0)
                             _FDF(FDFDoc).struc_FDFFields(0).FieldName = FieldName
                             _FDF(FDFDoc).struc_FDFFields(0).FieldNum = FieldNum
-                            _FDF(FDFDoc).struc_FDFFields(0).FieldValue(0) = XDPCheckChar(FieldValue)
+                            _FDF(FDFDoc).struc_FDFFields(0).FieldValue(0) = FieldValue
                             _FDF(FDFDoc).struc_FDFFields(0).FieldType = FieldType
                             _FDF(FDFDoc).struc_FDFFields(0).FieldEnabled = FieldEnabled
                         End If
@@ -225,7 +225,7 @@ Partial Public Class FDFDoc_Class
 
                         _FDF(FDFDoc).struc_FDFFields(_FDF(FDFDoc).struc_FDFFields.Length - 1).FieldName = FieldName
                         _FDF(FDFDoc).struc_FDFFields(_FDF(FDFDoc).struc_FDFFields.Length - 1).FieldNum = FieldNum
-                        _FDF(FDFDoc).struc_FDFFields(_FDF(FDFDoc).struc_FDFFields.Length - 1).FieldValue(0) = XDPCheckChar(FieldValue)
+                        _FDF(FDFDoc).struc_FDFFields(_FDF(FDFDoc).struc_FDFFields.Length - 1).FieldValue(0) = FieldValue
                         _FDF(FDFDoc).struc_FDFFields(_FDF(FDFDoc).struc_FDFFields.Length - 1).FieldType = FieldType
                         _FDF(FDFDoc).struc_FDFFields(_FDF(FDFDoc).struc_FDFFields.Length - 1).FieldEnabled = FieldEnabled
                     End If
@@ -239,7 +239,7 @@ Partial Public Class FDFDoc_Class
                 ReDim _FDF(FDFDoc).struc_FDFFields(0).FieldValue(0)
                 _FDF(FDFDoc).struc_FDFFields(0).FieldName = FieldName
                 _FDF(FDFDoc).struc_FDFFields(0).FieldNum = FieldNum
-                _FDF(FDFDoc).struc_FDFFields(0).FieldValue(0) = XDPCheckChar(FieldValue)
+                _FDF(FDFDoc).struc_FDFFields(0).FieldValue(0) = FieldValue
                 _FDF(FDFDoc).struc_FDFFields(0).FieldType = FieldType
                 _FDF(FDFDoc).struc_FDFFields(0).FieldEnabled = FieldEnabled
                 Exit Try
@@ -455,7 +455,7 @@ Partial Public Class FDFDoc_Class
                             ReDim _FDF(FDFDoc).struc_FDFFields(0).FieldValue(0)
                             _FDF(FDFDoc).struc_FDFFields(0).FieldName = FieldName
                             _FDF(FDFDoc).struc_FDFFields(0).FieldNum = FieldNum
-                            _FDF(FDFDoc).struc_FDFFields(0).FieldValue(0) = XDPCheckChar(FieldValue)
+                            _FDF(FDFDoc).struc_FDFFields(0).FieldValue(0) = FieldValue
                             _FDF(FDFDoc).struc_FDFFields(0).FieldType = FieldType
                             _FDF(FDFDoc).struc_FDFFields(0).FieldEnabled = FieldEnabled
                         End If
@@ -473,7 +473,7 @@ Partial Public Class FDFDoc_Class
 
                         _FDF(FDFDoc).struc_FDFFields(_FDF(FDFDoc).struc_FDFFields.Length - 1).FieldName = FieldName
                         _FDF(FDFDoc).struc_FDFFields(_FDF(FDFDoc).struc_FDFFields.Length - 1).FieldNum = FieldNum
-                        _FDF(FDFDoc).struc_FDFFields(_FDF(FDFDoc).struc_FDFFields.Length - 1).FieldValue(0) = XDPCheckChar(FieldValue)
+                        _FDF(FDFDoc).struc_FDFFields(_FDF(FDFDoc).struc_FDFFields.Length - 1).FieldValue(0) = FieldValue
                         _FDF(FDFDoc).struc_FDFFields(_FDF(FDFDoc).struc_FDFFields.Length - 1).FieldType = FieldType
                         _FDF(FDFDoc).struc_FDFFields(_FDF(FDFDoc).struc_FDFFields.Length - 1).FieldEnabled = FieldEnabled
                     End If
@@ -487,7 +487,7 @@ Partial Public Class FDFDoc_Class
                 ReDim _FDF(FDFDoc).struc_FDFFields(0).FieldValue(0)
                 _FDF(FDFDoc).struc_FDFFields(0).FieldName = FieldName
                 _FDF(FDFDoc).struc_FDFFields(0).FieldNum = FieldNum
-                _FDF(FDFDoc).struc_FDFFields(0).FieldValue(0) = XDPCheckChar(FieldValue)
+                _FDF(FDFDoc).struc_FDFFields(0).FieldValue(0) = FieldValue
                 _FDF(FDFDoc).struc_FDFFields(0).FieldType = FieldType
                 _FDF(FDFDoc).struc_FDFFields(0).FieldEnabled = FieldEnabled
                 Exit Try
