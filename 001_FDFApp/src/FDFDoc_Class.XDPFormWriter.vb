@@ -342,9 +342,10 @@ Partial Public Class FDFDoc_Class
 
                         End Try
                         ' formLevel must be a full prefix of this subform's path, and the path
-                        ' must be longer. "a/b/c" and "a/b/c/d" both qualify under "a/b". Segments
-                        ' are compared with their case.
-                        If pos = formLevelParts.Length - 1 And subformLevelParts.Length > formLevelParts.Length And Not fdfsubform.WrittenXDP Then
+                        ' must be longer. Under "a/b", "a/b/c" qualifies, and "a/b/c/d" only when
+                        ' no entry holds "a/b/c", which otherwise writes it inside its own element.
+                        ' Segments are compared with their case.
+                        If pos = formLevelParts.Length - 1 And subformLevelParts.Length > formLevelParts.Length And Not fdfsubform.WrittenXDP AndAlso (subformLevelParts.Length = formLevelParts.Length + 1 OrElse Array.FindIndex(_FDF, Function(f) f.FormLevel = String.Join("/", subformLevelParts, 0, formLevelParts.Length + 1)) < 0) Then
                             If Not fdfsubform.struc_FDFFields Is Nothing Then
                                 ' count only feeds default names. After two written entries the
                                 ' next nameless one becomes "subform3".
