@@ -418,10 +418,10 @@ Partial Public Class FDFDoc_Class
                         If Not _FDF(formcounter).struc_FDFFields Is Nothing Then
                             For Each Field As FDFField In _FDF(formcounter).struc_FDFFields
                                 If Not Field.FieldName Is Nothing Then
-                                    ' Field names are compared lowercased, but FormName is
-                                    ' compared with = as given, so the default "" matches only
-                                    ' forms whose name is empty or Nothing.
-                                    If s.ToLower = Field.FieldName.ToLower = True And FormName = _FDF(formcounter).FormName Then
+                                    ' Field names are compared lowercased, and FormName with =
+                                    ' as given. The default "" matches every form, as it does
+                                    ' when no field names are given.
+                                    If s.ToLower = Field.FieldName.ToLower = True And (FormName = "" Or FormName = _FDF(formcounter).FormName) Then
                                         ReDim Preserve XDPReturnFields(XDPFieldCount)
                                         XDPReturnFields(XDPFieldCount) = Field
                                         XDPFieldCount = XDPFieldCount + 1
