@@ -123,7 +123,7 @@ Partial Public Class FDFDoc_Class
                                     ' SetListOption takes the export values first and the display
                                     ' names second, and iTextSharp expects both arrays to have the
                                     ' same length.
-                                    If thisField.FieldValue.Length = thisField.DisplayValue.Length Then
+                                    If thisField.FieldValue.Length = thisField.DisplayName.Length Then
                                         form.SetListOption(thisField.FieldName & "", FDFCheckCharReverse2(thisField.FieldValue), FDFCheckCharReverse2(thisField.DisplayName))
                                     End If
                                 ElseIf Not thisField.DisplayValue Is Nothing And Not thisField.DisplayName Is Nothing Then
