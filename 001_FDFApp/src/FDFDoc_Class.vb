@@ -127,7 +127,7 @@ Partial Public Class FDFDoc_Class
                                             AcroFormField.DisplayValue Is Nothing And _
                                             AcroFormField.DisplayName Is Nothing = False Then
 
-                                            If AcroFormField.FieldValue.Length = AcroFormField.DisplayValue.Length Then
+                                            If AcroFormField.FieldValue.Length = AcroFormField.DisplayName.Length Then
                                                 PDFAcroFields_Class.SetListOption(AcroFormField.FieldName & "", FDFCheckCharReverse2(AcroFormField.FieldValue), FDFCheckCharReverse2(AcroFormField.DisplayName))
                                             End If
                                         ElseIf AcroFormField.DisplayValue Is Nothing = False And _
@@ -273,7 +273,7 @@ Partial Public Class FDFDoc_Class
                                             AcroFormField.DisplayValue Is Nothing And _
                                             AcroFormField.DisplayName Is Nothing = False Then
 
-                                            If AcroFormField.FieldValue.Length = AcroFormField.DisplayValue.Length Then
+                                            If AcroFormField.FieldValue.Length = AcroFormField.DisplayName.Length Then
                                                 PDFAcroFields_Class.SetListOption(AcroFormField.FieldName & "", FDFCheckCharReverse2(AcroFormField.FieldValue), FDFCheckCharReverse2(AcroFormField.DisplayName))
                                             End If
                                         ElseIf AcroFormField.DisplayValue Is Nothing = False And _
