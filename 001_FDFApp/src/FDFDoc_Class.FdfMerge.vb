@@ -320,8 +320,8 @@ Partial Public Class FDFDoc_Class
             Try
 
                 ' When both kinds exist, the document scripts come first and the import scripts
-                ' follow. They are added to the output as one JavaScript action. When only import
-                ' scripts exist, they are added on their own.
+                ' follow. They are added to the output as one JavaScript action. When only one
+                ' kind exists, it is added on its own.
                 If (HasDocJavaScripts() Or HasDocOnImportJavaScripts()) Then
                     Dim importScripts As String = ""
                     js = ""
@@ -329,13 +329,13 @@ Partial Public Class FDFDoc_Class
                         js &= GetDocJavaScripts(True)
                         If (HasDocOnImportJavaScripts()) Then
                             js &= FDFGetImportJSActions(False, False)
-                            ' The check runs on the whole joined script, after concatenation, and
-                            ' before the action is built.
-                            js = FDFCheckCharReverse(js)
-                            Dim pdfWriter As PdfWriter = stamper.Writer
-                            Dim pdfAction As PdfAction = PdfAction.JavaScript(js, pdfWriter)
-                            pdfWriter.AddJavaScript(pdfAction)
                         End If
+                        ' The check runs on the whole joined script, after concatenation, and
+                        ' before the action is built.
+                        js = FDFCheckCharReverse(js)
+                        Dim pdfWriter As PdfWriter = stamper.Writer
+                        Dim pdfAction As PdfAction = PdfAction.JavaScript(js, pdfWriter)
+                        pdfWriter.AddJavaScript(pdfAction)
                     Else
                         If (HasDocOnImportJavaScripts()) Then
                             importScripts = FDFGetImportJSActions(True, True)
