@@ -434,9 +434,8 @@ Partial Public Class FDFDoc_Class
 
             If Not (_FDF(_CurFDFDoc).struc_ImportScripts Is Nothing) Then
                 For Each aFDFImportScript In _FDF(_CurFDFDoc).struc_ImportScripts
-                    ' The first stored script alone decides the outcome, since both branches exit
-                    ' the loop. When it has the same timing and non-empty code, it is replaced at
-                    ' index 0.
+                    ' The first stored script with the same timing and non-empty code is
+                    ' replaced; lPos counts the entries before it.
                     If aFDFImportScript.Before = bBefore And aFDFImportScript.ScriptCode <> "" Then
                         ' found one
                         replaceExisting = True
@@ -444,8 +443,8 @@ Partial Public Class FDFDoc_Class
                     Else
 
                         replaceExisting = False
-                        Exit For
                     End If
+                    lPos = lPos + 1
                 Next
             End If
             If replaceExisting = True Then
@@ -454,8 +453,8 @@ Partial Public Class FDFDoc_Class
             Else
                 If Not (_FDF(_CurFDFDoc).struc_ImportScripts Is Nothing) Then
 
-                    ' At most two scripts are kept. Once two are stored, a script that does not
-                    ' replace index 0 is not stored and no error is logged.
+                    ' At most two scripts are kept, one before and one after. Once two are
+                    ' stored, a script that replaces neither is not stored.
                     If _FDF(_CurFDFDoc).struc_ImportScripts.Length < 2 Then
                         ' Grows the array by one, so a single stored script at index 0 is joined
                         ' by the new one at index 1.
