@@ -685,11 +685,9 @@ Partial Public Class FDFDoc_Class
         Try
             If sFDF <> "" Then
                 Try
-                    ' The StreamWriter(path) constructor overwrites an existing file and writes
-                    ' UTF-8, not _defaultEncoding, unlike FDFSavetoFile.
-                    Dim sw As StreamWriter = New StreamWriter(FileName)
-                    sw.Write(sFDF)
-                    sw.Close()
+                    ' The file is overwritten with the text in _defaultEncoding, as FDFSavetoFile
+                    ' writes it, so PDF data decoded with that encoding is saved byte for byte.
+                    File.WriteAllBytes(FileName, _defaultEncoding.GetBytes(sFDF))
 
                     ret = True
                     Return ret
