@@ -474,7 +474,8 @@ Partial Public Class FDFDoc_Class
         ' Position must be 0 before this reader is created. Otherwise the reader starts at the
         ' end of the data PdfCopyFields just wrote.
         pr = New iTextSharp.text.pdf.PdfReader(msPDF)
-        ' The stamper reads from msPDF through pr and also writes its output into msPDF.
+        ' pr holds the concatenated PDF, so the stamper writes its output into a new stream.
+        msPDF = New System.IO.MemoryStream
         Dim pdfstamp As New iTextSharp.text.pdf.PdfStamper(pr, msPDF)
 
         'Set the Encryption on the writer.
