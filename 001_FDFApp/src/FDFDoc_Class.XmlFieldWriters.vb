@@ -425,16 +425,14 @@ Partial Public Class FDFDoc_Class
                                 strFormLevel_Split = fdf.FormLevel.Split("/")
                                 nWriteSubCurrentDepth = strFormLevel_Split.Length
 
-                                ' An element opens only when this form is at least as deep as the
-                                ' previous one.
-                                If nWriteSubCurrentDepth >= nWriteSubDepth Then
-                                    strXML &= "<" & fdf.FormName & ">"
+                                ' Every form opens its element: the previous form closed its
+                                ' elements down to this form's depth.
+                                strXML &= "<" & fdf.FormName & ">"
 
-                                    ReDim Preserve strFormLevel_Split(strFormLevel_Split.Length - 1)
-                                    ' The last path segment is replaced with FormName, so closing
-                                    ' tags later use the name that was actually opened.
-                                    strFormLevel_Split(strFormLevel_Split.Length - 1) = fdf.FormName
-                                End If
+                                ReDim Preserve strFormLevel_Split(strFormLevel_Split.Length - 1)
+                                ' The last path segment is replaced with FormName, so closing
+                                ' tags later use the name that was actually opened.
+                                strFormLevel_Split(strFormLevel_Split.Length - 1) = fdf.FormName
 
                                 strFormLevel = fdf.FormName
 
