@@ -485,9 +485,10 @@ Partial Public Class FDFDoc_Class
 
                             Dim nFormDepth_Next As Integer = 0
                             Dim strFormLevel_Next_Split As String() = {}
-                            ' Closing depends on the next entry's depth. The last entry compares
-                            ' with itself. A next entry whose FormLevel is not set yet counts as
-                            ' depth 1, the depth its default FormName gives it in its own turn.
+                            ' Closing depends on the next entry's depth. The last entry counts the
+                            ' next depth as 1, so it closes every element still open. A next entry
+                            ' whose FormLevel is not set yet counts as depth 1, the depth its
+                            ' default FormName gives it in its own turn.
                             If _FDF.Length - 1 > nCount Then
                                 strFormLevel_Next_Split = (_FDF(nCount + 1).FormLevel & "").Split("/")
                                 nFormDepth_Next = strFormLevel_Next_Split.Length
