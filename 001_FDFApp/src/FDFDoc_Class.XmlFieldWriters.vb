@@ -480,6 +480,8 @@ Partial Public Class FDFDoc_Class
                                 strXML &= WriteXDPSubforms(fdf.FormLevel)
 
                             Catch ex As Exception
+                                ' The outer Catch logs the error and returns "".
+                                Throw New Exception(ex.Message, ex)
                             Finally
                             End Try
 
@@ -494,7 +496,7 @@ Partial Public Class FDFDoc_Class
                                 nFormDepth_Next = strFormLevel_Next_Split.Length
                             Else
                                 strFormLevel_Next_Split = fdf.FormLevel.Split("/")
-                                nFormDepth_Next = strFormLevel_Next_Split.Length
+                                nFormDepth_Next = 1
                             End If
 
 
