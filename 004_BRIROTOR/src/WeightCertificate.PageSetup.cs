@@ -211,7 +211,6 @@ namespace BRIROTOR
             consigneeList.ItemsSource = App.myGlobals.consigneeList.OrderBy(x => x.Name);
             servicePointList.ItemsSource = App.myGlobals.servicePointList.OrderBy(x => x.FullAddress.City);
             FeeGrid.KeyboardCommandProvider = new CustomKeyboardProvider(FeeGrid);
-            FeeGrid.KeyDown += radGridView_KeyDown;
 
             // Time pickers are filled only when the certificate type leaves them visible. A stored
             // start or end time wins, and DateOfSample is the fallback. Both stay empty if neither
