@@ -447,7 +447,7 @@ namespace BRIROTOR
                     if (cert.CertificateTypeServiceType.SelectedCertificate == "Class X Weights (Official)" ||
                         cert.CertificateTypeServiceType.SelectedCertificate == "Class Y Weights (Official)" ||
                         cert.CertificateTypeServiceType.SelectedCertificate == "Classified Weights 1 and 2 (Unofficial)" ||
-                        cert.CertificateTypeServiceType.SelectedCertificate == "Stowage")
+                        cert.CertificateTypeServiceType.SelectedCertificate == "Stowage Exam (Official)")
                     {
                         foreach (var r in cert.InspectionRemarksSpecialGrades)
                         {
