@@ -425,16 +425,14 @@ Partial Public Class FDFDoc_Class
                                 strFormLevel_Split = fdf.FormLevel.Split("/")
                                 nWriteSubCurrentDepth = strFormLevel_Split.Length
 
-                                ' An element opens only when this form is at least as deep as the
-                                ' previous one.
-                                If nWriteSubCurrentDepth >= nWriteSubDepth Then
-                                    strXML &= "<" & fdf.FormName & ">"
+                                ' Every form opens its element: the previous form closed its
+                                ' elements down to this form's depth.
+                                strXML &= "<" & fdf.FormName & ">"
 
-                                    ReDim Preserve strFormLevel_Split(strFormLevel_Split.Length - 1)
-                                    ' The last path segment is replaced with FormName, so closing
-                                    ' tags later use the name that was actually opened.
-                                    strFormLevel_Split(strFormLevel_Split.Length - 1) = fdf.FormName
-                                End If
+                                ReDim Preserve strFormLevel_Split(strFormLevel_Split.Length - 1)
+                                ' The last path segment is replaced with FormName, so closing
+                                ' tags later use the name that was actually opened.
+                                strFormLevel_Split(strFormLevel_Split.Length - 1) = fdf.FormName
 
                                 strFormLevel = fdf.FormName
 
@@ -482,20 +480,23 @@ Partial Public Class FDFDoc_Class
                                 strXML &= WriteXDPSubforms(fdf.FormLevel)
 
                             Catch ex As Exception
+                                ' The outer Catch logs the error and returns "".
+                                Throw New Exception(ex.Message, ex)
                             Finally
                             End Try
 
                             Dim nFormDepth_Next As Integer = 0
                             Dim strFormLevel_Next_Split As String() = {}
-                            ' Closing depends on the next entry's depth. The last entry compares
-                            ' with itself. A next entry whose FormLevel is not set yet counts as
-                            ' depth 1, the depth its default FormName gives it in its own turn.
+                            ' Closing depends on the next entry's depth. The last entry counts the
+                            ' next depth as 1, so it closes every element still open. A next entry
+                            ' whose FormLevel is not set yet counts as depth 1, the depth its
+                            ' default FormName gives it in its own turn.
                             If _FDF.Length - 1 > nCount Then
                                 strFormLevel_Next_Split = (_FDF(nCount + 1).FormLevel & "").Split("/")
                                 nFormDepth_Next = strFormLevel_Next_Split.Length
                             Else
                                 strFormLevel_Next_Split = fdf.FormLevel.Split("/")
-                                nFormDepth_Next = strFormLevel_Next_Split.Length
+                                nFormDepth_Next = 1
                             End If
 
 
@@ -575,7 +576,7 @@ Partial Public Class FDFDoc_Class
                                 End If
 
                                 strFormLevel = fdf.FormName
-                                If fdf.struc_FDFFields.Length > 1 Then
+                                If fdf.struc_FDFFields.Length > 0 Then
                                     Dim fdfField As FDFField
                                     For Each fdfField In fdf.struc_FDFFields
                                         If Not fdfField.FieldName Is Nothing Then
