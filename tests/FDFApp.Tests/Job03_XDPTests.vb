@@ -43,6 +43,13 @@ Public Class Job03_XDPTests
         Assert.Equal(2, doc.XDPAddSubForm("bag", "form.pdf"))
         Assert.Equal("lot/bag", doc.XDPForm(2).FormLevel)
         Assert.Equal(1, doc.XDPFormNumber("LOT"))
+        ' A form name that is not there sets the field in the first form, the one searched.
+        doc.XDPSetValue("Weight", "60", "nope")
+        Assert.Equal("60", doc.XDPGetValue("Weight", "form1"))
+        Assert.Equal("60", doc.FDFGetFields("Weight")(0).FieldValue(0))
+        ' The XDP text is made for the XDP data, whether or not the FDF text was made first.
+        Dim fdf = doc.FDFData
+        Assert.Contains("<form1>", doc.XDPData)
     End Sub
 
     <Fact>

@@ -49,6 +49,8 @@ Public Class Job04_SaveTests
         Dim saved As New iTextSharp.text.pdf.FdfReader(path2)
         Assert.Equal("Ann", saved.GetFieldValue("Name"))
         Assert.Equal("C:\x (y) 'z'" & vbCr & "b", saved.GetFieldValue("Path"))
+        d.FDFSetValue("Folder", "C:\reports\new", False, True)
+        Assert.Equal("C:\reports\new", d.FDFGetValue("Folder"))
         Assert.False(d.FDFHasErrors(), d.FDFDocErrorsStr())
 
         ' Loaded PDF data is saved byte for byte in the document's encoding.

@@ -47,6 +47,14 @@ Public Class Job11_UrlDownloadTests
             Assert.Equal(fdf, New BinaryReader(stream).ReadBytes(fdf.Length + 1))
         End Using
         Assert.Equal(FDFDoc_Class.FDFType.FDF, doc.Determine_Type(url))
+        ' Each check lets go of its connection, so later checks of the same address still answer.
+        Dim again = Serve(fdf, 3)
+        For i = 1 To 3
+            Assert.Equal(FDFDoc_Class.FDFType.FDF, doc.Determine_Type(again))
+        Next
+        Dim png = New Byte() {137, 80, 78, 71, 13, 10, 26, 10, 1, 2, 3}
+        Assert.Equal(png, doc.XDP_OpenImageToBuf(Serve(png, 1), False))
+        Assert.Equal(Convert.ToBase64String(png), doc.XDP_OpenImageToBase64String(Serve(png, 1)))
 
         Dim secured = Serve(fdf, 2, "inspector")
         Assert.Equal(CLng(fdf.Length), doc.Download_RestrictedFile(secured, "inspector", "pw").Length)
