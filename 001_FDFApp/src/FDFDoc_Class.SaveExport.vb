@@ -399,6 +399,7 @@ Partial Public Class FDFDoc_Class
                 _RealPDFPath = PDFData
 
                 PDFData = strmReader.ReadToEnd()
+                strmReader.Close()
 
                 pdfstream = Encoding.UTF8.GetBytes(PDFData)
 
