@@ -315,7 +315,7 @@ Partial Public Class FDFDoc_Class
                 Dim wc As New WebClient
                 ' The encoding only affects character reads. Read into a byte array copies raw
                 ' bytes.
-                Dim br As New BinaryReader(wc.OpenRead(ImagePathOrUrl), _defaultEncoding)
+                Dim br As New BinaryReader(New MemoryStream(wc.DownloadData(ImagePathOrUrl)), _defaultEncoding)
                 ' CInt limits the buffer to Integer range. A longer stream throws
                 ' OverflowException, and the method returns Nothing.
                 Dim arrImage() As Byte = New Byte(CInt(br.BaseStream.Length) - 1) {}
@@ -356,7 +356,7 @@ Partial Public Class FDFDoc_Class
         Try
             If IsValidUrl(ImagePathOrUrl) Then
                 Dim wc As New WebClient
-                Dim br As New BinaryReader(wc.OpenRead(ImagePathOrUrl), _defaultEncoding)
+                Dim br As New BinaryReader(New MemoryStream(wc.DownloadData(ImagePathOrUrl)), _defaultEncoding)
                 Dim arrImage() As Byte = New Byte(CInt(br.BaseStream.Length) - 1) {}
                 br.Read(arrImage, 0, arrImage.Length)
                 br.Close()
