@@ -701,8 +701,9 @@ Partial Public Class FDFDoc_Class
         myString = strINPUT
 
         ' This reverses FDFCheckChar: escaped backslashes, parentheses and quotes return to
-        ' literal characters, and "\r" becomes CRLF.
-        myString = myString.Replace("\\", "\")
+        ' literal characters, and "\r" becomes CRLF. An escaped backslash is held as a null
+        ' character until the end, so "C:\\reports" keeps its backslash and its r.
+        myString = myString.Replace("\\", vbNullChar)
         myString = myString.Replace("\(", "(")
         myString = myString.Replace("\)", ")")
         ' This is the two-character sequence backslash-r, not a carriage return.
@@ -714,6 +715,7 @@ Partial Public Class FDFDoc_Class
         myString = myString.Replace("\" & vbLf, vbCrLf)
         myString = myString.Replace("\'", "'")
         myString = myString.Replace("\’", "'")
+        myString = myString.Replace(vbNullChar, "\")
 
         Return myString.ToString()
 
@@ -732,7 +734,9 @@ Partial Public Class FDFDoc_Class
 
         For Each item In strINPUT
             myString = item
-            myString = myString.Replace("\\", "\")
+            ' An escaped backslash is held as a null character until the end, as in
+            ' FDFCheckCharReverse.
+            myString = myString.Replace("\\", vbNullChar)
             myString = myString.Replace("\(", "(")
             myString = myString.Replace("\)", ")")
             myString = myString.Replace("\'", "'")
@@ -745,6 +749,7 @@ Partial Public Class FDFDoc_Class
             ' Here "\r" is expanded last, after the backslash-newline forms, which is a different
             ' order from FDFCheckCharReverse.
             myString = myString.Replace("\r", vbCrLf)
+            myString = myString.Replace(vbNullChar, "\")
 
             myArray(i) = [String].Concat(myString, "")
             i = i + 1
