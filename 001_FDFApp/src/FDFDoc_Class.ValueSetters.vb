@@ -201,8 +201,8 @@ Partial Public Class FDFDoc_Class
             Dim XDPForm As FDFDocument = New FDFDocument
             XDPForm = Me.XDPForm(FormName)
             ' When the form has no FormName or no fields, nothing is changed and no error is
-            ' recorded. A missing field goes to XDPAddField under the FormName of
-            ' _FDF(_CurFDFDoc), which may differ from FormName.
+            ' recorded. A missing field goes to XDPAddField under the FormName of the form
+            ' searched, which is the first form when no form has FormName.
             If Not XDPForm.FormName Is Nothing And Not XDPForm.struc_FDFFields Is Nothing Then
                 'Set Xml XDP Field Value by XDP Form Name
                 If XDPForm.struc_FDFFields.Length > 0 Then
@@ -218,7 +218,7 @@ Partial Public Class FDFDoc_Class
                 End If
 
                 'NOTE: Uses default field values if FieldWriteable, FieldVisible, and FieldImportant
-                If fieldExists = False Then XDPAddField(FieldName, FieldValue, Me._FDF(_CurFDFDoc).FormName, FieldType.FldTextual, True, True)
+                If fieldExists = False Then XDPAddField(FieldName, FieldValue, XDPForm.FormName, FieldType.FldTextual, True, True)
             End If
 
         Catch ex As Exception
@@ -406,8 +406,8 @@ setValue:
             Dim XDPForm As FDFDocument = New FDFDocument
             XDPForm = Me.XDPForm(FormNumber)
             ' A form without a FormName ends the call with no error recorded. The not-found
-            ' case goes to XDPAddField under the current document's FormName, whatever
-            ' FormNumber was.
+            ' case goes to XDPAddField under the FormName of the form searched, which is the
+            ' first form when FormNumber is out of range.
             If Not XDPForm.FormName Is Nothing Then
                 'Set Xml XDP Field Value by XDP Form Name
                 If Not XDPForm.struc_FDFFields Is Nothing Then
@@ -428,7 +428,7 @@ setValue:
                     End If
                 End If
                 'NOTE: Uses default field values if FieldWriteable, FieldVisible, and FieldImportant
-                If fieldExists = False Then XDPAddField(FieldName, FieldValue, Me._FDF(_CurFDFDoc).FormName, FieldType.FldTextual, True, True)
+                If fieldExists = False Then XDPAddField(FieldName, FieldValue, XDPForm.FormName, FieldType.FldTextual, True, True)
             End If
 
         Catch ex As Exception
