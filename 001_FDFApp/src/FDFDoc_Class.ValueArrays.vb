@@ -391,9 +391,10 @@ Partial Public Class FDFDoc_Class
                 i = 0
                 For Each FieldName In arrFields
                     For Each aFDFField In _FDF(_CurFDFDoc).struc_FDFFields
-                        If FieldName.ToLower = aFDFField.FieldName.ToLower Then
-                            ' Matching ignores case. A name with no match leaves its slot at its
-                            ' default value, and when several fields match, the last one wins.
+                        If Not aFDFField.FieldName Is Nothing AndAlso FieldName.ToLower = aFDFField.FieldName.ToLower Then
+                            ' Matching ignores case and skips fields without a name. A name with
+                            ' no match leaves its slot at its default value, and when several
+                            ' fields match, the last one wins.
                             fieldSlots(i) = aFDFField
                         End If
                     Next
@@ -401,8 +402,8 @@ Partial Public Class FDFDoc_Class
                 Next
             End If
         Catch ex As Exception
-            ' Any failure, including a missing fields collection or a stored field with no name,
-            ' is logged as field-not-found. The slots filled so far are still returned.
+            ' Any failure, such as a missing fields collection, is logged as field-not-found. The
+            ' slots filled so far are still returned.
             _FDFErrors.FDFAddError(FDFErrors.FDFErc.FDFErcFieldNotFound, _
                                    "Error: " & ex.Message, _
                                    "FDFDoc.FDFGetFields", 1)
