@@ -398,7 +398,7 @@ Partial Public Class FDFDoc_Class
 
     Public Property XDPData() As String
         Get
-            If _FDF(_CurFDFDoc).FDFData Is Nothing Or _FDF(_CurFDFDoc).FDFData = WriteHead(FDFType.FDF, False) Then
+            If _FDF(_CurFDFDoc).XDPData Is Nothing Or _FDF(_CurFDFDoc).XDPData = WriteHead(FDFType.XDP, False) Then
                 ' Update _XDPData with the latest info
                 _FDF(_CurFDFDoc).XDPData = FDFSavetoStr(FDFType.XDP, True)
             End If
