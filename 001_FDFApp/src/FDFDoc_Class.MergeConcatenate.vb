@@ -122,7 +122,7 @@ Partial Public Class FDFDoc_Class
                         End If
                         reader = New PdfReader(msPDF)
                         writer.AddDocument(reader)
-                    ElseIf Not FDFDocs(docCount) Is Nothing And Not FDFDocs(docCount).FDFGetFile Is Nothing Then
+                    ElseIf Not FDFDocs(docCount) Is Nothing AndAlso Not FDFDocs(docCount).FDFGetFile Is Nothing Then
                         If FDFDocs(docCount).FDFGetFile.Length > 0 Then
                             Dim msPDF As New MemoryStream
                             'Fill the form data into the PDF street
@@ -205,7 +205,7 @@ Partial Public Class FDFDoc_Class
                         End If
                         reader = New PdfReader(msPDF)
                         writer.AddDocument(reader)
-                    ElseIf Not FDFDocs(docCount) Is Nothing And Not FDFDocs(docCount).FDFGetFile Is Nothing Then
+                    ElseIf Not FDFDocs(docCount) Is Nothing AndAlso Not FDFDocs(docCount).FDFGetFile Is Nothing Then
                         If FDFDocs(docCount).FDFGetFile.Length > 0 Then
                             Dim msXDP As New MemoryStream
                             'Fill the form data into the PDF street
@@ -276,7 +276,7 @@ Partial Public Class FDFDoc_Class
             ' Templates come only from each document's FDFGetFile. An entry with an empty
             ' FDFGetFile adds no pages.
             For Each FDFDoc In FDFDocs
-                If Not FDFDocs(docCount) Is Nothing And FDFDocs(docCount).FDFGetFile.Length > 0 Then
+                If Not FDFDocs(docCount) Is Nothing AndAlso FDFDocs(docCount).FDFGetFile.Length > 0 Then
                     Dim msPDF As New MemoryStream
                     'Fill the form data into the PDF street
                     Dim tmp() As Byte = PDFMergeFDF2Buf(FDFDocs(docCount), FDFDocs(docCount).FDFGetFile, Flatten, "")
@@ -324,7 +324,7 @@ Partial Public Class FDFDoc_Class
         Try
             Dim docCount As Integer = 0
             For Each FDFDoc In FDFDocs
-                If Not FDFDocs(docCount) Is Nothing And FDFDocs(docCount).FDFGetFile.Length > 0 Then
+                If Not FDFDocs(docCount) Is Nothing AndAlso FDFDocs(docCount).FDFGetFile.Length > 0 Then
                     Dim msXDP As New MemoryStream
                     'Fill the form data into the PDF street
                     Dim tmp() As Byte = PDFMergeXDP2Buf(FDFDocs(docCount), FDFDocs(docCount).FDFGetFile, Flatten, "")
@@ -380,7 +380,7 @@ Partial Public Class FDFDoc_Class
                     reader = New PdfReader(msPDF.ToArray)
                     'Merge the not filled PDF ( (FDFDoc.FDFGetFile must have content) to the filled PDF streeam
                     writer.AddDocument(reader)
-                ElseIf Not FDFDocs(docCount) Is Nothing And FDFDocs(docCount).FDFGetFile.Length > 0 Then
+                ElseIf Not FDFDocs(docCount) Is Nothing AndAlso FDFDocs(docCount).FDFGetFile.Length > 0 Then
                     Dim msPDF As New MemoryStream
                     'Fill the form data into the PDF street
                     Dim tmp() As Byte = PDFMergeFDF2Buf(FDFDocs(docCount), FDFDocs(docCount).FDFGetFile, Flatten, "")
@@ -435,7 +435,7 @@ Partial Public Class FDFDoc_Class
                     reader = New PdfReader(msPDF.ToArray)
                     'Merge the not filled PDF ( (FDFDoc.FDFGetFile must have content) to the filled PDF streeam
                     writer.AddDocument(reader)
-                ElseIf Not FDFDocs(docCount) Is Nothing And FDFDocs(docCount).FDFGetFile.Length > 0 Then
+                ElseIf Not FDFDocs(docCount) Is Nothing AndAlso FDFDocs(docCount).FDFGetFile.Length > 0 Then
                     Dim msXDP As New MemoryStream
                     'Fill the form data into the PDF street
                     Dim tmp() As Byte = PDFMergeXDP2Buf(FDFDocs(docCount), FDFDocs(docCount).FDFGetFile, Flatten, "")
