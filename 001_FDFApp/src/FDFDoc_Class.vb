@@ -180,7 +180,7 @@ Partial Public Class FDFDoc_Class
                                     ElseIf AcroFormField.DisplayValue Is Nothing = False And _
                                         AcroFormField.DisplayName Is Nothing = False Then
 
-                                        If AcroFormField.DisplayName.Length = AcroFormField.DisplayValue.Length Then
+                                        If AcroFormField.FieldValue Is Nothing = False AndAlso AcroFormField.DisplayName.Length = AcroFormField.DisplayValue.Length Then
                                             If (PDFAcroFields_Class.GetFieldType(AcroFormField.FieldName) = AcroFields.FIELD_TYPE_LIST Or PDFAcroFields_Class.GetFieldType(AcroFormField.FieldName) = AcroFields.FIELD_TYPE_COMBO) And AcroFormField.FieldValue.Length = AcroFormField.DisplayName.Length And AcroFormField.FieldValue.Length >= 1 Then
                                                 PDFAcroFields_Class.SetListOption(AcroFormField.FieldName & "", FDFCheckCharReverse2(AcroFormField.DisplayValue), FDFCheckCharReverse2(AcroFormField.DisplayName))
                                             End If
@@ -317,7 +317,7 @@ Partial Public Class FDFDoc_Class
                                     ElseIf AcroFormField.DisplayValue Is Nothing = False And _
                                         AcroFormField.DisplayName Is Nothing = False Then
 
-                                        If AcroFormField.DisplayName.Length = AcroFormField.DisplayValue.Length Then
+                                        If AcroFormField.FieldValue Is Nothing = False AndAlso AcroFormField.DisplayName.Length = AcroFormField.DisplayValue.Length Then
                                             If (PDFAcroFields_Class.GetFieldType(AcroFormField.FieldName) = AcroFields.FIELD_TYPE_LIST Or PDFAcroFields_Class.GetFieldType(AcroFormField.FieldName) = AcroFields.FIELD_TYPE_COMBO) And AcroFormField.FieldValue.Length = AcroFormField.DisplayName.Length And AcroFormField.FieldValue.Length >= 1 Then
                                                 PDFAcroFields_Class.SetListOption(AcroFormField.FieldName & "", FDFCheckCharReverse2(AcroFormField.DisplayValue), FDFCheckCharReverse2(AcroFormField.DisplayName))
                                             End If
