@@ -428,6 +428,7 @@ Partial Public Class FDFDoc_Class
                         ReDim _FDF(intFormNum).struc_FDFFields(0)
                         ReDim _FDF(intFormNum).struc_FDFFields(0).FieldValue(0)
                         _FDF(intFormNum).struc_FDFFields(0).FieldName = FieldName
+                        _FDF(intFormNum).struc_FDFFields(0).FieldNum = declaredFieldNum
                         _FDF(intFormNum).struc_FDFFields(0).FieldValue(0) = FieldValue
                         _FDF(intFormNum).struc_FDFFields(0).FieldType = FieldType
                         _FDF(intFormNum).struc_FDFFields(0).FieldEnabled = FieldEnabled
