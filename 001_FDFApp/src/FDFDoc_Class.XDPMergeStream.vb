@@ -453,7 +453,7 @@ Partial Public Class FDFDoc_Class
                                                   ByRef myPDFReader As PdfReader, ByVal buttonName As String)
         ' The script closes the document and is registered as document-level JavaScript on the
         ' stamper's writer.
-        Dim ja = iTextSharp.text.pdf.PdfAction.JavaScript("this.closeDoc(true);\r", myPDFStamper.Writer)
+        Dim ja = iTextSharp.text.pdf.PdfAction.JavaScript("this.closeDoc(true);" & vbCr, myPDFStamper.Writer)
         myPDFStamper.Writer.AddJavaScript(ja)
 
         Dim mAcroFields = myPDFStamper.AcroFields
