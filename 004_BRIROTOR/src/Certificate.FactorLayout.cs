@@ -529,8 +529,11 @@ namespace BRIROTOR
                         TextBox tb4 = (TextBox)FactorsPanel.FindName("TextBox4");
                         TextBox tb5 = (TextBox)FactorsPanel.FindName("TextBox5");
                         TextBox tb6 = (TextBox)FactorsPanel.FindName("TextBox6");
-                        // These handlers are added on every wheat layout, so reselecting wheat
-                        // repeatedly makes DEF_Total run several times per LostFocus.
+                        // Each handler is detached before it is attached, so laying wheat out
+                        // again keeps one copy, which the detach for other commodities removes.
+                        tb4.LostFocus -= new RoutedEventHandler(DEF_Total);
+                        tb5.LostFocus -= new RoutedEventHandler(DEF_Total);
+                        tb6.LostFocus -= new RoutedEventHandler(DEF_Total);
                         tb4.LostFocus += new RoutedEventHandler(DEF_Total);
                         tb5.LostFocus += new RoutedEventHandler(DEF_Total);
                         tb6.LostFocus += new RoutedEventHandler(DEF_Total);

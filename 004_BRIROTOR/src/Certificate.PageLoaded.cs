@@ -811,6 +811,9 @@ namespace BRIROTOR
                         TextBox textbox4 = (TextBox)FactorsPanel.FindName("TextBox" + 4);
                         TextBox textbox5 = (TextBox)FactorsPanel.FindName("TextBox" + 5);
                         TextBox textbox6 = (TextBox)FactorsPanel.FindName("TextBox" + 6);
+                        textbox4.LostFocus -= new RoutedEventHandler(DEF_Total);
+                        textbox5.LostFocus -= new RoutedEventHandler(DEF_Total);
+                        textbox6.LostFocus -= new RoutedEventHandler(DEF_Total);
                         textbox4.LostFocus += new RoutedEventHandler(DEF_Total);
                         textbox5.LostFocus += new RoutedEventHandler(DEF_Total);
                         textbox6.LostFocus += new RoutedEventHandler(DEF_Total);
