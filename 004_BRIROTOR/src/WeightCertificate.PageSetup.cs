@@ -397,10 +397,9 @@ namespace BRIROTOR
                         break;
                 }
 
-                // In proofing and correcting, the company and location boxes are given CustomerId
-                // values. In edit mode they are given CustomerConfigId values.
-                companyList.SelectedValue = cert.CustomerConfig.CustomerId;
-                locationList.SelectedValue = cert.CustomerConfigLocation.CustomerId;
+                // The company and location boxes take CustomerConfigId values, as in edit mode.
+                companyList.SelectedValue = cert.CustomerConfig.CustomerConfigId;
+                locationList.SelectedValue = cert.CustomerConfigLocation.CustomerConfigId;
                 inspectorList.SelectedValue = cert.InspectorId;
                 consigneeList.SelectedValue = cert.ConsigneeId;
                 servicePointList.SelectedValue = cert.ServicePointId;
