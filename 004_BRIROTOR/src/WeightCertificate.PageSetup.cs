@@ -398,8 +398,15 @@ namespace BRIROTOR
                 }
 
                 // The company and location boxes take CustomerConfigId values, as in edit mode.
-                companyList.SelectedValue = cert.CustomerConfig.CustomerConfigId;
-                locationList.SelectedValue = cert.CustomerConfigLocation.CustomerConfigId;
+                // A company or location that the lookups above left empty leaves its box empty.
+                if (cert.CustomerConfig != null)
+                {
+                    companyList.SelectedValue = cert.CustomerConfig.CustomerConfigId;
+                }
+                if (cert.CustomerConfigLocation != null)
+                {
+                    locationList.SelectedValue = cert.CustomerConfigLocation.CustomerConfigId;
+                }
                 inspectorList.SelectedValue = cert.InspectorId;
                 consigneeList.SelectedValue = cert.ConsigneeId;
                 servicePointList.SelectedValue = cert.ServicePointId;
