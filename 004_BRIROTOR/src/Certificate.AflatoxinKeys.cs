@@ -290,15 +290,15 @@ namespace BRIROTOR
                             {
                                 if (AutoRemarks.Text.Contains("HPLC") && !string.IsNullOrWhiteSpace(testMethodType))
                                 {
-                                    AutoRemarks.Text = AutoRemarks.Text.Replace("HPLC", testMethodType);
+                                    AutoRemarks.Text = AutoRemarks.Text.Replace("HPLC", testMethodType.Trim());
                                 }
                                 if (AutoRemarks.Text.Contains("Quantitative") && !string.IsNullOrWhiteSpace(testMethodType))
                                 {
-                                    AutoRemarks.Text = AutoRemarks.Text.Replace("Quantitative", testMethodType);
+                                    AutoRemarks.Text = AutoRemarks.Text.Replace("Quantitative", testMethodType.Trim());
                                 }
                                 if (AutoRemarks.Text.Contains("Qualitative") && !string.IsNullOrWhiteSpace(testMethodType))
                                 {
-                                    AutoRemarks.Text = AutoRemarks.Text.Replace("Qualitative", testMethodType);
+                                    AutoRemarks.Text = AutoRemarks.Text.Replace("Qualitative", testMethodType.Trim());
                                 }
 
                             }
@@ -306,9 +306,9 @@ namespace BRIROTOR
                             {
                                 AutoRemarks.Text = autoremarks.ToString() + " " + remark.ToString();
                             }
-                            // After this, testMethodType holds the whole Type remark, not a method
-                            // name. A later Type press therefore substitutes that text.
-                            testMethodType = " " + remark;
+                            // testMethodType keeps only the method name with one leading space, so a
+                            // later Type press writes just that name in place of the keyword.
+                            testMethodType = string.IsNullOrWhiteSpace(testMethodType) ? testMethodType : " " + testMethodType.Trim();
                         }
                         // aflaPopup is assumed to be open, since this handler is reached from the
                         // remarks list it hosts.
